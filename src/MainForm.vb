@@ -1,6 +1,5 @@
 Option Strict Off
 
-Imports PriteNor.poweretherscopeconnect.PowerEtherScope
 Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports Ionic.Zip
@@ -184,7 +183,7 @@ Partial Public Class frmMain
 
 #Region " Event Context Menu "
 
-	Private Sub EventContextMenu_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+	Private Sub EventContextMenu_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles EventContextMenu.Opening
         ' The menu is driven by item position, so reordering the menu items breaks this. The check
         ' has no dot and ignores case. Items 5 and 6 keep whatever visibility they had before when
         ' the name ends in SOR.
@@ -207,7 +206,7 @@ Partial Public Class frmMain
 
 #Region "Debug password"
 
-	Private Sub frmMain_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
+	Private Sub frmMain_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
 		' A key that does not continue the sequence resets the counter to 0, even a repeated "d".
 		' So "ddbg" does not open the window; only "dbg" typed in a row does. The match is
 		' case-sensitive.

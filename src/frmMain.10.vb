@@ -8,23 +8,6 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 #Region " Data Overrides "
 #Region " Toolstrip "
-    Public WithEvents TSB_Zoom_4x As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_Zoom_8x As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_Zoom_16x As System.Windows.Forms.ToolStripMenuItem
-    ' Data graph box
-    Public WithEvents ScaleMinTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents ScaleMaxTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents PassMinTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents PassMaxTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents SpanBeginTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents SpanEndTextBox As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents AutoSizeButton As System.Windows.Forms.ToolStripButton
-    Public WithEvents PowerTilt As System.Windows.Forms.ToolStripButton
-    ' OSA printers
-    Public WithEvents OSA_PrintDocument As System.Drawing.Printing.PrintDocument
-    Public WithEvents OSA_PrintDialog As System.Windows.Forms.PrintDialog
-    Public WithEvents OSA_PrintPreviewControl As System.Windows.Forms.PrintPreviewControl
-    Public WithEvents OSA_PrintPreviewDialog As System.Windows.Forms.PrintPreviewDialog
     ' TLS
     ' LTS
 #End Region

@@ -17,7 +17,6 @@ Partial Public Class frmMain
 
 #Region "Variables"
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
 
 #End Region
 

@@ -4,7 +4,6 @@ Imports System.Xml
 Imports CodersLab.Windows.Controls
 Imports Ionic
 Imports ZedGraph
-Imports PriteNor.Filters
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 

@@ -6,7 +6,6 @@ Imports System.IO
 Imports System.Math
 Imports System.Runtime.InteropServices
 Imports System.Threading
-Imports System.Printing.Interop
 Imports System.Xml
 Imports System.Windows.Forms.VisualStyles
 Imports System.ComponentModel
@@ -35,66 +34,59 @@ Partial Public Class frmMain
    ''' VB creates a separate instance for each name in a multi-name As New declaration, so no two
    ''' menu items share an object.
    ''' </summary>
-   Protected WithEvents Menu_File, Menu_File_Open, Menu_File_Refresh, Menu_File_ExportTelcordia, Menu_File_ExportBatch _
+   Friend WithEvents Menu_File, Menu_File_Open, Menu_File_Refresh, Menu_File_ExportTelcordia, Menu_File_ExportBatch _
        , Menu_File_Print, Menu_File_PrintPreview, Menu_File_PrintBatch, Menu_File_Exit As New ToolStripMenuItem
-   Protected WithEvents Menu_File_SaveScript As New ToolStripMenuItem("Save Script")
-   Protected WithEvents Menu_File_LoadScript As New ToolStripMenuItem("Load Script")
-   Protected WithEvents Menu_File_ClearScript As New ToolStripMenuItem("Clear Script")
-   Protected WithEvents Menu_Features As New ToolStripMenuItem("Features")
-   Protected WithEvents Menu_Features_MacroBend As New ToolStripMenuItem("Macro Bend Analysis")
-   Protected WithEvents Menu_Features_Bidirectional As New ToolStripMenuItem("Bi-directional Analysis")
-   Protected WithEvents Menu_Tools, Menu_Tools_Download, Menu_Tools_SetDirectory, Menu_Tools_Connect As New ToolStripMenuItem
-   Protected WithEvents Menu_Help, Menu_Help_Upload, Menu_Help_7000AFirmwareUpdate, Menu_Help_LoadResourceFiles _
+   Friend WithEvents Menu_File_SaveScript As New ToolStripMenuItem("Save Script")
+   Friend WithEvents Menu_File_LoadScript As New ToolStripMenuItem("Load Script")
+   Friend WithEvents Menu_File_ClearScript As New ToolStripMenuItem("Clear Script")
+   Friend WithEvents Menu_Features As New ToolStripMenuItem("Features")
+   Friend WithEvents Menu_Features_MacroBend As New ToolStripMenuItem("Macro Bend Analysis")
+   Friend WithEvents Menu_Features_Bidirectional As New ToolStripMenuItem("Bi-directional Analysis")
+   Friend WithEvents Menu_Tools, Menu_Tools_Download, Menu_Tools_SetDirectory, Menu_Tools_Connect As New ToolStripMenuItem
+   Friend WithEvents Menu_Help, Menu_Help_Upload, Menu_Help_7000AFirmwareUpdate, Menu_Help_LoadResourceFiles _
        , Menu_Help_About, Menu_Help_Update, Menu_Help_Tutorial As New ToolStripMenuItem
-   Protected WithEvents Seperator1, Seperator2, Seperator3, Seperator4 As New ToolStripSeparator
+   Friend WithEvents Seperator1, Seperator2, Seperator3, Seperator4 As New ToolStripSeparator
 
 #End Region
 
 #Region "Toolbar Declarations"
 
-   Protected WithEvents TSB_Open, TSB_Print, TSB_PrintPreview, TSB_Header, TSB_Connect, TSB_Download, TSB_DownloadLTS, _
+   Friend WithEvents TSB_Open, TSB_Print, TSB_PrintPreview, TSB_Header, TSB_Connect, TSB_Download, TSB_DownloadLTS, _
        TSB_Upload As New ToolStripButton
 
-   Protected WithEvents TSB_IOR As New ToolStripDropDownButton
-   Protected WithEvents TSB_IOR_Box As New ToolStripTextBox
+   Friend WithEvents TSB_IOR As New ToolStripDropDownButton
+   Friend WithEvents TSB_IOR_Box As New ToolStripTextBox
 
-   Protected WithEvents TSB_LossMode As New ToolStripDropDownButton
-   Protected WithEvents TSB_LossMode_Hide, TSB_LossMode_Splice, TSB_LossMode_LSA As New ToolStripMenuItem
+   Friend WithEvents TSB_LossMode As New ToolStripDropDownButton
+   Friend WithEvents TSB_LossMode_Hide, TSB_LossMode_Splice, TSB_LossMode_LSA As New ToolStripMenuItem
 
-   Protected WithEvents TSB_EventSense As New ToolStripDropDownButton
-   Protected WithEvents TSB_EventSense_High, TSB_EventSense_Medium, TSB_EventSense_Low As New ToolStripMenuItem
+   Friend WithEvents TSB_EventSense As New ToolStripDropDownButton
+   Friend WithEvents TSB_EventSense_High, TSB_EventSense_Medium, TSB_EventSense_Low As New ToolStripMenuItem
 
-   Protected WithEvents TSB_PassFail As New ToolStripDropDownButton
-   Protected WithEvents TSB_PassFail_Splice, TSB_PassFail_ORL, TSB_PassFail_Link, TSB_PassFail_End, TSB_PassFail_Macro As New ToolStripMenuItem
+   Friend WithEvents TSB_PassFail As New ToolStripDropDownButton
+   Friend WithEvents TSB_PassFail_Splice, TSB_PassFail_ORL, TSB_PassFail_Link, TSB_PassFail_End, TSB_PassFail_Macro As New ToolStripMenuItem
    ''' <summary>
    ''' Each box is its own ToolStripTextBox, created in the same way as the multi-name declarations
    ''' above.
    ''' </summary>
-   Protected WithEvents TSB_PassFail_Splice_Box, TSB_PassFail_ORL_Box, TSB_PassFail_Link_Box, TSB_PassFail_End_Box, TSB_PassFail_Macro_Box As New ToolStripTextBox()
+   Friend WithEvents TSB_PassFail_Splice_Box, TSB_PassFail_ORL_Box, TSB_PassFail_Link_Box, TSB_PassFail_End_Box, TSB_PassFail_Macro_Box As New ToolStripTextBox()
 
-   Protected WithEvents TSB_DBOffset As New ToolStripDropDownButton
-   Protected WithEvents TSB_DBOffset_Box As New ToolStripTextBox
+   Friend WithEvents TSB_DBOffset As New ToolStripDropDownButton
+   Friend WithEvents TSB_DBOffset_Box As New ToolStripTextBox
 
-   Protected WithEvents TSB_Unit As New ToolStripDropDownButton
-   Protected WithEvents TSB_Unit_Km, TSB_Unit_Kf, TSB_Unit_Mi As New ToolStripMenuItem
+   Friend WithEvents TSB_Unit As New ToolStripDropDownButton
+   Friend WithEvents TSB_Unit_Km, TSB_Unit_Kf, TSB_Unit_Mi As New ToolStripMenuItem
 
-   Protected WithEvents TSB_Zoom As New ToolStripDropDownButton
-   Protected WithEvents TSB_Zoom_1x, TSB_Zoom_2x, TSB_Zoom_4x, TSB_Zoom_8x, TSB_Zoom_16x As New ToolStripMenuItem
+   Friend WithEvents TSB_Zoom As New ToolStripDropDownButton
+   Friend WithEvents TSB_Zoom_1x, TSB_Zoom_2x, TSB_Zoom_4x, TSB_Zoom_8x, TSB_Zoom_16x As New ToolStripMenuItem
 
-   Protected WithEvents TSB_ConnectionStatus As New ToolStripLabel
+   Friend WithEvents TSB_ConnectionStatus As New ToolStripLabel
 
-   Protected WithEvents TSB_LiveScan As New ToolStripButton("Live Scan")
-   Protected WithEvents TSB_AntiAlias As New ToolStripButton("Anti-Aliasing")
+   Friend WithEvents TSB_LiveScan As New ToolStripButton("Live Scan")
+   Friend WithEvents TSB_AntiAlias As New ToolStripButton("Anti-Aliasing")
 
 #End Region
 
-   Public Structure ConnectionStruct
-      Dim SN As String
-      Dim ModelNumber As String
-      Dim HwVer As String
-      Dim PdlVer As String
-      Dim SVNRevision As String
-   End Structure
    Public Connection As New ConnectionStruct
 
    '*************************************************************************
@@ -228,14 +220,13 @@ Partial Public Class frmMain
    Public CursorOnSplicePoint As Integer = -1
 
    ''' <summary>
-   ''' Thresholds are read from settings as strings when the form is constructed. The toolbar boxes
-   ''' are filled from the same settings in Load.
+   ''' Thresholds are read from settings when the form is constructed.
    ''' </summary>
-   Dim PassFailThreshSplice As String = My.Settings.PassFailThreshSplice
-   Dim PassFailThreshORL As String = My.Settings.PassFailThreshORL
-   Dim PassFailThreshLink As String = My.Settings.PassFailThreshLink
-   Dim PassFailThreshEnd As String = My.Settings.PassFailThreshEnd
-   Dim PassFailThreshMacro As String = My.Settings.PassFailThreshMacro
+   Friend PassFailThreshSplice As Double = My.Settings.PassFailThreshSplice
+   Friend PassFailThreshORL As Integer = My.Settings.PassFailThreshORL
+   Friend PassFailThreshLink As Integer = My.Settings.PassFailThreshLink
+   Friend PassFailThreshEnd As Double = My.Settings.PassFailThreshEnd
+   Friend PassFailThreshMacro As Double = My.Settings.PassFailThreshMacro
 
    Public EventIndex As New ArrayList
    Public EndEvent As Integer = 0
@@ -291,25 +282,25 @@ Partial Public Class frmMain
 
    'Global variables
    'Instantiations
-   Dim OSAFileData As New OSAFile
+   Friend OSAFileData As New OSAFile
    'End Instantiations
 
 
-   Dim ScaleLabel As New ToolStripLabel("Scale =")
-   Dim ScaleMinTextBox As New ToolStripTextBox
+   Friend ScaleLabel As New ToolStripLabel("Scale =")
+   Friend WithEvents ScaleMinTextBox As New ToolStripTextBox
    Dim DashLabel As New ToolStripLabel("-")
-   Dim ScaleMaxTextBox As New ToolStripTextBox
+   Friend WithEvents ScaleMaxTextBox As New ToolStripTextBox
 
-   Dim PassLabel As New ToolStripLabel("Pass Area =")
-   Dim PassMinTextBox As New ToolStripTextBox
-   Dim PassMaxTextBox As New ToolStripTextBox
+   Friend PassLabel As New ToolStripLabel("Pass Area =")
+   Friend WithEvents PassMinTextBox As New ToolStripTextBox
+   Friend WithEvents PassMaxTextBox As New ToolStripTextBox
 
-   Dim SpanLabel As New ToolStripLabel("Span =")
-   Dim SpanBeginTextBox As New ToolStripTextBox
-   Dim SpanEndTextBox As New ToolStripTextBox
+   Friend SpanLabel As New ToolStripLabel("Span =")
+   Friend WithEvents SpanBeginTextBox As New ToolStripTextBox
+   Friend WithEvents SpanEndTextBox As New ToolStripTextBox
 
-   Dim AutoSizeButton As New ToolStripButton("Auto Scale")
-   Dim PowerTilt As New ToolStripButton("Power Tilt")
+   Friend WithEvents AutoSizeButton As New ToolStripButton("Auto Scale")
+   Friend WithEvents PowerTilt As New ToolStripButton("Power Tilt")
 
    Dim Seperator As New ToolStripSeparator
 
@@ -336,10 +327,10 @@ Partial Public Class frmMain
    'AvgText Properties
 
    'Objects
-   Dim OSA_PrintDocument As New PrintDocument()
-   Dim OSA_PrintDialog As New PrintDialog()
-   Dim OSA_PrintPreviewControl As New PrintPreviewControl()
-   Dim OSA_PrintPreviewDialog As New PrintPreviewDialog()
+   Friend WithEvents OSA_PrintDocument As New PrintDocument()
+   Friend WithEvents OSA_PrintDialog As New PrintDialog()
+   Friend WithEvents OSA_PrintPreviewControl As New PrintPreviewControl()
+   Friend WithEvents OSA_PrintPreviewDialog As New PrintPreviewDialog()
 
 
    '*************************************************************************
@@ -354,22 +345,22 @@ Partial Public Class frmMain
    Dim ScriptInterruptFlag As Boolean = True
 
    'TLS Button Declarations
-   Protected WithEvents TSB_TLS_SaveAsButton As New ToolStripButton()
-   Protected WithEvents TSB_TLS_LoadButton As New ToolStripButton()
-   Protected WithEvents TSB_TLS_ClearButton As New ToolStripButton()
+   Friend WithEvents TSB_TLS_SaveAsButton As New ToolStripButton()
+   Friend WithEvents TSB_TLS_LoadButton As New ToolStripButton()
+   Friend WithEvents TSB_TLS_ClearButton As New ToolStripButton()
 
    'LTS Button Declarations
-   Protected WithEvents TSB_LTS_JumpToLabel As New ToolStripLabel("Jump To File:")
-   Protected WithEvents TSB_LTS_JumpToTextBox As New ToolStripTextBox()
-   Protected WithEvents TSB_LTS_ShowWavelengthsLabel As New ToolStripLabel("Show Wavelengths:")
-   Protected WithEvents TSB_LTS_chk850 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_chk1300 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_chk1310 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_chk1490 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_chk1550 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_chk1625 As New ToolStripButton()
-   Protected WithEvents TSB_LTS_ViewLabel As New ToolStripLabel("View:")
-   Protected WithEvents TSB_LTS_ViewButton As New ToolStripButton()
+   Friend WithEvents TSB_LTS_JumpToLabel As New ToolStripLabel("Jump To File:")
+   Friend WithEvents TSB_LTS_JumpToTextBox As New ToolStripTextBox()
+   Friend WithEvents TSB_LTS_ShowWavelengthsLabel As New ToolStripLabel("Show Wavelengths:")
+   Friend WithEvents TSB_LTS_chk850 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_chk1300 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_chk1310 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_chk1490 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_chk1550 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_chk1625 As New ToolStripButton()
+   Friend WithEvents TSB_LTS_ViewLabel As New ToolStripLabel("View:")
+   Friend WithEvents TSB_LTS_ViewButton As New ToolStripButton()
 
 
    '*************************************************************************
@@ -381,181 +372,6 @@ Partial Public Class frmMain
    '*************************************************************************
 
 #End Region
-
-   Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-
-      ' Runs before any caption below is read from My.Resources.
-      SetLanguage(My.Settings.Language)
-
-      Me.ControlBox = True
-      Me.MaximizeBox = True
-      Me.MinimizeBox = True
-      Me.Text = "Certifier Software"
-
-      '*************************************************************************
-      '*********************************TOOLBAR*********************************
-      '*************************************************************************
-
-      ToolStrip.ImageList = My.Resources.SmallButtonIcons
-
-      ' Initialize all the buttons in the toolbar
-      TSB_Open.ImageIndex = 0
-      TSB_Print.ImageIndex = 1
-      TSB_PrintPreview.ImageIndex = 1
-      ' Image.FromFile throws if the file is missing, so these images must sit in the IMG folder
-      ' beside the executable.
-      TSB_Header.Image = System.Drawing.Image.FromFile(Application.StartupPath & "\IMG\HeaderC.png")
-      TSB_ConnectionStatus.Image = System.Drawing.Image.FromFile(Application.StartupPath & "\IMG\off.jpg")
-
-      'Set LiveScan Image
-      TSB_LiveScan.Image = System.Drawing.Image.FromFile(Application.StartupPath & "\IMG\LS.png")
-      TSB_LiveScan.DisplayStyle = ToolStripItemDisplayStyle.Image
-
-      TSB_DownloadLTS.ImageIndex = 10
-      ' Initialize all the comboboxes in the toolbar
-      TSB_EventSense.Text = "Splice Sensitivity"
-
-      ' Insert all the new buttons into the toolbar.
-      ToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() _
-            {TSB_Open, TSB_Print, TSB_PrintPreview, TSB_Unit, New ToolStripSeparator, TSB_IOR, TSB_LossMode, TSB_EventSense, TSB_AntiAlias, TSB_DBOffset, New ToolStripSeparator, _
-             TSB_Header, TSB_Connect, TSB_Download, TSB_DownloadLTS, TSB_Upload, TSB_ConnectionStatus, TSB_LiveScan})
-
-      ' Right alignment is set after insertion. These items gather at the right edge wherever they
-      ' sit in the AddRange list.
-      TSB_Connect.Alignment = ToolStripItemAlignment.Right
-      TSB_Download.Alignment = ToolStripItemAlignment.Right
-      TSB_DownloadLTS.Alignment = ToolStripItemAlignment.Right
-      TSB_Upload.Alignment = ToolStripItemAlignment.Right
-      TSB_Header.Alignment = ToolStripItemAlignment.Right
-      TSB_ConnectionStatus.Alignment = ToolStripItemAlignment.Right
-      TSB_LiveScan.Alignment = ToolStripItemAlignment.Right
-
-      ' These start disabled, and nothing in Load enables them.
-      TSB_Download.Enabled = False
-      TSB_DownloadLTS.Enabled = False
-      TSB_Upload.Enabled = False
-      TSB_LiveScan.Enabled = False
-
-      ' The sensitivity menu is added to the toolbar but hidden from the start.
-      TSB_EventSense.Visible = False
-
-      Meters.Visible = My.Settings.MetersDisplayed
-
-      '*************************************************************************
-      '*****************************DROP DOWN MENUS*****************************
-      '*************************************************************************
-
-      ' Initialize "File" DropDown Menu
-      Menu_File_Open.Text = My.Resources.Open
-      Menu_File_Refresh.Text = My.Resources.Refresh
-      Menu_File_ExportTelcordia.Text = My.Resources.ExportTelcordia
-      Menu_File_ExportBatch.Text = "Export in Bulk To .xml"
-      Menu_File_Print.Text = My.Resources.Print
-      Menu_File_PrintPreview.Text = My.Resources.PrintPreview
-      Menu_File_PrintBatch.Text = My.Resources.PrintBatch
-      Menu_File_Exit.Text = My.Resources.Exit
-
-      Menu_File_SaveScript.Name = "Menu_File_SaveScript"
-      Menu_File_LoadScript.Name = "Menu_File_LoadScript"
-      Menu_File_ClearScript.Name = "Menu_File_ClearScript"
-
-      ' Initialize "Tools" DropDown Menu
-      Menu_Tools_Download.Text = My.Resources.Download
-      Menu_Tools_SetDirectory.Text = My.Resources.SetDirectory
-      Menu_Tools_Connect.Text = My.Resources.TurnOn
-
-      ' Initialize "Help" DropDown Menu
-      Menu_Help_Upload.Text = "Update Firmware"
-      Menu_Help_7000AFirmwareUpdate.Text = "Upload 7000A Firmware"
-      Menu_Help_LoadResourceFiles.Text = "Load Resource Files"
-      Menu_Help_About.Text = My.Resources.AboutPriteNor
-      Menu_Help_Update.Text = My.Resources.CheckForUpdates
-      Menu_Help_Tutorial.Text = My.Resources.VideoTutorial
-
-      ' Insert all the new menus into the Main Menu
-      MainMenu.Items.AddRange(
-         New System.Windows.Forms.ToolStripItem() _
-             {Menu_File, Menu_Features, Menu_Tools, Menu_Help})
-
-      Menu_File.DropDownItems.AddRange(
-         New System.Windows.Forms.ToolStripItem() _
-             {Menu_File_Open, Menu_File_Refresh, Seperator1, Menu_File_ExportTelcordia, Menu_File_ExportBatch, Seperator2, _
-              Menu_File_Print, Menu_File_PrintPreview, Menu_File_PrintBatch, Seperator4, Menu_File_Exit})
-
-      Menu_Features.DropDownItems.AddRange(
-         New System.Windows.Forms.ToolStripItem() _
-             {Menu_Features_Bidirectional, Menu_Features_MacroBend})
-
-
-      Menu_Tools.DropDownItems.AddRange(
-         New System.Windows.Forms.ToolStripItem() _
-             {Menu_Tools_Download, Menu_Tools_SetDirectory, Menu_Tools_Connect})
-
-      Menu_Help.DropDownItems.AddRange(
-         New System.Windows.Forms.ToolStripItem() _
-             {Menu_Help_Upload, Seperator3, Menu_Help_7000AFirmwareUpdate, Menu_Help_LoadResourceFiles, Menu_Help_About, Menu_Help_Update, _
-             Menu_Help_Tutorial})
-
-      ' Initialize the "Units" dropdown menu
-      TSB_Unit_Km.Text = My.Resources.Km
-      TSB_Unit_Kf.Text = My.Resources.Kf
-      TSB_Unit_Mi.Text = My.Resources.Mi
-
-      ' Initialize the "IOR" dropdown menu
-      TSB_IOR_Box.Name = "TSB_IOR_Box"
-
-      ' Initialize the "Loss Mode" dropdown menu
-      TSB_LossMode.Text = "Loss Mode"
-      TSB_LossMode_Hide.Text = My.Resources.Hide
-      TSB_LossMode_Splice.Text = My.Resources.Splice
-      TSB_LossMode_LSA.Text = My.Resources.LSA
-
-      ' Initialize the "Splice Sensitivity" dropdown menu
-      TSB_EventSense_High.Text = My.Resources.High
-      TSB_EventSense_Medium.Text = My.Resources.Medium
-      TSB_EventSense_Low.Text = My.Resources.Low
-
-      TSB_Zoom_1x.Text = My.Resources.Zoom1
-      TSB_Zoom_2x.Text = My.Resources.Zoom2
-      TSB_Zoom_4x.Text = My.Resources.Zoom4
-      TSB_Zoom_8x.Text = My.Resources.Zoom8
-      TSB_Zoom_16x.Text = My.Resources.Zoom16
-
-      ' Initialize the "Pass/Fail" dropdown menu
-      TSB_PassFail.Text = My.Resources.PassFailThresholds
-      TSB_PassFail_Splice.Text = My.Resources.Splice
-      TSB_PassFail_ORL.Text = My.Resources.ORL
-      TSB_PassFail_Link.Text = My.Resources.LinkLoss
-      TSB_PassFail_End.Text = My.Resources.End
-      TSB_PassFail_Macro.Text = My.Resources.MacroBend
-      TSB_PassFail_Splice_Box.Name = "TSB_PassFail_Splice_Box"
-      TSB_PassFail_ORL_Box.Name = "TSB_PassFail_ORL_Box"
-      TSB_PassFail_Link_Box.Name = "TSB_PassFail_Link_Box"
-      TSB_PassFail_End_Box.Name = "TSB_PassFail_End_Box"
-      TSB_PassFail_Macro_Box.Name = "TSB_PassFail_Macro_Box"
-
-      TSB_PassFail_Splice_Box.Text = My.Settings.PassFailThreshSplice
-      TSB_PassFail_ORL_Box.Text = My.Settings.PassFailThreshORL
-      TSB_PassFail_Link_Box.Text = My.Settings.PassFailThreshLink
-      TSB_PassFail_End_Box.Text = My.Settings.PassFailThreshEnd
-      TSB_PassFail_Macro_Box.Text = My.Settings.PassFailThreshMacro
-
-      ' Initialize the "DB Offset" dropdown menu
-      TSB_DBOffset_Box.Name = "TSB_DBOffset_Box"
-
-
-      '*************************************************************************
-      '************************EVENT HANDLERS***********************************
-      '*************************************************************************
-
-      AddHandler ToolStrip.ItemClicked, AddressOf TSB_ItemClicked
-      AddHandler MainMenu.ItemClicked, AddressOf MM_ItemClicked
-
-      ' Filters come as description|pattern pairs, so this string defines two entries.
-      Dim FilterDialog As New FileDialogExtender.Filter("Trace Files (*.TRC)|*.TRC|OSA Files (*.OSA)|*.OSA")
-      DialogExtender.Filters.Add(FilterDialog)
-
-   End Sub
 
    Sub New()
 
@@ -869,27 +685,17 @@ Partial Public Class frmMain
    End Sub
 
    Public Shadows Sub FormResize() Handles Me.ResizeEnd, Me.Resize
-      FormatForm()
+      ResizeApplication()
    End Sub
 
-   Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-      ' The temporary folder is deleted recursively. Any failure is swallowed, so closing always
-      ' goes ahead.
-      If Not OTDRTraceTempDirectory Is Nothing Then
-         Try
-            OTDRTraceTempDirectory.Delete(True)
-         Catch ex As Exception
-
-         End Try
-      End If
+   ''' <summary>
+   ''' StatsCollapseButton sits on the form itself, not in a docked panel, so it is kept 18 px from
+   ''' the right edge (990 in the designer's 1008 px window).
+   ''' </summary>
+   Public Sub ResizeApplication()
+      StatsCollapseButton.Location = New System.Drawing.Point(Me.ClientSize.Width - 18, StatsCollapseButton.Location.Y)
    End Sub
 
-   Private Sub frmMain_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-      ' Only the backtick key counts. The counter is never reset in this form.
-      If e.KeyChar = "`"c Then
-         DebugPasswordCounter += 1
-      End If
-   End Sub
 #End Region
 
 

@@ -29,7 +29,6 @@ Partial Public Class frmMain
 
     ' Scroll Timer For Mouse Wheel.
 
-    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)
 
 
 #End Region

@@ -7,12 +7,6 @@ Partial Public Class frmMain
 
     Private d As ArrayList
 
-    'Thread event to show/hide the connection status update tooltip used between threads
-    Private Delegate Sub UpdateConnectionToolTip_Delegate(ByVal Message As String, ByVal X As Integer, ByVal Y As Integer)
-    Private Delegate Sub UpdateConnectionToolTip_Delegate2(ByVal Message As String, ByVal X As Integer, ByVal Y As Integer, ByVal MillisecondsTimeout As Integer)
-    Private Delegate Sub HideConnectionToolTip_Delegate()
-
-    Private Delegate Function TreeViewNodesAddIndirect_Delegate(ByVal ParentNode As TreeNode, ByVal Path As String, ByVal Text As String, ByVal ImageIndex As Integer) As TreeNode
 
 #End Region
 

@@ -15,7 +15,6 @@ Imports ZedGraph
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public Const SPLICE As UInt16 = 1
 
     ''' <summary>
     ''' Any wavelength not listed here falls through, and the function returns 0.

@@ -57,6 +57,31 @@ Partial Class frmMain
         PrimaryTrace.Node.Nodes.Add(New TreeNode("[Scope Image]", ImageIndexEnum.file_image, ImageIndexEnum.file_image))
     End Sub
 
+    ''' <summary>
+    ''' Lists the scope images (.bmp) of the file directory on the Scope tab.
+    ''' </summary>
+    Public Sub Scope_LoadLocalFiles()
+        FlowLayoutPanel_ScopeLocalFiles.Controls.Clear()
+        If IO.Directory.Exists(My.Settings.FileDirectory) = False Then Exit Sub
+        Dim Thumbs As New List(Of PictureBox)
+        For Each ImagePath As String In IO.Directory.GetFiles(My.Settings.FileDirectory, "*.bmp", IO.SearchOption.AllDirectories)
+            Dim Thumb As New PictureBox
+            Thumb.Size = New Size(120, 100)
+            Thumb.SizeMode = PictureBoxSizeMode.Zoom
+            Thumb.Name = ImagePath
+            Try
+                Using Source As Image = Image.FromFile(ImagePath)
+                    Thumb.Image = New Bitmap(Source)
+                End Using
+            Catch ex As Exception
+                Continue For
+            End Try
+            Thumbs.Add(Thumb)
+        Next
+        ScopeImages = Thumbs.ToArray
+        FlowLayoutPanel_ScopeLocalFiles.Controls.AddRange(ScopeImages)
+    End Sub
+
     Public Sub AppendScopeImageToTrace(ByVal TracePath As String, ByVal ImagePath As String)
         Dim TraceContents As String 'Used to recreate the trace file with the scope image included
         Dim FilePointer As System.IO.StreamWriter

@@ -370,6 +370,19 @@ Partial Public Class frmMain
         UpdateOSAMiniTable()
     End Sub
 
+    ''' <summary>
+    ''' Loads the .osa file of the selected tree node, as LTS_TreeViewAfterSelect does for .lts.
+    ''' </summary>
+    Public Sub OSA_TreeViewAfterSelect()
+        If TreeView1.SelectedNodes.Count = 0 Then Exit Sub
+        Dim FilePath As String = TreeView1.SelectedNodes.Item(0).Name
+        If File.Exists(FilePath) = False Then Return
+        If Path.GetExtension(FilePath).ToUpper <> ".OSA" Then Return
+        OSAFileData.FilePath = FilePath
+        OSAFileData.Name = Path.GetFileNameWithoutExtension(FilePath)
+        Load8100OSAFile(FilePath)
+    End Sub
+
     Sub Load8100OSAFile(ByVal FilePath As String)
         Dim b As System.IO.FileStream
         Dim HighPowerAdjbyte As Byte = 0

@@ -249,7 +249,6 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Delegate Sub UpdateScriptTextHighlight_Delegate(ByVal TextBoxToUpdate As Object, ByVal EndOfLineIndex As Integer, ByVal BeginningOfLineIndex As Integer)
     Sub UpdateScriptTextHighlight(ByVal TextBoxToUpdate As Object, ByVal EndOfLineIndex As Integer, ByVal BeginningOfLineIndex As Integer)
         TextBoxToUpdate.DeselectAll()
         TextBoxToUpdate.Select(BeginningOfLineIndex, EndOfLineIndex - BeginningOfLineIndex)

@@ -625,8 +625,8 @@ Partial Public Class frmMain
         Menu_Help.DropDownItems.Add(Menu_Help_Upload)
         ' The firmware and resource-file items appear only when connected to one of these exact
         ' model strings. Any other model string must be added here to get them.
-        If (Connected = True) And (InstrumentModel = "FTE 7000-A (OTDR)" Or InstrumentModel = "OFT-3 v2 (OTDR)" Or InstrumentModel = "OTR-700 (OTDR)" Or InstrumentModel = "OVR Bobcat II (OTDR)" Or InstrumentModel = "FTE 7000-A" Or InstrumentModel = "OFT-3 v2" Or InstrumentModel = "OTR-700" Or InstrumentModel = "OVR Bobcat II" Or InstrumentModel = "FTE-8100 (OSA)" Or _
-                                    InstrumentModel = "FIS OSR-80 (OSA)" Or InstrumentModel = "OFT DWDM-2 (OSA)" Or InstrumentModel = "??? (8100 OSA)" Or InstrumentModel = "FTE-5100-A" Or InstrumentModel = "FTE 5000-A" Or InstrumentModel = "OV4") Then
+        If (Connection.Connected = True) And (Connection.InstrumentModel = "FTE 7000-A (OTDR)" Or Connection.InstrumentModel = "OFT-3 v2 (OTDR)" Or Connection.InstrumentModel = "OTR-700 (OTDR)" Or Connection.InstrumentModel = "OVR Bobcat II (OTDR)" Or Connection.InstrumentModel = "FTE 7000-A" Or Connection.InstrumentModel = "OFT-3 v2" Or Connection.InstrumentModel = "OTR-700" Or Connection.InstrumentModel = "OVR Bobcat II" Or Connection.InstrumentModel = "FTE-8100 (OSA)" Or _
+                                    Connection.InstrumentModel = "FIS OSR-80 (OSA)" Or Connection.InstrumentModel = "OFT DWDM-2 (OSA)" Or Connection.InstrumentModel = "??? (8100 OSA)" Or Connection.InstrumentModel = "FTE-5100-A" Or Connection.InstrumentModel = "FTE 5000-A" Or Connection.InstrumentModel = "OV4") Then
             'Upload 7000A firmware
             Menu_Help.DropDownItems.Add(Menu_Help_7000AFirmwareUpdate)
             Menu_Help.DropDownItems.Add(Menu_Help_LoadResourceFiles)
@@ -688,28 +688,28 @@ Partial Public Class frmMain
         ElseIf MainToolStrip.Items(4).Equals(e.ClickedItem) Then
             'Connect to Instrument/Disconnect From Instrument
 
-            If Connected = False Then
+            If Connection.Connected = False Then
                 Exit Sub
             End If
 
             'Start a virtual instrument display
-            If InstrumentModel = "OVX (OTDR)" Then
+            If Connection.InstrumentModel = "OVX (OTDR)" Then
                 frmOTDRVI.Show()
-            ElseIf InstrumentModel = "OVP (OTDR)" Then
+            ElseIf Connection.InstrumentModel = "OVP (OTDR)" Then
                 frmOVPVI.Show()
-            ElseIf InstrumentModel = "CWDM (OSA)" Then
+            ElseIf Connection.InstrumentModel = "CWDM (OSA)" Then
                 frmOSAVI.Show()
-            ElseIf InstrumentModel = "OSX (OSA)" Then
+            ElseIf Connection.InstrumentModel = "OSX (OSA)" Then
                 frmOSAVI.Show()
-            ElseIf InstrumentModel = "TLS (Tunable Source)" Then
+            ElseIf Connection.InstrumentModel = "TLS (Tunable Source)" Then
                 frmTLSVI.Show()
-            ElseIf InstrumentModel = "FTE-8100 (OSA)" Then
+            ElseIf Connection.InstrumentModel = "FTE-8100 (OSA)" Then
                 frm8100VI.Show()
-            ElseIf InstrumentModel = "FIS OSR-80 (OSA)" Then
+            ElseIf Connection.InstrumentModel = "FIS OSR-80 (OSA)" Then
                 frm8100VI.Show()
-            ElseIf InstrumentModel = "OFT DWDM-2 (OSA)" Then
+            ElseIf Connection.InstrumentModel = "OFT DWDM-2 (OSA)" Then
                 frm8100VI.Show()
-            ElseIf InstrumentModel = "??? (8100 OSA)" Then
+            ElseIf Connection.InstrumentModel = "??? (8100 OSA)" Then
                 frm8100VI.Show()
             End If
         ElseIf MainToolStrip.Items(6).Equals(e.ClickedItem) Then

@@ -6,7 +6,6 @@ Imports ZedGraph
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
 
 #Region "General Code"
 
@@ -193,7 +192,7 @@ Partial Public Class frmMain
                 ' The name comes from the instrument, so it is rejected if it resolves outside the
                 ' target folder. A failed check, or a failed save, ends the whole download with
                 ' later records left unread.
-                If Not IsPathInsideFolder(TechnicianFolder, FileFullPath) Then
+                If Not IsPathInsideFolder(FileFullPath, TechnicianFolder) Then
                     Throw New IOException("Invalid file name received: " & FileName)
                 End If
 
@@ -253,7 +252,7 @@ Partial Public Class frmMain
                     MaxAttempts = 1
 
                     Try
-                        If Not IsPathInsideFolder(TechnicianFolder, FileFullPath) Then
+                        If Not IsPathInsideFolder(FileFullPath, TechnicianFolder) Then
                             Throw New IOException("Invalid file name received: " & FileName)
                         End If
 
@@ -275,18 +274,6 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    ''' <summary>
-    ''' GetFullPath resolves ".." and relative parts before comparing. The trailing "\" stops
-    ''' "C:\Data2\x" from matching the base "C:\Data". Requiring a longer path rejects the folder
-    ''' itself. The comparison ignores case, as Windows paths do.
-    ''' </summary>
-    Private Shared Function IsPathInsideFolder(ByVal BaseFolder As String, ByVal FilePath As String) As Boolean
-        Dim BaseFull As String = Path.GetFullPath(BaseFolder & "\")
-        If Not BaseFull.EndsWith("\") Then BaseFull &= "\"
-        Dim FileFull As String = Path.GetFullPath(FilePath)
-        Return FileFull.StartsWith(BaseFull, StringComparison.OrdinalIgnoreCase) AndAlso
-               FileFull.Length > BaseFull.Length
-    End Function
 
 
     Private Sub EventList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles EventList.KeyDown

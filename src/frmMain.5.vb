@@ -13,10 +13,6 @@ Imports System.Security.Cryptography
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents TSB_LossMode_Splice As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_LossMode_LSA As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_EventSense_Medium As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_EventSense_Low As System.Windows.Forms.ToolStripMenuItem
 
     Public Sub ContextMenu_Cut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CutToolStripMenuItem.Click
 

@@ -23,12 +23,6 @@ Partial Public Class frmMain
 
     'OTDR
 
-    Public WithEvents TSB_PassFail_ORL_Box As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents TSB_PassFail_Link_Box As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents TSB_PassFail_End_Box As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents TSB_PassFail_Macro_Box As System.Windows.Forms.ToolStripTextBox
-    Public WithEvents TSB_Unit_Kf As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents TSB_Unit_Mi As System.Windows.Forms.ToolStripMenuItem
 
 #Region " OTDR Toolbar "
 

@@ -4,7 +4,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents Menu_Help_Tutorial As ToolStripMenuItem
 
 #Region "Print Siders"
 

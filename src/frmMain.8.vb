@@ -1,16 +1,12 @@
 #Region "Imports"
 Imports System.IO.Ports
-Imports PriteNor.ScopeImage
-Imports PriteNor.GUIGraph
 Imports System.Threading
 Imports CodersLab.Windows.Controls
 Imports System.Drawing
 Imports Microsoft.Win32
-Imports PriteNor.frmWaitDialog
 Imports System.Security.Permissions
 Imports System.Security.AccessControl
 Imports System.Math
-Imports PriteNor.ScaledPictureBox
 Imports System.Drawing.Imaging
 Imports Ionic.Zip
 
@@ -22,10 +18,6 @@ Partial Public Class frmMain
 
 #Region "frmMain (Scoring) Declarations"
 
-    Public WithEvents Menu_File_Open As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_File_Refresh As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_File_ExportBatch As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_File_ExportTelcordia As System.Windows.Forms.ToolStripMenuItem
 
 #End Region
 

@@ -74,7 +74,9 @@ Partial Public Class frmMain
     ''' This blocks whichever thread calls it. On the UI thread the window stops repainting and
     ''' responding to input for the whole delay.
     ''' </summary>
-    Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)
+    Public Sub Sleep(ByVal dwMilliseconds As Long)
+        Thread.Sleep(CInt(dwMilliseconds))
+    End Sub
 
 #Region "Variables"
     Public Event HDDMonitorThreadComplete As HDDMonitorThreadCompleteEventHandler
@@ -198,23 +200,6 @@ Partial Public Class frmMain
 
 #Region "Menu"
 
-
-    Public Seperator2 As ToolStripSeparator
-    Public Seperator3 As ToolStripSeparator
-    Public Seperator4 As ToolStripSeparator
-
-    Public TSB_Header As ToolStripButton
-
-    'Connection
-    Public TSB_Connect As ToolStripButton
-    Public TSB_Download As ToolStripButton
-    Public TSB_DownloadLTS As ToolStripButton
-    Public TSB_Upload As ToolStripButton
-
-    Public TSB_PassFail_ORL As ToolStripMenuItem
-    Public TSB_PassFail_Link As ToolStripMenuItem
-    Public TSB_PassFail_End As ToolStripMenuItem
-    Public TSB_PassFail_Macro As ToolStripMenuItem
 
     'Connection status
 

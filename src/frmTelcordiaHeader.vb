@@ -1051,6 +1051,26 @@ Public Class frmTelcordiaHeader
                 Pack_WriteUInt16(Minute, Data, i) 'Minute
             End Sub
 
+            Public Sub Parse()
+
+                Dim Location As Integer = 0
+
+                BlockID = Parse_ReadString(Data, Location)
+                If BlockID <> "TTI" Then
+                    Exit Sub
+                End If
+
+                Month = Parse_ReadUInt16(Data, Location)
+                Day = Parse_ReadUInt16(Data, Location)
+                Year = Parse_ReadUInt16(Data, Location)
+                Hour = Parse_ReadUInt16(Data, Location)
+                Minute = Parse_ReadUInt16(Data, Location)
+                Try
+                    DotNetDate = New Date(Year, Month, Day, Hour, Minute, 0)
+                Catch ex As ArgumentOutOfRangeException
+                    DotNetDate = Nothing
+                End Try
+            End Sub
 
         End Class
 
