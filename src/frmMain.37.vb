@@ -353,7 +353,12 @@ Partial Class frmMain
 
     Private Sub PictureBox_Schematic_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox_Schematic.SizeChanged
         ' Any resize, such as a change in panel height, redraws the schematic to the new height.
+        ' The redraw sets the box's own size, so the resize it causes is not redrawn again.
+        Static Redrawing As Boolean
+        If Redrawing Then Exit Sub
+        Redrawing = True
         UpdateSchematicImage()
+        Redrawing = False
     End Sub
 
     Public Sub MoveToEvent(ByVal IndexOfEvent As Integer)

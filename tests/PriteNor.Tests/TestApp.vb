@@ -1,0 +1,67 @@
+Imports PriteNor
+
+''' <summary>
+''' A folder of test files, deleted afterwards; the tests run with it as the working directory,
+''' where the program keeps FileListSave.xml.
+''' </summary>
+Public Class TestFolder
+    Implements IDisposable
+
+    Public ReadOnly Path As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriteNorTest_" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(Path)
+    End Sub
+
+    Public Function Write(ByVal Name As String, ByVal Text As String) As String
+        Dim FilePath As String = IO.Path.Combine(Path, Name)
+        File.WriteAllText(FilePath, Text)
+        Return FilePath
+    End Function
+
+    Public Function Write(ByVal Name As String, ByVal Data As Byte()) As String
+        Dim FilePath As String = IO.Path.Combine(Path, Name)
+        File.WriteAllBytes(FilePath, Data)
+        Return FilePath
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Path, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' Starts the main window as My.Application does (its default instance), on a file directory.
+''' </summary>
+Public Module TestApp
+
+    Public Function Start(ByVal FileDirectory As String) As frmMain
+        Environment.CurrentDirectory = FileDirectory
+        PriteNor.My.MySettings.Default.FileDirectory = FileDirectory
+        PriteNor.My.MySettings.Default.FirstRun = False
+        Dim Main As frmMain = PriteNor.My.MyProject.Forms.frmMain
+        Main.Show()
+        ' MainLoadTimer (1 s) finishes the start: settings, watcher, disk scan.
+        WaitFor(Function() Main.FileSystemWatcher.EnableRaisingEvents)
+        Return Main
+    End Function
+
+    Public Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 20) As Boolean
+        Dim Until As Date = Now.AddSeconds(Seconds)
+        While Now < Until
+            Application.DoEvents()
+            If Condition() Then Return True
+            Threading.Thread.Sleep(20)
+        End While
+        Return Condition()
+    End Function
+
+    Public Sub Close(ByVal Main As frmMain)
+        Main.Close()
+        Application.DoEvents()
+        PriteNor.My.MyProject.Forms.frmMain = Nothing
+    End Sub
+End Module

@@ -1,0 +1,16 @@
+#!/bin/bash
+# Builds the program and its tests, then runs the tests under Mono and Xvfb.
+set -e
+cd "$(dirname "$0")/.."
+dotnet build tests/PriteNor.Tests/PriteNor.Tests.vbproj -nologo -v q
+RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+RESULT=$(mktemp)
+STATUS=0
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
+python3 - "$RESULT" <<'PY'
+import sys, xml.etree.ElementTree as ET
+a = ET.parse(sys.argv[1]).getroot().find('assembly')
+print('%s passed, %s failed' % (a.get('passed'), int(a.get('failed')) + int(a.get('errors', 0))))
+PY
+rm -f "$RESULT"
+exit $STATUS
