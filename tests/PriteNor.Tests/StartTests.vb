@@ -25,4 +25,15 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SettingsOnlyReadFromTheirDefaultsAreKeptBySave()
+        Dim Settings As PriteNor.My.MySettings = PriteNor.My.MySettings.Default
+        Dim Units As String = Settings.Units
+        Dim Threshold As Double = Settings.PassFailThreshMacro
+        Settings.Save()
+        Settings.Reload()
+        Assert.Equal(Units, Settings.Units)
+        Assert.Equal(Threshold, Settings.PassFailThreshMacro)
+    End Sub
+
 End Class
