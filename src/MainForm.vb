@@ -306,8 +306,9 @@ Public Class clsPrintLTSNew
                 'Code to hidden column in datagridview
                 nWidth = CType(oColumn.Width, Int16)
                 ' Every header and row uses one height: the last visible column's measured header
-                ' height plus 11.
-                nHeight = e.Graphics.MeasureString(oColumn.HeaderText, oColumn.InheritedStyle.Font, nWidth).Height + 11
+                ' height plus 11. The columns set no style of their own, so they inherit the grid's
+                ' default cell style (read there: Mono's column InheritedStyle leaves it out).
+                nHeight = e.Graphics.MeasureString(oColumn.HeaderText, frmMain.DataGridView1.DefaultCellStyle.Font, nWidth).Height + 11
 
                 oColumnLefts.Add(nLeft)
                 oColumnWidths.Add(nWidth)
@@ -361,8 +362,8 @@ Public Class clsPrintLTSNew
                             e.Graphics.FillRectangle(New SolidBrush(Drawing.Color.LightGray), New Rectangle(oColumnLefts(i), nTop, oColumnWidths(i), nHeight))
                             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(oColumnLefts(i), nTop, oColumnWidths(i), nHeight))
 
-                            e.Graphics.DrawString(oColumn.HeaderText, oColumn.InheritedStyle.Font, _
-                              New SolidBrush(oColumn.InheritedStyle.ForeColor), New RectangleF _
+                            e.Graphics.DrawString(oColumn.HeaderText, frmMain.DataGridView1.DefaultCellStyle.Font, _
+                              New SolidBrush(frmMain.DataGridView1.DefaultCellStyle.ForeColor), New RectangleF _
                              (oColumnLefts(i), nTop, oColumnWidths(i), nHeight), oStringFormatComboBox)
 
                             i += 1

@@ -67,7 +67,8 @@ Public Class UploadResourcesUI
         System.Threading.Thread.Sleep(1000)
         For i = 0 To NumberOfFilesToUpload - 1
             ' Drop any bytes still buffered so the reply read below belongs to this file.
-            frmMain.SerialPort1.ReadExisting()
+            ' (DiscardInBuffer: Mono's ReadExisting waits for a byte when none is buffered.)
+            frmMain.SerialPort1.DiscardInBuffer()
             x = frmMain.SerialPort1.BytesToRead
             UploadFile(FilesToUpload(i))
 
@@ -120,7 +121,7 @@ Public Class UploadResourcesUI
     End Sub
 
     ''' <summary>
-    ''' Extracts into a new folder under C:\ and sets TempDirectoryPath. Returns False if the file
+    ''' Extracts into a new folder in the temp folder and sets TempDirectoryPath. Returns False if the file
     ''' is missing or the zip cannot be read.
     ''' </summary>
     Private Function ExtractResourceArchive(ByVal path As String) As Boolean
@@ -133,9 +134,9 @@ Public Class UploadResourcesUI
 
         Randomize()
         ' Rnd() is in [0,1), so tempNum lies in 1000000..9999999, giving a path such as
-        ' C:\Temp_1234567.
+        ' /tmp/Temp_1234567 in the system's temp folder.
         tempNum = CInt(Math.Ceiling(CSng(1000000 + (Rnd() * 8999999))))
-        TempDirectoryPath = "C:\Temp_" & CStr(tempNum)
+        TempDirectoryPath = IO.Path.Combine(IO.Path.GetTempPath(), "Temp_" & CStr(tempNum))
 
         Directory.CreateDirectory(TempDirectoryPath)
 
@@ -227,7 +228,7 @@ Public Class UploadResourcesUI
     End Function
 
     ''' <summary>
-    ''' Appending the separator stops C:\Temp_1 from matching C:\Temp_12\file. Invalid paths return
+    ''' Appending the separator stops /tmp/Temp_1 from matching /tmp/Temp_12/file. Invalid paths return
     ''' False.
     ''' </summary>
     Private Shared Function IsInsideFolder(ByVal folderPath As String, ByVal candidatePath As String) As Boolean

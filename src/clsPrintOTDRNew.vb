@@ -77,6 +77,7 @@ Public Class clsPrintOTDRNew
         EventRowPosition = 0
         xCoordinateOfSchematicImage = 10
         LinkEventAlreadyDrawn = False
+        GraphAlreadyPrinted = False
 
         ' Only non-.SOR traces have their header read here. The extension test ignores case
         ' through ToUpper.
@@ -364,18 +365,14 @@ Public Class clsPrintOTDRNew
                 frmMain.OTDR_Graph.Height = 470
 
 
-                ' Clearing first keeps an older clipboard image from being printed in place of the
-                ' graph.
-                Clipboard.Clear()
-                ' Copy(False) puts the graph image on the clipboard without showing a message.
-                frmMain.OTDR_Graph.Copy(False)
+                ' Mono's clipboard hands no image back, so the image that Copy(False) would put on
+                ' the clipboard is taken from the graph directly.
+                myImage = frmMain.OTDR_Graph.GetImage()
                 frmMain.OTDR_Graph.GraphPane.Legend.IsVisible = False
 
                 'Restore the width and height of the graph back to their original sizes
                 frmMain.OTDR_Graph.Width = OrigWidth
                 frmMain.OTDR_Graph.Height = OrigHeight
-
-                myImage = Clipboard.GetImage()
 
                 'Print the graph
                 e.Graphics.DrawImage(myImage, e.MarginBounds.Left, TopMargin, PageWidth, WidthConstant)

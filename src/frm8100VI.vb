@@ -466,7 +466,7 @@ Public Class frm8100VI
             If (Pos.Y < 0 Or Pos.Y > 320) Then Exit Sub
 
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
 
             SendByte(18)
             Threading.Thread.Sleep(100)

@@ -84,6 +84,11 @@ Partial Public Class frmMain
     ''' </summary>
     Sub ToolBar_Update()
         'Delete the current toolstripitems
+        ' Under Mono a text box taken off the strip still gets paint messages and fails without
+        ' its ToolStrip (the OSA and LTS boxes), so hosted controls are hidden while off it.
+        For Each Item As ToolStripItem In MainToolStrip.Items
+            If TypeOf Item Is ToolStripControlHost Then CType(Item, ToolStripControlHost).Control.Visible = False
+        Next
         MainToolStrip.Items.Clear()
 
         'Draw New Ones
@@ -98,6 +103,9 @@ Partial Public Class frmMain
         ElseIf Tab_Control.SelectedIndex = 4 Then
             Scope_DrawToolBar()
         End If
+        For Each Item As ToolStripItem In MainToolStrip.Items
+            If TypeOf Item Is ToolStripControlHost Then CType(Item, ToolStripControlHost).Control.Visible = True
+        Next
     End Sub
     ''' <summary>
     ''' Sets the menu text and initializes the control arrays.

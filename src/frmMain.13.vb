@@ -170,7 +170,7 @@ Partial Public Class frmMain
     ''' Builds a result .sor file from two traces. Both must have a Link event at about the same
     ''' distance and the same number of points. Losses of events found in both traces are averaged.
     ''' </summary>
-    Public Sub Bidirectional_Analysis_Telcordia()
+    Public Sub Bidirectional_Analysis_Telcordia() Handles Menu_Features_Bidirectional.Click
         Dim KKey_OffsetFiberStart As Integer
         Dim LinkEventA As frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent
         Dim LinkEventB As frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent
@@ -360,9 +360,9 @@ Partial Public Class frmMain
         End If
     End Sub
     Public Sub UpdatePreviewImage()
-        Dim hitPt As Drawing.Point = Windows.Forms.Cursor.Position - CType(Me.Location, Size) - CType(TreeView1.Location, Size)
+        Dim hitPt As Drawing.Point = TreeView1.PointToClient(Windows.Forms.Cursor.Position)
         Dim Node As TreeNode = _
-            TreeView1.GetNodeAt(hitPt - New Size(0, 85))
+            TreeView1.GetNodeAt(hitPt)
 
         If Node Is Nothing Then Exit Sub
         ' Node names hold full paths. Folders and root nodes clear the preview, while files other
@@ -489,7 +489,7 @@ Partial Public Class frmMain
             End Try
             ' The new full path is the old parent folder plus the typed name. For example,
             ' "C:\Data\Old" renamed to "New" gives "C:\Data\New".
-            RebuildNodePaths(e.Node, e.Node.Name.Substring(0, e.Node.Name.LastIndexOf("\")) & "\" & NewNodeName)
+            RebuildNodePaths(e.Node, e.Node.Name.Substring(0, e.Node.Name.LastIndexOf(Path.DirectorySeparatorChar)) & Path.DirectorySeparatorChar & NewNodeName)
         End If
 
 
@@ -503,13 +503,13 @@ Partial Public Class frmMain
     Public Sub RebuildNodePaths(ByVal ThisNode As TreeNode, ByVal NewRootPath As String)
         Dim newbase As String
         Dim baseIndex As Object
-        Dim endType As String = NewRootPath.Substring(0, NewRootPath.LastIndexOf("\"))
+        Dim endType As String = NewRootPath.Substring(0, NewRootPath.LastIndexOf(Path.DirectorySeparatorChar))
         Dim oldName As String
         Dim restIndex As Object
-        Dim newName As String = NewRootPath.Substring(NewRootPath.LastIndexOf("\") + 1, NewRootPath.Length - (NewRootPath.LastIndexOf("\") + 1))
+        Dim newName As String = NewRootPath.Substring(NewRootPath.LastIndexOf(Path.DirectorySeparatorChar) + 1, NewRootPath.Length - (NewRootPath.LastIndexOf(Path.DirectorySeparatorChar) + 1))
         baseIndex = ThisNode.Name.IndexOf(endType) + endType.Length + 1
         oldName = ThisNode.Name.Substring(baseIndex)
-        restIndex = oldName.IndexOf("\")
+        restIndex = oldName.IndexOf(Path.DirectorySeparatorChar)
         If restIndex > -1 Then oldName = oldName.Substring(0, restIndex)
         newbase = ThisNode.Name.Substring(0, baseIndex)
         Dim oldbase As String = ThisNode.Name.Substring(baseIndex + oldName.Length, (ThisNode.Name.Length) - (baseIndex + oldName.Length))

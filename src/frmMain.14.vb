@@ -430,10 +430,10 @@ SkipBaudRate:
         Dim CopyIndex As Integer = SerialPortData.IndexOf("COPY")
 
         If StartIndex > -1 Then
-            SerialPortData.Remove(0, StartIndex - 1)
+            If StartIndex > 0 Then SerialPortData.Remove(0, StartIndex - 1)
             DownloadTraceFiles(0)
         ElseIf TraceIndex > -1 Then
-            SerialPortData.Remove(0, TraceIndex - 1)
+            If TraceIndex > 0 Then SerialPortData.Remove(0, TraceIndex - 1)
             If (Connection.InstrumentModel = "OVX-E (OTDR)" Or Connection.InstrumentModel = "FTE-7500A (OTDR)") Then
                 Me.Invoke(New GetLiveTrace_Delegate(AddressOf GetASeriesTrace))
             Else
@@ -447,13 +447,13 @@ SkipBaudRate:
                 DownloadOSAFiles()
             End If
         ElseIf SCPIndex > -1 Then
-            SerialPortData.Remove(0, SCPIndex - 1)
+            If SCPIndex > 0 Then SerialPortData.Remove(0, SCPIndex - 1)
             DownloadScopeFiles(0)
         ElseIf ScopeIndex > -1 Then
-            SerialPortData.Remove(0, ScopeIndex - 1)
+            If ScopeIndex > 0 Then SerialPortData.Remove(0, ScopeIndex - 1)
             DownloadScope2Files(0)
         ElseIf LTSIndex > -1 Then
-            SerialPortData.Remove(0, LTSIndex - 1)
+            If LTSIndex > 0 Then SerialPortData.Remove(0, LTSIndex - 1)
             LTS_Download()
         ElseIf SerialPortData.GetWriteIndex > 1000000 Then
             SerialPortData.Clear()
@@ -490,7 +490,7 @@ SkipBaudRate:
         End If
 
         If DebugDumpIndex > -1 Then
-            SerialPortData.Remove(0, DebugDumpIndex + 19)
+            SerialPortData.Remove(0, DebugDumpIndex + 18)
             Debug_ReceiveDataflashDump()
         End If
         Thread.EndCriticalRegion()
@@ -522,7 +522,7 @@ SkipBaudRate:
         Length = Length Or SerialPortData.Read(2)
         Length <<= 8
         Length = Length Or SerialPortData.Read(3)
-        SerialPortData.Remove(0, 4)
+        SerialPortData.Remove(0, 3)
 
         If Length < 0 Then Exit Sub
 
@@ -530,7 +530,7 @@ SkipBaudRate:
             GetNewBytes(False)
             My.Application.DoEvents()
         End While
-        Dim Buffer(Length) As Byte
+        Dim Buffer(Length - 1) As Byte
         For i As Integer = 0 To Length - 1
             Buffer(i) = SerialPortData.Read(i)
         Next

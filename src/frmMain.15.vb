@@ -219,7 +219,7 @@ Partial Public Class frmMain
                     ' This adds the 8448 bytes of the failed record, so the removal below also
                     ' drops it.
                     index = index + (8 * 1056)
-                    SerialPortData.Remove(oldIndex, index)
+                    SerialPortData.Remove(oldIndex, index - 1)
                     Exit Sub
                 End If
             End Try
@@ -227,7 +227,7 @@ Partial Public Class frmMain
         Next
         ' Consumed bytes are removed once, after the loop, from the start offset up to the final
         ' offset.
-        SerialPortData.Remove(oldIndex, index)
+        SerialPortData.Remove(oldIndex, index - 1)
         Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), "Trace download complete!", TSB_ConnectionStatus.Bounds.X - 110, TSB_ConnectionStatus.Bounds.Y + 30)
     End Sub
 

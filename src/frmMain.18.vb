@@ -21,7 +21,7 @@ Partial Public Class frmMain
         Dim Avgs As Integer
         Dim CurrentAvg As Integer
         Dim ZeroOffset As Integer
-        Dim NewFile As New IO.StreamWriter(NewFilePath, False)
+        Dim NewFile As New IO.StreamWriter(NewFilePath, False) With {.NewLine = vbCrLf}
         Dim Name As String
         Dim NameArray(15) As Char
         ' The header block sits at a fixed distance from the end of the dump, so its position
@@ -221,7 +221,7 @@ Partial Public Class frmMain
     Public Sub SaveOTDRFileFromOVXInstrumentFile(ByVal NewFilePath As String, ByVal FileData() As Byte)
         Dim NXGNTrace As New NXGNTrace8k
         ' Unlike the OVXA save, this overwrites an existing file at NewFilePath.
-        Dim NewFile As New IO.StreamWriter(NewFilePath, False)
+        Dim NewFile As New IO.StreamWriter(NewFilePath, False) With {.NewLine = vbCrLf}
         Dim NameArray(15) As Byte
         Dim AsciiCodec As New System.Text.ASCIIEncoding
         Dim FiberId As String = "Error"
@@ -468,8 +468,9 @@ Partial Public Class frmMain
                     Do
                         Try
                             ' Files go to the recycle bin here, while directories are removed
-                            ' permanently.
-                            My.Computer.FileSystem.DeleteFile(Node.Name, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                            ' permanently. FileIO.FileSystem, not My.Computer.FileSystem: Mono's
+                            ' proxy of this overload deletes a directory instead of the file.
+                            FileIO.FileSystem.DeleteFile(Node.Name, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                             Exit Do
                         Catch ex As Exception
                             Dim DlgResult As DialogResult = MessageBox.Show(ex.Message, "Error", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Error)
@@ -518,7 +519,7 @@ Partial Public Class frmMain
                 Try
                     ' AllDialogs lets Windows show its own confirmation, and the deletion is
                     ' permanent.
-                    My.Computer.FileSystem.DeleteFile(SelectedNode, FileIO.UIOption.AllDialogs, FileIO.RecycleOption.DeletePermanently)
+                    FileIO.FileSystem.DeleteFile(SelectedNode, FileIO.UIOption.AllDialogs, FileIO.RecycleOption.DeletePermanently)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try

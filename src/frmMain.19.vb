@@ -66,7 +66,7 @@ Partial Public Class frmMain
 
         ' Skip the root path and its separator. Example: root "C:\Data" and file
         ' "C:\Data\A\B\x.trc" give offset 0 + 7 + 1 = 8 and Post_Ext "A\B\x.trc".
-        If RootFolder.Name.Chars(RootFolder.Name.Length - 1) = "\" Then
+        If RootFolder.Name.Chars(RootFolder.Name.Length - 1) = Path.DirectorySeparatorChar Then
             Ext_Offset = NewNode.Name.IndexOf(RootFolder.Name) + RootFolder.Name.Length
         Else
             Ext_Offset = NewNode.Name.IndexOf(RootFolder.Name) + RootFolder.Name.Length + 1
@@ -87,18 +87,18 @@ Partial Public Class frmMain
                 Exit Sub
             Else
                 'get the offset of folder final chracter
-                Index = Post_Ext.IndexOf("\") + 1
+                Index = Post_Ext.IndexOf(Path.DirectorySeparatorChar) + 1
                 'get the string until the next folder
                 CurrentFolder = Post_Ext.Substring(0, Index - 1)
                 Post_Ext = Post_Ext.Substring(Index)
             End If
 
             'find the current subfolder
-            Nodes = RootFolder.Nodes.Find(RootFolder.Name & "\" & CurrentFolder, True)
+            Nodes = RootFolder.Nodes.Find(RootFolder.Name & Path.DirectorySeparatorChar & CurrentFolder, True)
             If Nodes.Length = 0 Then
                 'add the folder node
-                TreeView1.Invoke(New TreeViewNodesAddIndirect_Delegate(AddressOf TreeViewNodesAddIndirect), RootFolder, RootFolder.Name & "\" & CurrentFolder, CurrentFolder, 10)
-                Nodes = RootFolder.Nodes.Find(RootFolder.Name & "\" & CurrentFolder, True)
+                TreeView1.Invoke(New TreeViewNodesAddIndirect_Delegate(AddressOf TreeViewNodesAddIndirect), RootFolder, RootFolder.Name & Path.DirectorySeparatorChar & CurrentFolder, CurrentFolder, 10)
+                Nodes = RootFolder.Nodes.Find(RootFolder.Name & Path.DirectorySeparatorChar & CurrentFolder, True)
                 RootFolder = Nodes(0)
             ElseIf Nodes.Length = 1 Then
                 'we found the child folder so

@@ -584,6 +584,13 @@ Partial Public Class frmMain
 
       Dim searchNode As TreeNode() = TreeView1.Nodes.Find(oldPath, True)
 
+      ' A move into another folder comes as a rename under Mono; Windows reports it as a delete
+      ' and a create, which put the node under its new folder.
+      If Path.GetDirectoryName(oldPath) <> Path.GetDirectoryName(newPath) Then
+         FileSystemWatcherEvent_Delete(sender, New FileSystemEventArgs(WatcherChangeTypes.Deleted, Path.GetDirectoryName(oldPath), Path.GetFileName(oldPath)))
+         FileSystemWatcherEvent(sender, New FileSystemEventArgs(WatcherChangeTypes.Created, Path.GetDirectoryName(newPath), Path.GetFileName(newPath)))
+         Exit Sub
+      End If
 
       ' Only a single match is handled. With no match, or several, the rename is ignored, and so
       ' is a new path that is neither a file nor a folder when checked.
@@ -655,15 +662,12 @@ Partial Public Class frmMain
       ProgressBar1.Visible = True
       ProgressBar1.Refresh()
       TreeNodesModified.Clear()
-      ' .TRC and .SOR files are both listed under the OTDR root, Nodes(0).
+      ' .TRC and .SOR files are both listed under the OTDR root, Nodes(0): ExtensionEquals'
+      ' ".TRC" takes .SOR and 3-digit files too, so one pass lists them and keeps their folders.
       UpdateFileList(TreeView1.Nodes(0), ".TRC")
       ' TreeNodesModified is cleared only once, before the first pass. A change found in an
       ' earlier pass therefore makes every later check save again. For example, one new .TRC file
-      ' causes four saves.
-      If TreeNodesModified.Count > 0 Then
-         SaveTreeView("FileListSave.xml")
-      End If
-      UpdateFileList(TreeView1.Nodes(0), ".SOR")
+      ' causes three saves.
       If TreeNodesModified.Count > 0 Then
          SaveTreeView("FileListSave.xml")
       End If
@@ -679,7 +683,7 @@ Partial Public Class frmMain
       If TreeNodesModified.Count > 0 Then
          SaveTreeView("FileListSave.xml")
       End If
-      ' The progress bar is hidden only after all four passes, just before completion is raised.
+      ' The progress bar is hidden only after all three passes, just before completion is raised.
       ProgressBar1.Visible = False
       RaiseEvent HDDMonitorThreadComplete()
    End Sub

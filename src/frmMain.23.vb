@@ -38,7 +38,7 @@ Partial Public Class frmMain
             UnitsFactor *= 3.28084F
         ElseIf (My.Settings.Units = "Ft") Then
             UnitsFactor *= 3280.84F
-        ElseIf (My.Settings.Units = "Km") Then
+        ElseIf (My.Settings.Units = "Mi") Then
             UnitsFactor *= 0.6213712F
         End If
 
@@ -399,7 +399,7 @@ Partial Public Class frmMain
                     OTDR_Map.GraphPane.CurveList(NewTrace.Node.Name).Color = Color.Purple
             End Select
 
-            If LoadedTraces.Count = 1 Then
+            If LoadedTraces.Count = 1 Or MakePrimary Then
                 ChangePrimaryTrace(NewTrace)
             End If
 

@@ -343,7 +343,7 @@ Partial Public Class frmMain
         ZoomFactor = 3.28084F
       ElseIf My.Settings.Units = "Ft" Then
         ZoomFactor = 3280.84F
-      ElseIf My.Settings.Units = "Km" Then
+      ElseIf My.Settings.Units = "Mi" Then
         ZoomFactor = 0.6213712F
       Else
         ZoomFactor = 1
@@ -380,7 +380,7 @@ Partial Public Class frmMain
         ZoomFactor *= 3.28084F
       ElseIf My.Settings.Units = "Ft" Then
         ZoomFactor *= 3280.84F
-      ElseIf My.Settings.Units = "Km" Then
+      ElseIf My.Settings.Units = "Mi" Then
         ZoomFactor *= 0.6213712F
       End If
     End If

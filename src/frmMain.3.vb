@@ -563,7 +563,7 @@ Partial Public Class frmMain
             If Not IsPathInsideFolder(filePath, fileDir) Then
                 Throw New IOException("Invalid file name: " + fileName)
             End If
-            bmp.Save(filePath, System.Drawing.Imaging.ImageFormat.Bmp)
+            bmp.Save(filePath.Replace("\"c, Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Bmp)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

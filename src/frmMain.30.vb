@@ -352,9 +352,10 @@ Partial Public Class frmMain
             ' EventTable is indexed from 1 here while the list view counts from 0, hence SelIndex
             ' + 1.
             PrimaryTrace.EventTable.Remove(SelIndex + 1)
-            ' Later rows are renumbered down by one to close the gap.
+            ' Later rows are renumbered down by one to close the gap. The end row, which the
+            ' schematic labels "E", keeps its label.
             For k = SelIndex To EventList.Items.Count - 1
-                EventList.Items(k).Text = CStr(CDbl(EventList.Items(k).Text) - 1)
+                If IsNumeric(EventList.Items(k).Text) Then EventList.Items(k).Text = CStr(CDbl(EventList.Items(k).Text) - 1)
             Next
             If EndEvent = SelIndex Then
                 EndEvent = CShort(EventList.Items.Count)

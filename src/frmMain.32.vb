@@ -407,7 +407,7 @@ Partial Public Class frmMain
   Sub RenumberEvents()
     Dim Item As ListViewItem
     For Each Item In EventList.Items
-      If Item.Index <> Convert.ToInt16(Item.Text) - 1 Then
+      If IsNumeric(Item.Text) AndAlso Item.Index <> Convert.ToInt16(Item.Text) - 1 Then
         Item.Text = (Item.Index + 1).ToString
       End If
     Next

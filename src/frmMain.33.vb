@@ -496,14 +496,14 @@ Partial Public Class frmMain
         If (ScopeString.Length > 0) Then ' THIS CODE WRITES THE THERMAL INFO to the end of the file if it existed
             ' Order matters: the text was just rewritten with overwrite, so the opening tag, the
             ' raw bytes, a line break and the closing tag must be appended in this order.
-            Dim thread As New StreamWriter(PrimaryTrace.Node.Name, True)
+            Dim thread As New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
             thread.BaseStream.Position = thread.BaseStream.Length
             thread.WriteLine("[scope]")
             thread.Close()
             threadWriter = New BinaryWriter(File.Open(PrimaryTrace.Node.Name, FileMode.Append))
             threadWriter.Write(FileBytes)
             threadWriter.Close()
-            thread = New StreamWriter(PrimaryTrace.Node.Name, True)
+            thread = New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
             thread.Write(vbCrLf)
             thread.WriteLine("[/scope]")
             thread.Close()

@@ -99,13 +99,13 @@ Partial Class frmMain
         If MarkerIndex = 6 Then 'Scope image not found, just add it
             ' Each writer is closed before the next one opens on the same file, so the header
             ' text, raw image bytes and closing marker land in that order.
-            FilePointer = New System.IO.StreamWriter(TracePath, True)
+            FilePointer = New System.IO.StreamWriter(TracePath, True) With {.NewLine = vbCrLf}
             FilePointer.WriteLine("[scope]")
             FilePointer.Close()
             FilePointer2 = New System.IO.BinaryWriter(System.IO.File.Open(TracePath, IO.FileMode.Append))
             FilePointer2.Write(ImageData)
             FilePointer2.Close()
-            FilePointer = New System.IO.StreamWriter(TracePath, True)
+            FilePointer = New System.IO.StreamWriter(TracePath, True) With {.NewLine = vbCrLf}
             FilePointer.Write(Chr(13) & Chr(10)) 'Append line break
             FilePointer.WriteLine("[/scope]")
             FilePointer.Close()
@@ -113,7 +113,7 @@ Partial Class frmMain
         Else 'Scope image found, remove it and add new
             ' False truncates the file, so the old block is dropped and the new block always ends
             ' up at the end of the file.
-            FilePointer = New System.IO.StreamWriter(TracePath, False)
+            FilePointer = New System.IO.StreamWriter(TracePath, False) With {.NewLine = vbCrLf}
             MarkerIndex2 = TraceContents.IndexOf("[/scope]")
             ' MarkerIndex - 8 is one character before "[scope]", and MarkerIndex2 + 9 is one past
             ' the character following "[/scope]". With "[scope]" at 100 and "[/scope]" at 500,
@@ -125,7 +125,7 @@ Partial Class frmMain
             FilePointer2 = New System.IO.BinaryWriter(System.IO.File.Open(TracePath, IO.FileMode.Append))
             FilePointer2.Write(ImageData)
             FilePointer2.Close()
-            FilePointer = New System.IO.StreamWriter(TracePath, True)
+            FilePointer = New System.IO.StreamWriter(TracePath, True) With {.NewLine = vbCrLf}
             FilePointer.Write(Chr(13) & Chr(10)) 'Append line break
             FilePointer.WriteLine("[/scope]")
             FilePointer.Close()

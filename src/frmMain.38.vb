@@ -337,10 +337,10 @@ Partial Public Class frmMain
             Stats.Rows(2).Cells(1).Value = (299792.458 / OSAFileData.Frequency(i)).ToString("f2")
             If OSAFileData.Max(i) = -99.99 Then
                 Stats.Rows(4).Cells(1).Value = "N/A"
-            ElseIf OSAFileData.Max(i - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                Stats.Rows(4).Cells(1).Value = "Low (" & OSAFileData.Max(i - 1).ToString("f2") & ")"
+            ElseIf OSAFileData.Max(i) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                Stats.Rows(4).Cells(1).Value = "Low (" & OSAFileData.Max(i).ToString("f2") & ")"
             Else
-                Stats.Rows(4).Cells(1).Value = OSAFileData.Max(i - 1).ToString("f2")
+                Stats.Rows(4).Cells(1).Value = OSAFileData.Max(i).ToString("f2")
             End If
             If OSAFileData.GraphDataY(i) = -99.99 Then
                 Stats.Rows(5).Cells(1).Value = "N/A"
@@ -351,17 +351,17 @@ Partial Public Class frmMain
             End If
             If OSAFileData.Min(i) = -99.99 Then
                 Stats.Rows(6).Cells(1).Value = "N/A"
-            ElseIf OSAFileData.Min(i - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                Stats.Rows(6).Cells(1).Value = "Low (" & OSAFileData.Min(i - 1).ToString("f2") & ")"
+            ElseIf OSAFileData.Min(i) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                Stats.Rows(6).Cells(1).Value = "Low (" & OSAFileData.Min(i).ToString("f2") & ")"
             Else
-                Stats.Rows(6).Cells(1).Value = OSAFileData.Min(i - 1).ToString("f2")
+                Stats.Rows(6).Cells(1).Value = OSAFileData.Min(i).ToString("f2")
             End If
             If OSAFileData.Avg(i) = -99.99 Then
                 Stats.Rows(7).Cells(1).Value = "N/A"
-            ElseIf OSAFileData.Avg(i - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                Stats.Rows(7).Cells(1).Value = "Low (" & OSAFileData.Avg(i - 1).ToString("f2") & ")"
+            ElseIf OSAFileData.Avg(i) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                Stats.Rows(7).Cells(1).Value = "Low (" & OSAFileData.Avg(i).ToString("f2") & ")"
             Else
-                Stats.Rows(7).Cells(1).Value = OSAFileData.Avg(i - 1).ToString("f2")
+                Stats.Rows(7).Cells(1).Value = OSAFileData.Avg(i).ToString("f2")
             End If
         End If
     End Sub
@@ -381,6 +381,23 @@ Partial Public Class frmMain
         OSAFileData.FilePath = FilePath
         OSAFileData.Name = Path.GetFileNameWithoutExtension(FilePath)
         Load8100OSAFile(FilePath)
+        ' The header lines frmOSAHeader.SaveHeaderInfo appends after byte 170 at offset 1056, in
+        ' its order; the notes may span several lines between the 10th line and the last three.
+        OSAFileData.HeaderData = New HeaderClass
+        OSAFileData.HeaderData.ClearAll()
+        Dim Bytes() As Byte = File.ReadAllBytes(FilePath)
+        If Bytes.Length < 1058 OrElse Bytes(1056) <> 170 Then Return
+        Dim Lines() As String = System.Text.Encoding.UTF8.GetString(Bytes, 1057, Bytes.Length - 1057).Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
+        ' The last line break ends the 14th line, so the piece after it is not a line.
+        Dim n As Integer = Lines.Length - 1
+        If n < 14 Then Return
+        With OSAFileData.HeaderData
+            .CableID = Lines(0) : .CableType = Lines(1) : .Company = Lines(2) : .Customer = Lines(3)
+            .Description = Lines(4) : .FiberID = Lines(5) : .FiberType = Lines(6)
+            .LocationFrom = Lines(7) : .LocationTo = Lines(8) : .Model = Lines(9)
+            .Notes = String.Join(vbCrLf, Lines, 10, n - 13)
+            .OperatorName = Lines(n - 3) : .Serial = Lines(n - 2) : .TestDate = Lines(n - 1)
+        End With
     End Sub
 
     Sub Load8100OSAFile(ByVal FilePath As String)
@@ -454,8 +471,9 @@ Partial Public Class frmMain
             OSAFileData.Avg(i) = reader / 100
         Next
 
-        ' This read relies on the stream sitting at 929, straight after the average block.
-        HighPowerAdjbyte = CType(b.ReadByte, Byte) 'high power adjust byte
+        ' This read relies on the stream sitting at 929, straight after the average block. Past
+        ' the end of a short file ReadByte's -1 is masked to 255, so no flag byte below is set.
+        HighPowerAdjbyte = CType(b.ReadByte And &HFF, Byte) 'high power adjust byte
         If HighPowerAdjbyte = 1 Then
             OSAFileData.HighPowerFlag = True
         Else
@@ -464,7 +482,7 @@ Partial Public Class frmMain
 
         'Start and Stop Points
         b.Seek(943, System.IO.SeekOrigin.Begin)
-        SpanPresentbyte = CType(b.ReadByte, Byte)
+        SpanPresentbyte = CType(b.ReadByte And &HFF, Byte)
         If SpanPresentbyte = 1 Then
             b.Seek(932, System.IO.SeekOrigin.Begin)
             StartPoint = CType(b.ReadByte, Byte)
@@ -477,7 +495,7 @@ Partial Public Class frmMain
 
         'Total Power
         b.Seek(945, System.IO.SeekOrigin.Begin)
-        CalPresentbyte = CType(b.ReadByte, Byte) 'total power present byte
+        CalPresentbyte = CType(b.ReadByte And &HFF, Byte) 'total power present byte
         ' Total power is read only when its flag byte holds 170; otherwise it keeps the -99.99
         ' no-data value.
         If CalPresentbyte = 170 Then

@@ -130,7 +130,7 @@ Partial Public Class frmMain
         Loop
         IO.Directory.CreateDirectory(FileDirectory + "\" + NewFileName)
         Dim NewNode As TreeNode = New TreeNode(IO.Path.GetFileName(FileDirectory + "\" + NewFileName), 10, 10)
-        NewNode.Name = FileDirectory + "\" + NewFileName
+        NewNode.Name = IO.Path.GetFullPath(FileDirectory + "\" + NewFileName)
         NewNode.ToolTipText = NewNode.Name
         InsertNode(NewNode)
         Dim Nodes As TreeNode()
@@ -337,7 +337,7 @@ Partial Public Class frmMain
         Next
 
         Try
-            Bitmap.Save(FileName, Imaging.ImageFormat.Bmp)
+            Bitmap.Save(FileName.Replace("\"c, IO.Path.DirectorySeparatorChar), Imaging.ImageFormat.Bmp)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -75,16 +75,13 @@ Partial Public Class frmMain
         Me.OSA_Graph.GraphPane.Chart.Fill.IsVisible = False
         Me.OSA_Graph.GraphPane.Border.Style = DashStyle.Solid
         Me.OSA_Graph.GraphPane.Border.Width = 3
-        ' Puts the graph image on the clipboard while it is resized to 400x200 with the chart fill
-        ' hidden. This replaces whatever the user had on the clipboard. It must run before the
-        ' restore below, because GetImage reads this capture.
-        Me.OSA_Graph.Copy(False) '6/7/06, save current screen
+        ' Takes the graph image while it is resized to 400x200 with the chart fill hidden. It
+        ' must run before the restore below.
+        Dim myimage As Image = Me.OSA_Graph.GetImage() '6/7/06, save current screen
 
         'restore graph
         Me.OSA_Graph.GraphPane.Chart.Fill.IsVisible = True
         Me.OSA_Graph.MasterPane.ReSize(oGraph, oScaleFactor)
-        Dim myimage As Image
-        myimage = My.Computer.Clipboard.GetImage()
         ' Placed at x 388, just right of the header box, which ends at x 376.
         e.Graphics.DrawImage(myimage, New Point(388, 10))
 
@@ -150,8 +147,8 @@ Partial Public Class frmMain
             e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), New Rectangle(ofCoord_X(ofCoord_Column), ofCoord_Y_Default, ofColWidth(ofCoord_Column), ofColHeaderHeight))
             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(ofCoord_X(ofCoord_Column), ofCoord_Y_Default, ofColWidth(ofCoord_Column), ofColHeaderHeight))
             ' The header font comes from the first data row, so the grid needs at least one row
-            ' here.
-            e.Graphics.DrawString(dc.HeaderText, StatsExpanded.Rows(0).Cells(0).InheritedStyle.Font, New SolidBrush(dc.InheritedStyle.ForeColor), New RectangleF(ofCoord_X(ofCoord_Column), ofCoord_Y_Default, ofColWidth(ofCoord_Column), ofColHeaderHeight), oStringFormat)
+            ' here. The colour is the grid's default (Mono's column InheritedStyle leaves it out).
+            e.Graphics.DrawString(dc.HeaderText, StatsExpanded.Rows(0).Cells(0).InheritedStyle.Font, New SolidBrush(StatsExpanded.DefaultCellStyle.ForeColor), New RectangleF(ofCoord_X(ofCoord_Column), ofCoord_Y_Default, ofColWidth(ofCoord_Column), ofColHeaderHeight), oStringFormat)
             ofCoord_Column += 1
         Next
 

@@ -261,10 +261,10 @@ Partial Public Class frmMain
 
                     ' Everything but digits, commas, periods and carets is stripped before
                     ' parsing. Units and any minus sign are dropped, so magnitudes are compared:
-                    ' "-0.35 dB" becomes 0.35. A label left with no digits makes Double.Parse
-                    ' throw.
-                    Dim PrimarySpliceLoss As Double = Double.Parse(Regex.Replace(PrimaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
-                    Dim SecondarySpliceLoss As Double = Double.Parse(Regex.Replace(SecondaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
+                    ' "-0.35 dB" becomes 0.35. A label left with no digits, such as
+                    ' "N/A", counts as 0.
+                    Dim PrimarySpliceLoss As Double = Double.Parse("0" & Regex.Replace(PrimaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
+                    Dim SecondarySpliceLoss As Double = Double.Parse("0" & Regex.Replace(SecondaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
 
                     'If the loss is higher on the longer wavelength, that's a macrobend.
                     If PrimarySpliceLoss > SecondarySpliceLoss Then
@@ -303,7 +303,7 @@ Partial Public Class frmMain
 
             'If there is no event on the secondary, but there is on the primary
             If HasEvent = False Then
-                Dim SpliceLoss As Double = Double.Parse(Regex.Replace(PrimaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
+                Dim SpliceLoss As Double = Double.Parse("0" & Regex.Replace(PrimaryTableEntry.Label_Splice, "[^0-9,^.]", ""))
 
                 If SpliceLoss > PassFailMacro And PrimaryTableEntry.Label_Type <> "End" Then
                     Dim NewMacro As New EventTableEntry
@@ -392,13 +392,14 @@ Partial Public Class frmMain
 
     Public Sub Menu_Help_LoadResourceFiles_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Menu_Help_LoadResourceFiles.Click
         ' The connection thread is suspended, and messages are pumped until the suspend request
-        ' has taken effect. Show is modeless, so the thread resumes as soon as the window opens,
-        ' not when it closes.
+        ' has taken effect. The window is modal, so the thread resumes when it closes and does
+        ' not take the instrument's answers during the upload; the next open gets a new window.
         ConnectionManagerThread.Suspend()
         While ConnectionManagerThread.ThreadState = System.Threading.ThreadState.SuspendRequested
             My.Application.DoEvents()
         End While
-        My.Forms.UploadResourcesUI.Show()
+        My.Forms.UploadResourcesUI.ShowDialog()
+        My.Forms.UploadResourcesUI.Dispose()
         ConnectionManagerThread.Resume()
     End Sub
 

@@ -82,7 +82,7 @@ Partial Public Class frmMain
         End Select
         If My.Settings.Units = "Kf" Then
             kmdBkm *= 3.28084 'convert from meters to feet
-        ElseIf My.Settings.Units = "Km" Then
+        ElseIf My.Settings.Units = "Mi" Then
             kmdBkm *= 0.6213712
         End If
         ' BackScatter is chosen by pulse width, then laser wavelength. A wavelength not listed

@@ -311,7 +311,7 @@ Public Class frmOSAVI
             If Point.Y < 0 Or Point.Y > 240 Then Exit Sub
             'Enter Touchscreen Data
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             SendByte(18)  'COMMAND
             If WaitForBytesWithTimeout(1, 1000) = False Then Exit Sub
             frmMain.SerialPort1.ReadExisting()
@@ -780,7 +780,7 @@ Public Class frmOSAVI
         'Increase baud rate, check read to make sure it's ok
         frmMain.SerialPort1.BaudRate = CType(100000000 / ((SpeedValue + 1) * 8), Integer)
         frmMain.SerialPort1.BaseStream.Flush()
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
         SendByte(Asc("K"))
         If ReadFrameTest() = True Then
             SendByte(Asc("K"))
@@ -843,7 +843,7 @@ Public Class frmOSAVI
         'Increase baud rate, check read to make sure it's ok
         frmMain.SerialPort1.BaudRate = CType(100000000 / ((SpeedValue + 1) * 8), Integer)
         frmMain.SerialPort1.BaseStream.Flush()
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
         AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000R).ToString & "kb/s"
         ToolStrip1.Refresh()
         SendByte(Asc("K"))

@@ -213,7 +213,7 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
         ' because that rewrite truncates the file.
         If HasScope.Length > 0 Then
             Dim biNewScope As IO.BinaryWriter
-            Dim sw As New System.IO.StreamWriter(FilePath, True)
+            Dim sw As New System.IO.StreamWriter(FilePath, True) With {.NewLine = vbCrLf}
             ' The writer was opened in append mode, so the stream is already at the end.
             sw.BaseStream.Position = sw.BaseStream.Length
             sw.WriteLine("[scope]")
@@ -221,7 +221,7 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
             biNewScope = New System.IO.BinaryWriter(System.IO.File.Open(FilePath, IO.FileMode.Append))
             biNewScope.Write(sfData)
             biNewScope.Close()
-            sw = New System.IO.StreamWriter(FilePath, True)
+            sw = New System.IO.StreamWriter(FilePath, True) With {.NewLine = vbCrLf}
             ' This newline puts the closing tag on its own line after the raw bytes.
             sw.Write(ControlChars.NewLine)
             sw.WriteLine("[/scope]")

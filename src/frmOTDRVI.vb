@@ -473,7 +473,7 @@ Public Class frmOTDRVI
             ' The buffers are cleared first so that a reply left over from a frame is not taken as
             ' the touch acknowledgement.
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             SendByte(&H12)
             If WaitForBytesWithTimeout(1, 1000) = False Then
                 Exit Sub
@@ -1095,7 +1095,7 @@ Public Class frmOTDRVI
             ' data at the new rate.
             frmMain.SerialPort1.BaudRate = 100000000 / ((Scale + 1) * 8)
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             SendByte(&H4B)
         End If
         ' A frame has to arrive intact at the new rate before &H4B confirms it and the label is
@@ -1155,7 +1155,7 @@ Public Class frmOTDRVI
             frmMain.SerialPort1.ReadExisting()
             frmMain.SerialPort1.BaudRate = 100000000 / ((Scale + 1) * 8)
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
             ToolStrip1.Refresh()
             SendByte(&H4B)

@@ -86,7 +86,7 @@ Public Class frmOTR700VI
         Version = frmMain.SerialPort1.ReadByte
         Version = Version << 8
         Version = Version Or frmMain.SerialPort1.ReadByte
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
 
         'Now we start returning screens.
         SendByte(40)
@@ -390,7 +390,7 @@ Public Class frmOTR700VI
             If p.X < 0 Or p.X > 240 Then Exit Sub
             If p.Y < 0 Or p.Y > 320 Then Exit Sub
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             SendByte(18)
             Threading.Thread.Sleep(100)
             SendByte(p.X >> 8)

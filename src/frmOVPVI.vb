@@ -162,7 +162,7 @@ Partial Public Class frmOVPVI
         Version = Version << 8
         Version = Version Or frmMain.SerialPort1.ReadByte()
         ' Discards anything after the version before the session starts.
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
 
         ' Start the remote control
         SendByte(30)
@@ -508,7 +508,7 @@ Partial Public Class frmOVPVI
             ' Pending input, including any part of a frame, is dropped so the acknowledgement
             ' waits below start from an empty buffer.
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
 
             ' A tap is 18, then X and Y as big-endian 16-bit values, each byte sent only after the
             ' instrument answers the previous one. X = 300 goes out as 1 and 44. A timeout

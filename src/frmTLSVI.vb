@@ -357,7 +357,7 @@ Public Class frmTLSVI
 
                 'Send click request to the device
                 frmMain.SerialPort1.BaseStream.Flush()
-                frmMain.SerialPort1.ReadExisting()
+                If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
                 SendByte(18)
                 If WaitForBytesWithTimeout(1, 1000) = False Then
                     Exit Sub
@@ -603,7 +603,7 @@ Public Class frmTLSVI
 
         'If we get here then all is good
         'Send third control byte, this commits the speed change
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
         SendByte(CByte(throttle))
         If WaitForBytesWithTimeout(1, 1000) = False Then
             'The throttle command was not accepted by the servers, 
@@ -620,7 +620,7 @@ Public Class frmTLSVI
             ' flush and ReadExisting then drop anything received across the switch.
             frmMain.SerialPort1.BaudRate = CInt(100000000 / ((throttle + 1) * 8))
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
 
         End If
         SendByte(75)
@@ -680,7 +680,7 @@ Public Class frmTLSVI
 
         'If we get here then all is good
         'Send third control byte, this commits the speed change
-        frmMain.SerialPort1.ReadExisting()
+        If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
         SendByte(CByte(throttle))
 
         If WaitForBytesWithTimeout(1, 1000) = False Then
@@ -696,7 +696,7 @@ Public Class frmTLSVI
             frmMain.SerialPort1.ReadExisting()
             frmMain.SerialPort1.BaudRate = CInt(100000000 / ((throttle + 1) * 8))
             frmMain.SerialPort1.BaseStream.Flush()
-            frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 0 Then frmMain.SerialPort1.ReadExisting()
             'Update the screen
             SpeedLabel.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString + "kb/s"
             ToolStrip.Refresh()

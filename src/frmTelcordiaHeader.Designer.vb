@@ -40,6 +40,8 @@ Partial Class frmTelcordiaHeader
         Me.txtFiberID = New System.Windows.Forms.TextBox
         Me.lblFiberID = New System.Windows.Forms.Label
         Me.btnCancel = New System.Windows.Forms.Button
+        Me.btnApplyToDirectory = New System.Windows.Forms.Button
+        Me.btnApplyToChecked = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'Label6
@@ -225,12 +227,32 @@ Partial Class frmTelcordiaHeader
         Me.btnCancel.Text = "Cancel"
         Me.btnCancel.UseVisualStyleBackColor = True
         '
+        'btnApplyToDirectory
+        '
+        Me.btnApplyToDirectory.Location = New System.Drawing.Point(11, 243)
+        Me.btnApplyToDirectory.Name = "btnApplyToDirectory"
+        Me.btnApplyToDirectory.Size = New System.Drawing.Size(143, 28)
+        Me.btnApplyToDirectory.TabIndex = 16
+        Me.btnApplyToDirectory.Text = "Apply to Directory"
+        Me.btnApplyToDirectory.UseVisualStyleBackColor = True
+        '
+        'btnApplyToChecked
+        '
+        Me.btnApplyToChecked.Location = New System.Drawing.Point(160, 243)
+        Me.btnApplyToChecked.Name = "btnApplyToChecked"
+        Me.btnApplyToChecked.Size = New System.Drawing.Size(143, 28)
+        Me.btnApplyToChecked.TabIndex = 16
+        Me.btnApplyToChecked.Text = "Apply to Selected"
+        Me.btnApplyToChecked.UseVisualStyleBackColor = True
+        '
         'frmTelcordiaHeader
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(624, 282)
         Me.Controls.Add(Me.btnCancel)
+        Me.Controls.Add(Me.btnApplyToChecked)
+        Me.Controls.Add(Me.btnApplyToDirectory)
         Me.Controls.Add(Me.lblFiberID)
         Me.Controls.Add(Me.txtFiberID)
         Me.Controls.Add(Me.btnSaveChanges)
@@ -284,4 +306,6 @@ Partial Class frmTelcordiaHeader
     Friend WithEvents txtFiberID As System.Windows.Forms.TextBox
     Friend WithEvents lblFiberID As System.Windows.Forms.Label
     Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnApplyToDirectory As System.Windows.Forms.Button
+    Friend WithEvents btnApplyToChecked As System.Windows.Forms.Button
 End Class

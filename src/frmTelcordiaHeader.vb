@@ -94,7 +94,7 @@ Public Class frmTelcordiaHeader
 
     End Sub
 
-    Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApplyToDirectory.Click
 
         If MessageBox.Show("Are you sure you want to apply this header info to all files in the same directory?", "Confirm Mass Header Change", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
             Return
@@ -131,7 +131,7 @@ Public Class frmTelcordiaHeader
 
 
     End Sub
-    Private Sub btnApplyToChecked_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnApplyToChecked_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApplyToChecked.Click
         Dim xxx As New Collection
 
         If MessageBox.Show("Are you sure you want to apply this header info to all selected files?", "Confirm Mass Header Change", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then

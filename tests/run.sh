@@ -3,10 +3,12 @@
 set -e
 cd "$(dirname "$0")/.."
 dotnet build tests/PriteNor.Tests/PriteNor.Tests.vbproj -nologo -v q
+# The instrument stand-in and its preload (Mono's SerialPort on a pty), used by InstrumentTests.
+bash stubs/instrument/run.sh --help >/dev/null
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 RESULT=$(mktemp)
 STATUS=0
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
+LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
 python3 - "$RESULT" <<'PY'
 import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find('assembly')

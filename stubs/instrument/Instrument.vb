@@ -13,9 +13,13 @@ Public Class Instrument
     ''' <summary>True while no host session is going: the instrument announces itself.</summary>
     Private idle As Boolean = True
     Private afterConnectQueued As Boolean
+    Private ReadOnly uploads As Uploads
+    Private ReadOnly screen As Screen
 
     Public Sub New(options As Options, files As HeldFiles, hostLink As HostLink)
         opt = options : held = files : link = hostLink
+        uploads = New Uploads(options, hostLink)
+        screen = New Screen(options.Model, options.ModelName, hostLink)
     End Sub
 
     Public Sub Run()
@@ -72,6 +76,8 @@ Public Class Instrument
             If b = &H12 Then jobs.Add("LTS1500")
             Return
         End If
+        If screen.Takes(b) Then Return          ' keys, touches, frame requests of a VI window (Screen.vb)
+        If uploads.Take(b) Then Return          ' firmware, help, resource files, TLS script (Uploads.vb)
         Select Case b
             Case &H4
                 ' The host's probe when a new port is silent (ConnectionManager); also sent
@@ -98,10 +104,11 @@ Public Class Instrument
         End Select
     End Sub
 
-    ''' <summary>Place for the virtual interface (the VI windows: 03 connect, C8 frame request,
-    ''' F4-FE keys, 12 touch, 3B speed ...). Issue 10 will draw the screen from the instrument's
-    ''' state and answer with run-length frames here; for now the bytes are only logged.</summary>
+    ''' <summary>03 from a VI window starts its session; the session's bytes (C8 frame request,
+    ''' F4-FE keys, 12 touch, 3B speed ...) go to Screen.Takes, which draws the screen from the
+    ''' instrument's state and answers with run-length frames.</summary>
     Protected Overridable Sub OnVirtualInterfaceByte(b As Byte)
+        If b = &H3 Then idle = False : screen.Connect()
     End Sub
 
     Private Shared ReadOnly Names As New Dictionary(Of Byte, String) From {
@@ -119,7 +126,7 @@ Public Class Instrument
 
     ' ------------------------------------------------------------------ downloads
     Public Const CommandList As String = "START, LTS, 7000A_LTS, 5000A_LTS, SCP, 7000A_SCP, 5100A_SCP, SCOPE, OSA (= TTI 8100 OSA), " &
-        "7000A_SOR, 7000A_PJT [name], DUMP, WAIT ms, IDLE, QUIT"
+        "7000A_SOR, 7000A_PJT [name], DUMP, FRAME F|G|H|I|J|K, BADFRAME, WAIT ms, IDLE, QUIT"
 
     Private Sub JobLoop()
         For Each cmd In jobs.GetConsumingEnumerable()
@@ -180,7 +187,7 @@ Public Class Instrument
                 Next
                 packet = Packets.DataflashDump(image) : what = "dataflash dump, " & image.Length & " bytes"
             Case Else
-                Log.Line("unknown command '" & line & "'; commands: " & CommandList)
+                If Not screen.RunCommand(cmd, arg) Then Log.Line("unknown command '" & line & "'; commands: " & CommandList)
         End Select
         If packet Is Nothing Then Return
         idle = False

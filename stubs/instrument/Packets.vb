@@ -9,10 +9,6 @@ Public Module Packets
     Public Const OsaMarker As String = "TTI 8100 OSA"
     Public Const DumpMarker As String = "Debug_DumpDataflash"
 
-    ''' <summary>FindCommands cuts its buffer at (marker index - 1) for START, SCP, SCOPE and LTS,
-    ''' which throws when the marker is the very first byte buffered; one spacer byte goes first.</summary>
-    Private Const Spacer As Byte = 0
-
     ''' <summary>Markers FindCommands looks for before the dump marker; a dump holding one of these
     ''' is taken for that download instead.</summary>
     Public ReadOnly EarlierMarkers As String() = {"GENERAL_FILE_UPLOAD", "5000A_LTS", "5100A_SCP", "7000A_SOR", "7000A_PJT",
@@ -52,7 +48,7 @@ Public Module Packets
     ''' <summary>START: "START", u16 record size, u16 count, count x 8448-byte OVX records
     ''' (DownloadTraceFiles, frmMain.15.vb); each lands as &lt;name&gt;.TRC.</summary>
     Public Function StartTraces(traces As IList(Of Byte())) As Byte()
-        Return Join(Spacer, "START", U16(HeldFiles.TraceRecordSize), U16(traces.Count), traces.SelectMany(Function(t) t).ToArray())
+        Return Join("START", U16(HeldFiles.TraceRecordSize), U16(traces.Count), traces.SelectMany(Function(t) t).ToArray())
     End Function
 
     ''' <summary>LTS: "LTS", then 10000 positions x 24 bytes, four slots of {wavelength u16, cal
@@ -66,7 +62,7 @@ Public Module Packets
             Array.Copy(U16(Hundredths(r.Cal)), 0, table, at + 2, 2)
             Array.Copy(U16(Hundredths(r.Output)), 0, table, at + 4, 2)
         Next
-        Return Join(Spacer, "LTS", table)
+        Return Join("LTS", table)
     End Function
 
     Private Function Hundredths(v As Double) As Integer
@@ -112,7 +108,7 @@ Public Module Packets
                 Next
             Next
         Next
-        Return Join(Spacer, "SCP", CByte(images.Count), ms.ToArray())
+        Return Join("SCP", CByte(images.Count), ms.ToArray())
     End Function
 
     ''' <summary>SCOPE (the video scope's answer to 0x10): "SCOPE", u8 count, then always 100
@@ -139,7 +135,7 @@ Public Module Packets
                 all(k) = ScopeByte(0) : k += 1
             End While
         Next
-        Return Join(Spacer, "SCOPE", CByte(n), all)
+        Return Join("SCOPE", CByte(n), all)
     End Function
 
     ''' <summary>Grey level to the scope's pixel code: ScopeToRGBConvert maps 176-239 to
@@ -149,11 +145,10 @@ Public Module Packets
     End Function
 
     ' ------------------------------------------------------------ answers to host requests
-    ''' <summary>Answer to '&lt;' (frmDebug): the marker, one byte, u32 length, one byte, data.
-    ''' Debug_ReceiveDataflashDump (frmMain.14.vb) drops marker + 1 byte (Remove(0, index + 19))
-    ''' and length + 1 byte (Remove(0, 4)) before it takes the data.</summary>
+    ''' <summary>Answer to '&lt;' (frmDebug): the marker, u32 length, data
+    ''' (Debug_ReceiveDataflashDump, frmMain.14.vb).</summary>
     Public Function DataflashDump(data As Byte()) As Byte()
-        Return Join(DumpMarker, CByte(0), U32(data.Length), CByte(0), data)
+        Return Join(DumpMarker, U32(data.Length), data)
     End Function
 
     ''' <summary>LTS-1500 answer line to 0x12: SendCommand (frmMain.46.vb) resends the command up

@@ -54,6 +54,7 @@ end of a pty pair whose other end PriteNor opens as /dev/ttyUSB<n>. Usually star
   --after-connect CMDS commands to run once the host has asked for the model, e.g. ""START;LTS""
   --after-connect-ms N wait before those                                           [1500]
   --gap-ms N           pause after each download packet                            [1000]
+  --upload-dir DIR     where uploads the program sends are kept    [<temp>/instrument-uploads]
 
 Commands on stdin, one per line or separated by ';': " & Instrument.CommandList & "
 Received bytes and sent packets are printed on stdout."
@@ -105,6 +106,7 @@ Received bytes and sent packets are printed on stdout."
                 Case "--after-connect" : o.AfterConnect = value
                 Case "--after-connect-ms" : o.AfterConnectMs = ParseNumber(value)
                 Case "--gap-ms" : o.GapMs = ParseNumber(value)
+                Case "--upload-dir" : o.UploadDir = value
                 Case Else : Throw New ArgumentException("unknown option " & a)
             End Select
             i += 1

@@ -1,0 +1,240 @@
+Imports System.Drawing
+Imports PriteNor
+
+''' <summary>
+''' The file tree: the listing and the watcher, file management from the context menu, scope
+''' images linked to traces.
+''' </summary>
+Public Class FileTreeTests
+
+    Private Const Trace As String = "[TTI Trace File]" & vbCrLf
+
+    ''' <summary>Every node below the roots as "Root/…/Text", in tree order.</summary>
+    Private Shared Function Listing(ByVal Main As frmMain) As String()
+        Dim All As New List(Of String)
+        Dim Walk As Action(Of TreeNode, String) = Nothing
+        Walk = Sub(n As TreeNode, p As String)
+                   All.Add(p & n.Text)
+                   For Each c As TreeNode In n.Nodes
+                       Walk(c, p & n.Text & "/")
+                   Next
+               End Sub
+        For Each Root As TreeNode In Main.TreeView1.Nodes
+            For Each n As TreeNode In Root.Nodes
+                Walk(n, Root.Text.Split(" "c)(0) & "/")
+            Next
+        Next
+        Return All.ToArray
+    End Function
+
+    Private Shared Function Node(ByVal Main As frmMain, ByVal FilePath As String) As TreeNode
+        Return Main.TreeView1.Nodes.Find(Path.GetFullPath(FilePath), True).FirstOrDefault
+    End Function
+
+    ''' <summary>Makes the nodes the tree's selection, as clicks on them do.</summary>
+    Private Shared Sub SelectNodes(ByVal Main As frmMain, ByVal ParamArray Paths As String())
+        Main.TreeView1.SelectedNodes.Clear()
+        For Each p As String In Paths
+            Main.TreeView1.SelectedNodes.Add(Node(Main, p))
+        Next
+        Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next modal dialog as its user would: types Text into its first text box, if
+    ''' given, and clicks the button showing Button (message boxes and file dialogs block otherwise).
+    ''' </summary>
+    Private Shared Sub Answer(ByVal Button As String, Optional ByVal Text As String = Nothing)
+        Dim Tick As New Timer With {.Interval = 300}
+        AddHandler Tick.Tick,
+            Sub()
+                For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToArray
+                    If Not Dialog.Modal Then Continue For
+                    Dim Controls As New List(Of Control)
+                    Dim Walk As Action(Of Control) = Nothing
+                    Walk = Sub(c As Control)
+                               Controls.Add(c)
+                               For Each x As Control In c.Controls
+                                   Walk(x)
+                               Next
+                           End Sub
+                    Walk(Dialog)
+                    Dim Clicked As Button = Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = Button)
+                    If Clicked Is Nothing Then Continue For
+                    Tick.Stop()
+                    If Text IsNot Nothing Then Controls.First(Function(c) TypeOf c Is ComboBox OrElse TypeOf c Is TextBox).Text = Text
+                    Clicked.PerformClick()
+                    Tick.Dispose()
+                    Exit Sub
+                Next
+            End Sub
+        Tick.Start()
+    End Sub
+
+    ''' <summary>An OVXA raw dump (survey §10): "SOF", 16 samples, then the 1056-byte header.</summary>
+    Private Shared Function SofDump(ByVal Name As String) As Byte()
+        Dim Data(1095) As Byte
+        System.Text.Encoding.ASCII.GetBytes("SOF").CopyTo(Data, 0)
+        Data(7) = 15
+        System.Text.Encoding.ASCII.GetBytes(Name).CopyTo(Data, 40)
+        Data(40 + 17) = &H5 : Data(40 + 18) = &H1E
+        Data(40 + 19) = &H5 : Data(40 + 20) = &HBC
+        Data(40 + 34) = 20 : Data(40 + 35) = 5 : Data(40 + 36) = 1
+        Data(40 + 100) = &HFF
+        Return Data
+    End Function
+
+    <Fact>
+    Public Sub FileListFollowsTheDirectoryAndTheDisk()
+        Using Dir As New TestFolder
+            Directory.CreateDirectory(Dir.Path & "/Sub")
+            Dir.Write("a.TRC", Trace)
+            Dir.Write("Sub/b.sor", "")
+            Dir.Write("x.osa", "")
+            Dir.Write("y.lts", "<F1.0>")
+            Dir.Write("script.lts", "SetPower(1)")
+            Dir.Write("notes.txt", "")
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                TestApp.WaitFor(Function() Listing(Main).Length = 5)
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/b.sor", "OTDR/a.TRC", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
+                ' The watcher: created, renamed and deleted files; a raw SOF dump becomes a .trc.
+                Dir.Write("Sub/c.TRC", Trace)
+                File.Move(Dir.Path & "/a.TRC", Dir.Path & "/d.TRC")
+                File.Delete(Dir.Path & "/Sub/b.sor")
+                Dir.Write("raw.TRC", SofDump("T1"))
+                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/T1.trc") AndAlso Listing(Main).Length = 6)
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
+                Assert.False(File.Exists(Dir.Path & "/raw.TRC"))
+                ' Refresh File List converts a raw 3-digit trace to a .TRC, which the watcher lists.
+                Dim Raw(8447) As Byte
+                Raw(&H1FDE) = 5 : Raw(&H1FDF) = 1 : Raw(&H1FE0) = 20
+                Dir.Write("t.001", Raw)
+                Main.Menu_File_Refresh.PerformClick()
+                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC"))
+                Console.WriteLine("DBG " & String.Join(",", Directory.GetFiles(Dir.Path)) & String.Join(",", Listing(Main)))
+                ' The list is kept in FileListSave.xml, read back at the next start, then rescanned.
+                TestApp.Close(Main)
+                File.Delete(Dir.Path & "/d.TRC")
+                Main = TestApp.Start(Dir.Path)
+                Assert.Contains("OTDR/d.TRC", Listing(Main))
+                Assert.True(TestApp.WaitFor(Function() Not Listing(Main).Contains("OTDR/d.TRC")))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuManagesFilesAndFolders()
+        Using Dir As New TestFolder
+            Directory.CreateDirectory(Dir.Path & "/Sub")
+            Dir.Write("a.TRC", Trace)
+            Dir.Write("b.TRC", Trace)
+            Dir.Write("Sub/c1.TRC", Trace)
+            Dir.Write("Sub/c2.TRC", Trace)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                TestApp.WaitFor(Function() Listing(Main).Length = 5)
+                SelectNodes(Main, Dir.Path & "/a.TRC")
+                Main.NewFolderToolStripMenuItem.PerformClick()
+                ' Copy a.TRC into the new folder, cut b.TRC into Sub.
+                SelectNodes(Main, Dir.Path & "/a.TRC")
+                Main.CopyToolStripMenuItem.PerformClick()
+                SelectNodes(Main, Dir.Path & "/New Folder")
+                Main.PasteToolStripMenuItem.PerformClick()
+                SelectNodes(Main, Dir.Path & "/b.TRC")
+                Main.CutToolStripMenuItem.PerformClick()
+                SelectNodes(Main, Dir.Path & "/Sub")
+                Main.PasteToolStripMenuItem.PerformClick()
+                TestApp.WaitFor(Function() Listing(Main).Length = 7)
+                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/c1.TRC", "OTDR/Sub/c2.TRC", "OTDR/a.TRC"}, Listing(Main))
+                ' Rename: in place for one node, frmMassRename for several.
+                SelectNodes(Main, Dir.Path & "/a.TRC")
+                Main.RenameToolStripMenuItem.PerformClick()
+                Main.TreeView1_AfterLabelEdit(Main.TreeView1, New NodeLabelEditEventArgs(Node(Main, Dir.Path & "/a.TRC"), "z.TRC"))
+                SelectNodes(Main, Dir.Path & "/Sub/c1.TRC", Dir.Path & "/Sub/c2.TRC")
+                Main.RenameToolStripMenuItem.PerformClick()
+                Dim Mass As frmMassRename = PriteNor.My.MyProject.Forms.frmMassRename
+                Mass.tbFind.Text = "c"
+                Mass.tbReplace.Text = "m"
+                Mass.btnOK.PerformClick()
+                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/Sub/m2.TRC"))
+                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/m1.TRC", "OTDR/Sub/m2.TRC", "OTDR/z.TRC"}, Listing(Main))
+                ' Delete: several files after the question, then one file.
+                SelectNodes(Main, Dir.Path & "/Sub/m1.TRC", Dir.Path & "/Sub/m2.TRC")
+                Answer("Yes")
+                Main.DeleteToolStripMenuItem1.PerformClick()
+                SelectNodes(Main, Dir.Path & "/z.TRC")
+                Main.DeleteToolStripMenuItem1.PerformClick()
+                TestApp.WaitFor(Function() Listing(Main).Length = 4)
+                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC"}, Listing(Main))
+                Assert.Equal(3, Directory.GetFiles(Dir.Path, "*.TRC", SearchOption.AllDirectories).Length + 1)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A TTI trace that loads: header tags, 1000 points, an empty event table.</summary>
+    Private Shared Function LoadableTrace() As String
+        Dim Tags As String = ""
+        For Each t As String() In {({"Name", "T1"}), ({"Wavelength", "1310"}), ({"IOR", "1468"}), ({"PulseWidth", "Short"}), ({"Range", "Long"}), ({"Averages", "16"}), ({"CurrentAverage", "16"}), ({"ZeroOffset", "0"}), ({"TimeStamp", "2024-05-01 10:00"}),
+                                   ({"TraceData", String.Join(vbCrLf, Enumerable.Range(0, 1000).Select(Function(i) CStr(30000 - i * 20)))}), ({"EventTable", ""})}
+            Tags &= "[" & t(0) & "]" & vbCrLf & t(1) & vbCrLf & "[/" & t(0) & "]" & vbCrLf
+        Next
+        Return Trace & Tags
+    End Function
+
+    ''' <summary>A 24-bit bitmap of the scope's size, 296 x 220.</summary>
+    Private Shared Function Bmp(ByVal Dir As TestFolder, ByVal Name As String, ByVal Shade As Color) As String
+        Using Image As New Bitmap(296, 220, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(Image)
+                g.Clear(Shade)
+            End Using
+            Image.Save(Path.Combine(Dir.Path, Name), Imaging.ImageFormat.Bmp)
+        End Using
+        Return Path.Combine(Dir.Path, Name)
+    End Function
+
+    <Fact>
+    Public Sub ScopeImageIsLinkedViewedAndRemoved()
+        Using Dir As New TestFolder
+            Dim TracePath As String = Dir.Write("a.TRC", LoadableTrace)
+            Dim Scope1 As String = Bmp(Dir, "SCOPE1.bmp", Color.Red)
+            Dim Scope2 As String = Bmp(Dir, "SCOPE2.bmp", Color.Blue)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                TestApp.WaitFor(Function() Node(Main, TracePath) IsNot Nothing)
+                SelectNodes(Main, TracePath)
+                Main.NodeMouseDoubleClick(Main.TreeView1, New TreeNodeMouseClickEventArgs(Node(Main, TracePath), MouseButtons.Left, 2, 0, 0))
+                ' A click on the scope picture links a chosen bitmap.
+                Answer("Open", Scope1)
+                Main.ScopeImage_Click(Main.ScopeImage, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+                Assert.Equal(Color.Red.ToArgb, CType(Main.ScopeImage.Image, Bitmap).GetPixel(10, 10).ToArgb)
+                Dim ScopeNode As TreeNode = Node(Main, TracePath).Nodes(0)
+                Assert.Equal("[Scope Image]", ScopeNode.Text)
+                ' The node's menu links another bitmap in its place, and views it.
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(ScopeNode)
+                Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
+                Answer("Open", Scope2)
+                Main.ScopeToolStripMenuItem.PerformClick()
+                Console.WriteLine("DBG " & File.ReadAllBytes(TracePath).Length & " " & Split(File.ReadAllText(TracePath), "[scope]").Length)
+                Main.ViewScopeToolStripMenuItem.PerformClick()
+                Dim View As frmScopeView = PriteNor.My.MyProject.Forms.frmScopeView
+                Assert.Equal(Color.Blue.ToArgb, CType(View.PictureBox1.Image, Bitmap).GetPixel(10, 10).ToArgb)
+                View.Close()
+                Assert.Equal(1, Split(File.ReadAllText(TracePath), "[scope]").Length - 1)
+                ' Deleting the node removes the link from the file.
+                Answer("Yes")
+                Main.DeleteToolStripMenuItem1.PerformClick()
+                Assert.Equal(LoadableTrace() & vbCrLf, File.ReadAllText(TracePath))
+                Assert.Empty(Node(Main, TracePath).Nodes)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,361 @@
+Imports System.Runtime.CompilerServices
+Imports PriteNor
+
+''' <summary>
+''' The instrument stand-in (stubs/instrument/run.sh) on a pty pair /dev/ttyUSB&lt;n&gt;, started and
+''' ended by each test. The test runner needs LD_PRELOAD=stubs/instrument/preload.so (tests/run.sh).
+''' </summary>
+Public Class StandIn
+    Implements IDisposable
+
+    Public ReadOnly Port As String
+    Private ReadOnly Proc As Process
+    Private ReadOnly Log As New Text.StringBuilder
+
+    Public Sub New(ByVal Args As String)
+        Dim n As Integer = 60 + New Random().Next(40)
+        While File.Exists("/dev/ttyUSB" & n) : n += 1 : End While
+        Port = "/dev/ttyUSB" & n
+        Dim Info As New ProcessStartInfo("bash", Script() & " " & n & " " & Args) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Proc = Process.Start(Info)
+        AddHandler Proc.OutputDataReceived, Sub(s, e)
+                                                SyncLock Log
+                                                    Log.AppendLine(e.Data)
+                                                End SyncLock
+                                            End Sub
+        Proc.BeginOutputReadLine()
+        Assert.True(TestApp.WaitFor(Function() Said("commands:"), 120), "the stand-in did not start")
+    End Sub
+
+    Private Shared Function Script(<CallerFilePath> Optional ByVal Here As String = "") As String
+        Return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(Here), "../../stubs/instrument/run.sh"))
+    End Function
+
+    Public Function Said(ByVal Text As String) As Boolean
+        SyncLock Log
+            Return Log.ToString.Contains(Text)
+        End SyncLock
+    End Function
+
+    ''' <summary>Types commands to the stand-in (START, LTS, IDLE ...).</summary>
+    Public Sub Send(ByVal Commands As String)
+        Proc.StandardInput.WriteLine(Commands)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Send("QUIT")
+        If Not Proc.WaitForExit(10000) Then Proc.Kill()
+    End Sub
+End Class
+
+''' <summary>
+''' Answers the modal dialogs the program opens (under Mono they are forms in OpenForms): a
+''' message box gets Answer, a file dialog gets FileName typed and accepted, any other modal form
+''' goes to Other.
+''' </summary>
+Public Class Dialogs
+    Implements IDisposable
+
+    Private WithEvents Tick As New Timer With {.Interval = 200, .Enabled = True}
+    Public Answer As DialogResult = DialogResult.Yes
+    Public Shown As New List(Of String)
+    Public File As FileDialog
+    Public FileName As String
+    Public Other As Action(Of Form)
+
+    Private Sub Tick_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Tick.Tick
+        For Each Box As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If Box.GetType.Name = "MessageBoxForm" Then
+                Shown.Add(Box.Text)
+                Box.DialogResult = Answer
+            ElseIf File IsNot Nothing AndAlso Box.GetType.Name.Contains("FileDialog") AndAlso Box.Visible Then
+                Dim Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(File).Text = FileName
+                GetType(FileDialog).GetMethod("OnClickOpenSaveButton", Flags).Invoke(File, {Nothing, EventArgs.Empty})
+            ElseIf Other IsNot Nothing AndAlso Box.Modal AndAlso Box.Visible Then
+                Other(Box)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Tick.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Jobs 15, 17, 18 and 20: connect, downloads the instrument starts, LTS-1500, debug dump.
+''' </summary>
+Public Class InstrumentTests
+
+    ''' <summary>An 8448-byte OVX record: 4064 big-endian samples, then name, wavelength, IOR,
+    ''' pulse, range, averages, offset and the time stamp (hour, minute, month, day, year).</summary>
+    Public Shared Function Record(ByVal Name As String) As Byte()
+        Dim r(8447) As Byte
+        For i As Integer = 0 To 4063
+            r(i * 2) = CByte((30000 - i * 5) >> 8) : r(i * 2 + 1) = CByte((30000 - i * 5) And 255)
+        Next
+        Text.Encoding.ASCII.GetBytes(Name).CopyTo(r, &H1FC0)
+        Dim Tail As Byte() = {5, 30, 57, 88, 1, 0, 0, 16, 0, 16, 0, 0, 10, 30, 6, 15, 24}
+        Tail.CopyTo(r, &H1FD0)
+        Return r
+    End Function
+
+    ''' <summary>The files the stand-in holds, in a folder of their own, as its options.</summary>
+    Private Shared Function Held(ByVal Dir As TestFolder) As String
+        Dim Bmp As New Drawing.Bitmap(40, 30, Drawing.Imaging.PixelFormat.Format24bppRgb)
+        For x As Integer = 0 To 39
+            For y As Integer = 0 To 29
+                Bmp.SetPixel(x, y, Drawing.Color.FromArgb(x * 6, y * 8, 200))
+            Next
+        Next
+        Bmp.Save(Path.Combine(Dir.Path, "eye.bmp"), Drawing.Imaging.ImageFormat.Bmp)
+        Dim Osa(1055) As Byte
+        Text.Encoding.ASCII.GetBytes("TTI 8100 OSA").CopyTo(Osa, 0)
+        Text.Encoding.ASCII.GetBytes("SPECTR").CopyTo(Osa, 32)
+        Dim Lts As String = "<F0.1>" & vbCrLf & "1310" & vbCrLf & "-3.25" & vbCrLf & "-1.5" & vbCrLf & "</F0.1>" & vbCrLf & vbCrLf &
+                            "<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf & "</F1.2>" & vbCrLf & vbCrLf
+        Return String.Format("--trace {0} --bmp {1} --lts {2} --osa {3} --sor {4}", Dir.Write("fibra.raw", Record("FIBRA")),
+                             Path.Combine(Dir.Path, "eye.bmp"), Dir.Write("meter.lts", Lts), Dir.Write("spec.osa", Osa),
+                             Dir.Write("link.sor", Text.Encoding.ASCII.GetBytes("Map" & New String("s"c, 300))))
+    End Function
+
+    Private Shared Function Connected(ByVal Main As frmMain, ByVal Instrument As StandIn) As Boolean
+        Return TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Instrument.Port, 40)
+    End Function
+
+    <Theory>
+    <InlineData("ovx", 1500, "OVX (OTDR)", &H18, 500000)>
+    <InlineData("ovx", 2100, "OVX-E (OTDR)", &H35, 231481)>
+    <InlineData("ov4", 3000, "OV4", &H6B, 115741)>
+    Public Sub ConnectionManagerFindsTheInstrumentAndDisconnectClosesIt(ByVal Model As String, ByVal Version As Integer, ByVal Expected As String, ByVal Rate As Integer, ByVal Baud As Integer)
+        Using Dir As New TestFolder, Box As New Dialogs
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn("--model " & Model & " --version " & Version & " --rate " & Rate)
+                    Assert.True(Connected(Main, Instrument))
+                    Assert.Equal(Expected, Main.Connection.InstrumentModel)
+                    Assert.Equal(Version, Main.Connection.InstrumentVersion)
+                    Assert.Equal(Baud, Main.Connection.BaudRate)
+                    Assert.Equal("Connected", Main.TSB_ConnectionStatus.Text)
+                    Assert.Equal("Start VI: " & Expected, Main.TSB_Connect.ToolTipText)
+                    ' Disconnect from the status icon: the port is closed, then the message box.
+                    Main.TSB_ConnectionStatus.PerformClick()
+                    Assert.False(Main.Connection.Connected)
+                    Assert.Equal("Disconnected", Main.TSB_ConnectionStatus.Text)
+                    Assert.Equal({"Disconnect From Instrument"}, Box.Shown)
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnInstrumentThatNeverAnswersLeavesTheProgramDisconnectedAndUsable()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn("--model ovx --mute")
+                    Assert.True(TestApp.WaitFor(Function() Instrument.Said("<- 04"), 30))
+                    Assert.False(TestApp.WaitFor(Function() Main.Connection.Connected, 5))
+                    Assert.NotEqual("Connected", Main.TSB_ConnectionStatus.Text)
+                    Main.Tab_Control.SelectedIndex = 3
+                    Assert.True(TestApp.WaitFor(Function() Main.MainToolStrip.Items.Contains(Main.TSB_DownloadLTS)))
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ManualConnectConnectsToTheTypedPortAndRefusesOneThatDoesNotExist()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.TSB_ConnectionStatus.PerformClick()
+                Dim Manual As frmManualConnect = PriteNor.My.MyProject.Forms.frmManualConnect
+                Assert.True(Manual.Visible)
+                Manual.PortSelectBox.Text = "/dev/ttyUSB_none"
+                Manual.ConnectButton.PerformClick()
+                Assert.Equal("The COM port selected is not valid", Manual.StatusBox.Text)
+                Using Instrument As New StandIn("--model ovx --version 1500")
+                    Manual.PortSelectBox.Text = Instrument.Port
+                    Manual.BaudSelectBox.Text = "115200"
+                    Manual.ConnectButton.PerformClick()
+                    Assert.StartsWith("Connection Established!", Manual.StatusBox.Text)
+                    Assert.True(Main.Connection.Connected)
+                    Assert.Equal("OVX (OTDR)", Main.Connection.InstrumentModel)
+                    Assert.Equal(Instrument.Port, Main.Connection.PortName)
+                    Assert.Equal(500000, Main.Connection.BaudRate)
+                    Manual.Close()
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DownloadsTheInstrumentStartsLandInTheSelectedFolderAndTheTree()
+        Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
+            Dim Site As String = Path.Combine(Dir.Path, "Site")
+            Directory.CreateDirectory(Site)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
+                ' START clears the selection, so it comes last; 7000A_PJT then makes a project folder
+                ' in the file directory and makes it the file directory.
+                Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;LTS;START;7000A_PJT PROJ""")
+                    Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 90))
+                End Using
+                Assert.Equal(Path.Combine(Dir.Path, "PROJ"), Path.GetFullPath(PriteNor.My.MySettings.Default.FileDirectory.Replace("\", "/")).TrimEnd("/"c))
+                Assert.Empty(Box.Shown)
+                Assert.Equal(File.ReadAllBytes(Path.Combine(Files.Path, "meter.lts")), File.ReadAllBytes(Path.Combine(Site, "meter.lts")))
+                Assert.Equal(File.ReadAllBytes(Path.Combine(Files.Path, "spec.osa")), File.ReadAllBytes(Path.Combine(Site, "SPECTR.osa")))
+                Assert.Equal(File.ReadAllBytes(Path.Combine(Files.Path, "link.sor")), File.ReadAllBytes(Path.Combine(Site, "link.sor")))
+                Using Scope As New Drawing.Bitmap(Path.Combine(Site, "SCOPE1.bmp")), Eye As New Drawing.Bitmap(Path.Combine(Site, "eye.bmp"))
+                    Assert.Equal(New Drawing.Size(296, 220), Scope.Size)
+                    Assert.Equal(New Drawing.Size(240, 200), Eye.Size)
+                End Using
+                Dim Trace As String = File.ReadAllText(Path.Combine(Site, "FIBRA.TRC"))
+                Assert.StartsWith("[TTI Trace File]", Trace)
+                Assert.Contains("[Wavelength]" & vbCrLf & "1310", Trace)
+                Dim Dated As String = Directory.GetFiles(Site, "*-*-* *-*.lts").Single
+                Assert.Contains("<F1.2>" & vbLf & "1550" & vbLf & "-12.5" & vbLf & "2" & vbLf, File.ReadAllText(Dated).Replace(vbCr, ""))
+                For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts", Path.GetFileName(Dated)}
+                    Dim Shown As String = Path.Combine(Site, Name)
+                    Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Shown, True).Any), Name)
+                Next
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VideoScopePromptsAndItsImagesLandInTheChosenFolder()
+        Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.FolderBrowserDialog_ScopeSave.SelectedPath = Dir.Path
+                Box.Other = Sub(f) f.DialogResult = DialogResult.OK
+                Using Instrument As New StandIn("--model scope " & Held(Files))
+                    Dim Image As New FileInfo(Path.Combine(Dir.Path, "eye.bmp"))
+                    Assert.True(TestApp.WaitFor(Function() Instrument.Said("SCOPE, 1 image") AndAlso File.Exists(Image.FullName) AndAlso New FileInfo(Image.FullName).Length = 54 + 54889 * 3, 90))
+                End Using
+                Assert.Equal({"Video Scope"}, Box.Shown)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Lts1500DownloadIsSavedAsAnLtsFile()
+        Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn("--model lts1500 " & Held(Files))
+                    Box.File = Main.SaveFileDialog1
+                    Box.FileName = Path.Combine(Dir.Path, "old.lts")
+                    Box.Other = Sub(f)
+                                    Dim Pick As frmEnterCOMPort = TryCast(f, frmEnterCOMPort)
+                                    If Pick Is Nothing OrElse Not Pick.ListBox1.Items.Contains(Instrument.Port) Then Exit Sub
+                                    Pick.ListBox1.SelectedItem = Instrument.Port
+                                    Pick.Button_Continue.PerformClick()
+                                End Sub
+                    Main.Tab_Control.SelectedIndex = 3
+                    Main.TSB_DownloadLTS.PerformClick()
+                    Assert.True(Instrument.Said("LTS-1500 readings"))
+                End Using
+                Dim Text As String = File.ReadAllText(Path.Combine(Dir.Path, "old.lts"))
+                Assert.Contains("<F0.0>" & vbCrLf & "1310" & vbCrLf & "-3.25" & vbCrLf & "0" & vbCrLf & "</F0.0>", Text)
+                Assert.Contains("<F1.1>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf, Text)
+                Assert.Contains("<F1999.2>", Text)
+                Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Path.Combine(Dir.Path, "old.lts"), True).Any))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DebugDumpTypedDbgIsSavedToTheBinFile()
+        Using Dir As New TestFolder, Box As New Dialogs
+            Dim Flash(3000) As Byte
+            For i As Integer = 0 To Flash.Length - 1
+                Flash(i) = CByte((i * 7) Mod 251)
+            Next
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn("--model ovx --dataflash " & Dir.Write("flash.img", Flash))
+                    Assert.True(Connected(Main, Instrument))
+                    Dim KeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    For Each c As Char In "dbg"
+                        KeyPress.Invoke(Main, {New KeyPressEventArgs(c)})
+                    Next
+                    Dim Debug As frmDebug = PriteNor.My.MyProject.Forms.frmDebug
+                    Assert.True(Debug.Visible)
+                    Box.File = Debug.SaveFileDialog1
+                    Box.FileName = Path.Combine(Dir.Path, "dump.bin")
+                    Debug.Button_DumpDataflash.PerformClick()
+                    Assert.True(TestApp.WaitFor(Function() File.Exists(Box.FileName) AndAlso New FileInfo(Box.FileName).Length >= Flash.Length))
+                    Assert.Equal(Flash, File.ReadAllBytes(Box.FileName))
+                    Debug.Close()
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>FindCommands takes a START packet wherever its marker lies in the buffer and
+    ''' leaves the bytes after the packet for the next one.</summary>
+    <Theory>
+    <InlineData(0)>
+    <InlineData(3)>
+    Public Sub StartPacketIsFramedFromItsMarker(ByVal Before As Integer)
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.SerialPortData.Clear()
+                Main.SerialPortData.Add(New Byte(Before - 1) {})
+                Main.SerialPortData.Add(Text.Encoding.ASCII.GetBytes("START"))
+                Main.SerialPortData.Add({&H21, 0, 0, 1})
+                Main.SerialPortData.Add(Record("ONE"))
+                Main.SerialPortData.Add(Text.Encoding.ASCII.GetBytes("NEXT"))
+                Main.FindCommands()
+                Assert.StartsWith("[TTI Trace File]" & vbCrLf & "[Name]" & vbCrLf & "ONE", File.ReadAllText(Path.Combine(Dir.Path, "ONE.TRC")))
+                Assert.Equal("NEXT", Text.Encoding.ASCII.GetString(Main.SerialPortData.Read(0, CUInt(Main.SerialPortData.GetWriteIndex))))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The dump is its marker, a 32-bit length and the data; a negative length writes nothing.</summary>
+    <Theory>
+    <InlineData(300, True)>
+    <InlineData(-1, False)>
+    Public Sub DebugDumpIsFramedByItsLengthAndRefusesANegativeOne(ByVal Length As Integer, ByVal Written As Boolean)
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Dim Data As Byte() = Enumerable.Range(0, 300).Select(Function(i) CByte(i Mod 200)).ToArray
+                frmDebug.FilePath = Path.Combine(Dir.Path, "d.bin")
+                Main.SerialPortData.Clear()
+                Main.SerialPortData.Add(Text.Encoding.ASCII.GetBytes("Debug_DumpDataflash"))
+                Main.SerialPortData.Add(BitConverter.GetBytes(Length).Reverse.ToArray)
+                Main.SerialPortData.Add(Data)
+                Main.FindCommands()
+                Assert.Equal(Written, File.Exists(frmDebug.FilePath))
+                If Written Then Assert.Equal(Data, File.ReadAllBytes(frmDebug.FilePath))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,382 @@
+Imports PriteNor
+
+''' <summary>
+''' The OTDR tab: opening, viewing, analysing and editing traces, headers, macro bend, help.
+''' </summary>
+Public Class OtdrTests
+
+    ''' <summary>A TTI .TRC: 1000 points of fibre (0.35 dB/km), a 0.5 dB splice at 300, the end at 700.</summary>
+    Public Shared Function Trc(Optional ByVal Wavelength As Integer = 1310, Optional ByVal Events As String = Nothing, Optional ByVal Ovxa As Boolean = False) As String
+        Dim s As New Text.StringBuilder
+        Dim Tag = Sub(t As String, v As String) s.Append("[" & t & "]" & vbCrLf & v & vbCrLf & "[/" & t & "]" & vbCrLf)
+        s.Append(If(Ovxa, "[OVXA Trace File]", "[TTI Trace File]") & vbCrLf)
+        Tag("Name", "T" & Wavelength)
+        Tag("Wavelength", Wavelength.ToString)
+        Tag("IOR", "1468")
+        Tag("PulseWidth", If(Ovxa, "30ns", "Short"))
+        Tag("Range", If(Ovxa, "1km", "Long"))
+        If Ovxa Then Tag("Resolution", "High")
+        Tag("Averages", "2048")
+        Tag("CurrentAverage", "2048")
+        Tag("ZeroOffset", "0")
+        Tag("TimeStamp", "2024-05-01 10:00")
+        Dim Data As New Text.StringBuilder
+        For i As Integer = 0 To 999
+            Dim v As Double
+            If i < 10 Then
+                v = 40000
+            ElseIf i < 700 Then
+                v = 30000 - i * 0.35 - If(i >= 300, 500, 0)
+            ElseIf i < 706 Then
+                v = 35000
+            Else
+                v = 2000 + (i Mod 3) * 30
+            End If
+            Data.Append(CInt(v) & If(i < 999, vbCrLf, ""))
+        Next
+        Tag("TraceData", Data.ToString)
+        If Events IsNot Nothing Then Tag("EventTable", Events)
+        Tag("Header_FiberID", "F1")
+        If Ovxa Then s.Append("[/OVXA Trace File]" & vbCrLf)
+        Return s.ToString
+    End Function
+
+    Public Shared Function NodeOf(ByVal Main As frmMain, ByVal Name As String) As TreeNode
+        Return Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = Name)
+    End Function
+
+    ''' <summary>Selects the node and double-clicks it as the tree does.</summary>
+    Public Shared Sub Open(ByVal Main As frmMain, ByVal Name As String)
+        Dim Node As TreeNode = NodeOf(Main, Name)
+        Main.TreeView1.SelectedNodes.Clear()
+        Main.TreeView1.SelectedNodes.Add(Node)
+        Main.NodeMouseDoubleClick(Main.TreeView1, New TreeNodeMouseClickEventArgs(Node, MouseButtons.Left, 2, 0, 0))
+    End Sub
+
+''' <summary>The event table the analysis writes for Trc: a splice at 298, the end at 699, the link.</summary>
+    Public Const Table As String = "298,0.304Km,0.50 dB,0.206dB,0.056 dB,Splice" & vbCrLf & "699,0.714Km,N/A,0.204dB,0.077 dB,End" & vbCrLf & "0,0.714Km,N/A,0.940dB,0.64 dB,Link"
+
+    ''' <summary>An 8448-byte OVX raw record (big-endian), which the scan converts to .TRC.</summary>
+    Public Shared Function Raw() As Byte()
+        Dim b(8447) As Byte
+        Dim Put = Sub(At As Integer, v As Integer)
+                      b(At) = CByte(v >> 8) : b(At + 1) = CByte(v And 255)
+                  End Sub
+        For i As Integer = 0 To 4063
+            Put(2 * i, If(i < 10, 40000, If(i < 700, 30000 - i \ 3 - If(i >= 300, 500, 0), 2000)))
+        Next
+        b(&H1FC0) = Asc("R") : b(&H1FCF) = Asc("A")
+        Put(&H1FD0, 1310) : Put(&H1FD2, 1468) : b(&H1FD5) = 1
+        Put(&H1FD6, 2048) : Put(&H1FD8, 2048)
+        b(&H1FDE) = 5 : b(&H1FDF) = 1 : b(&H1FE0) = 24
+        Return b
+    End Function
+
+    Public Shared Function StartOn(ByVal Dir As TestFolder, ByVal ParamArray Names As String()) As frmMain
+        Dim Main As frmMain = TestApp.Start(Dir.Path)
+        TestApp.WaitFor(Function() Main.TreeView1.Nodes(0).Nodes.Count >= Names.Length)
+        Return Main
+    End Function
+
+    Public Shared Function MyGetParamOf(ByVal Main As frmMain, ByVal Text As String, ByVal Tag As String) As String
+        Return Main.MyGetParam(Text, "[" & Tag & "]", "[/" & Tag & "]")
+    End Function
+
+    <Fact>
+    Public Sub OpenTracesOfEachFormatOverlaysThemAndUnloadsOnSecondDoubleClick()
+        Using Dir As New TestFolder
+            Dir.Write("a.TRC", Trc(1310, Table))
+            Dim NoTable As String = Dir.Write("b.TRC", Trc(1550))
+            Dir.Write("c.trc", Trc(1550, Nothing, True))
+            Dir.Write("e.001", Raw())
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.trc", "e.001.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Open(Main, "b.TRC")
+                Open(Main, "c.trc")
+                Open(Main, "e.001.TRC")
+                Assert.Equal(4, Main.LoadedTraces.Count)
+                Assert.Equal(IO.Path.Combine(Dir.Path, "a.TRC"), Main.PrimaryTrace.FilePath)
+                Assert.Equal({"Splice", "End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray)
+                Assert.Equal(1310.0, CDbl(Main.LoadedTraces(4).Wavelength))
+                Assert.Equal(0.304, Main.OTDR_Graph.GraphPane.CurveList(Main.LoadedTraces(4).FilePath).Points(298).X, 2)
+                ' A click on a loaded trace makes it primary; one with no [EventTable] is analysed and saved.
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "b.TRC"))
+                Main.TreeViewMouseClick(Main.TreeView1, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                Assert.Equal(NoTable, Main.PrimaryTrace.FilePath)
+                Assert.Contains(",End" & vbCrLf, MyGetParamOf(Main, IO.File.ReadAllText(NoTable), "EventTable"))
+                Open(Main, "c.trc")
+                Assert.Equal(3, Main.LoadedTraces.Count)
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ViewSettingsUnitsZoomCursorIorAndThresholds()
+        Using Dir As New TestFolder
+            Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Dim Curve = Main.OTDR_Graph.GraphPane.CurveList(A)
+                Main.TSB_Unit_Kf.PerformClick()
+                Assert.Equal(0.304 * 3.28084, Curve.Points(298).X, 2)
+                Main.TSB_Unit_Km.PerformClick()
+                Assert.Equal(0.304, Curve.Points(298).X, 2)
+                Main.TSB_Zoom_4x.PerformClick()
+                Assert.Equal(4, Main.Zoom)
+                Dim Before As Integer = CInt(Main.Aindex)
+                Main.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Right))
+                Assert.Equal(Before + 1, CInt(Main.Aindex))
+                Main.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Enter))
+                Assert.Equal(699, CInt(Main.Aindex))
+                Main.TSB_PassFail_Splice_Box.Text = "0.3"
+                Assert.Equal("Fail", Main.EventList.Items(0).SubItems(6).Text)
+                Assert.Equal(0.3, PriteNor.My.MySettings.Default.PassFailThreshSplice)
+                Main.TSB_IOR_Box.Text = "1.500"
+                Using New MessageBoxAnswer(DialogResult.OK)
+                    Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
+                End Using
+                Assert.Equal("1500", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
+                Assert.Equal(0.304 * 1.468 / 1.5, Curve.Points(298).X, 2)
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EventsAddRemoveDeleteKeyAndRefreshAreSavedInTheFile()
+        Using Dir As New TestFolder
+            Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC")
+            Dim Types = Function() MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(","c).Last.Trim).ToArray
+            Try
+                Open(Main, "a.TRC")
+                ' The schematic labels the end row "E".
+                Assert.Equal("E", Main.EventList.Items(1).Text)
+                Main.EventList.Items(0).Selected = True
+                Main.ModifyEvent.PerformClick()
+                PriteNor.My.MyProject.Forms.frmAddEvent.Location.Text = "0.400"
+                PriteNor.My.MyProject.Forms.frmAddEvent.OK_Button.PerformClick()
+                Assert.StartsWith(vbCrLf & "3", MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Substring(0, 3).Insert(0, vbCrLf))
+                Main.AddEvent.PerformClick()
+                Dim Add As frmAddEvent = PriteNor.My.MyProject.Forms.frmAddEvent
+                Add.Location.Text = "0.500"
+                Add.cmbEventType.SelectedIndex = 4
+                Add.OK_Button.PerformClick()
+                Assert.Equal({"Splice", "Ghost", "End", "Link"}, Types())
+                Main.EventList.Items(1).Selected = True
+                Main.RemoveEvent.PerformClick()
+                Assert.Equal({"Splice", "End", "Link"}, Types())
+                Main.EventList.Items(0).Selected = True
+                Invoke(Main, "EventList_KeyDown", New KeyEventArgs(Keys.Delete))
+                Assert.Equal({"End", "Link"}, Types())
+                Main.RefreshAnalysisToolStripMenuItem.PerformClick()
+                Assert.Equal({"Splice", "End", "Link"}, Types())
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HeaderSaveAndApplyToDirectoryKeepTheScopeBlock()
+        Using Dir As New TestFolder
+            Dim Scope(195413) As Byte
+            For i As Integer = 0 To Scope.Length - 1 : Scope(i) = CByte(i Mod 251) : Next
+            Dim Head As Byte() = Text.Encoding.ASCII.GetBytes(Trc(1310, Table) & "[scope]" & vbCrLf)
+            Dim A As String = Dir.Write("a.TRC", Head.Concat(Scope).Concat(Text.Encoding.ASCII.GetBytes(vbCrLf & "[/scope]" & vbCrLf)).ToArray)
+            Dim B As String = Dir.Write("b.TRC", Trc(1550, Table))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Main.OTDR_Header()
+                Dim Form As frmOTDRHeader = PriteNor.My.MyProject.Forms.frmOTDRHeader
+                Assert.Equal("F1", Form.txtFiberID.Text)
+                Form.txtCustomer.Text = "ACME"
+                Form.btnSaveChanges.PerformClick()
+                Dim Saved As Byte() = IO.File.ReadAllBytes(A)
+                Dim At As Integer = Text.Encoding.ASCII.GetString(Saved).IndexOf("[scope]") + 9
+                Assert.Equal(Scope, Saved.Skip(At).Take(Scope.Length).ToArray)
+                Assert.Equal("ACME", MyGetParamOf(Main, IO.File.ReadAllText(A), "Header_Customer"))
+                Main.OTDR_Header()
+                Form = PriteNor.My.MyProject.Forms.frmOTDRHeader
+                Form.txtOperator.Text = "Ann"
+                Using New MessageBoxAnswer(DialogResult.Yes)
+                    Form.btnApplyToDirectory.PerformClick()
+                End Using
+                Assert.Equal("Ann", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
+                Assert.Equal("ACME", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_Customer"))
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MacroBendOfTwoTracesWritesMacroRowsIntoThePrimary()
+        Using Dir As New TestFolder
+            Dim Long1550 As String = Dir.Write("a.TRC", Trc(1550, Table.Replace("0.50 dB", "0.90 dB")))
+            Dir.Write("b.TRC", Trc(1310, Table.Replace("0.50 dB", "0.30 dB")))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Open(Main, "b.TRC")
+                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                    Main.Menu_Features_MacroBend.PerformClick()
+                    Assert.Equal({"Results"}, Answer.Captions.ToArray)
+                End Using
+                Assert.Contains("+0.6", MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
+                Assert.Contains("Macro", Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text))
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DynamicHelpWindowAndAbout()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartOn(Dir)
+            Try
+                Main.Menu_Help_Tutorial.PerformClick()
+                Assert.True(PriteNor.My.MyProject.Forms.frmTutorialWindow.Visible)
+                Assert.Equal("Hide Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
+                Main.Menu_Help_Tutorial.PerformClick()
+                Assert.Equal("Show Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
+                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                    Main.Menu_Help_About.PerformClick()
+                    Assert.Equal({"About"}, Answer.Captions.ToArray)
+                End Using
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("abc")>
+    <InlineData("")>
+    <InlineData("2.5")>
+    Public Sub IorBoxRejectsEmptyMalformedOrOutOfRangeValues(ByVal Typed As String)
+        Using Dir As New TestFolder
+            Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Main.TSB_IOR_Box.Text = Typed
+                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                    Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
+                    Assert.Equal({"Warning", ""}, Answer.Captions.ToArray)
+                End Using
+                Assert.Equal("1.468", Main.TSB_IOR_Box.Text)
+                Assert.Equal("1468", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
+                Assert.Equal(0.304, Main.OTDR_Graph.GraphPane.CurveList(A).Points(298).X, 2)
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("0.6", 0.6, "Pass")>
+    <InlineData("0.3", 0.3, "Fail")>
+    <InlineData("", 0.0, "Fail")>
+    <InlineData("x", 0.0, "Fail")>
+    Public Sub SpliceThresholdBoxIsKeptAndMarksTheEvents(ByVal Typed As String, ByVal Kept As Double, ByVal Mark As String)
+        Using Dir As New TestFolder
+            Dir.Write("a.TRC", Trc(1310, Table))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Main.TSB_PassFail_Splice_Box.Text = Typed
+                Assert.Equal(Kept, PriteNor.My.MySettings.Default.PassFailThreshSplice)
+                Assert.Equal(Kept.ToString, Main.TSB_PassFail_Splice_Box.Text)
+                Assert.Equal({Mark, "N/A"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(6).Text).ToArray)
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("[IOR]" & vbCrLf & "1468" & vbCrLf & "[/IOR]", "1468")>
+    <InlineData("[IOR]" & vbCrLf & vbCrLf & "[/IOR]", "")>
+    <InlineData("[IOR]" & vbCrLf & "1468" & vbCrLf, "")>
+    Public Sub MyGetParamReadsTheLineBetweenTheTags(ByVal Text As String, ByVal Value As String)
+        Using Main As New frmMain
+            Assert.Equal(Value, Main.MyGetParam(Text, "[IOR]", "[/IOR]"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("[Name]" & vbCrLf & "a" & vbCrLf & "[/Name]" & vbCrLf, "[Name]" & vbCrLf & "a" & vbCrLf & "[/Name]" & vbCrLf & "[IOR]" & vbCrLf & "1500" & vbCrLf & "[/IOR]" & vbCrLf)>
+    <InlineData("[IOR]" & vbCrLf & "1468" & vbCrLf & "[/IOR]" & vbCrLf & "x", "[IOR]" & vbCrLf & "1500" & vbCrLf & "[/IOR]" & vbCrLf & "x")>
+    Public Sub MySetParamAppendsOrReplacesTheTag(ByVal Text As String, ByVal Expected As String)
+        Using Main As New frmMain
+            Assert.Equal(Expected, Main.MySetParam(Text, "[IOR]", "1500", "[/IOR]"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(False, "Short", "Short", 0.00025)>
+    <InlineData(False, "Medium", "Long", 0.004)>
+    <InlineData(False, "Extended", "Long", 0.064)>
+    <InlineData(True, "30ns", "4km", 0.0005)>
+    Public Sub TraceReadersSpaceThePointsByPulseAndRange(ByVal Ovxa As Boolean, ByVal Pulse As String, ByVal Range As String, ByVal KmPerPoint As Double)
+        Using Main As New frmMain
+            Dim Trace As New TraceFile
+            Trace.FilePath = "t.TRC"
+            Trace.Node = New TreeNode With {.Name = Trace.FilePath}
+            Trace.FileString = Trc(1310, Table, Ovxa).Replace("Short" & vbCrLf & "[/Pulse", Pulse & vbCrLf & "[/Pulse").Replace("30ns", Pulse).Replace("Long" & vbCrLf & "[/Range", Range & vbCrLf & "[/Range").Replace("1km", Range).Replace("High", "Low")
+            If Ovxa Then Main.LoadOVXATraceFile(Trace) Else Main.LoadTraceFile(Trace)
+            Dim Points = Main.OTDR_Graph.GraphPane.CurveList(Trace.FilePath).Points
+            Assert.Equal(1000, Points.Count)
+            Assert.Equal(100 * KmPerPoint * 1.499 / 1.468, Points(100).X, 6)
+            Assert.Equal(29.965, Points(100).Y, 3)
+        End Using
+    End Sub
+
+    ''' <summary>Closes the program and puts back the settings the test changed.</summary>
+    Public Shared Sub Finish(ByVal Main As frmMain)
+        TestApp.Close(Main)
+        PriteNor.My.MySettings.Default.Reset()
+    End Sub
+
+    Public Shared Sub Invoke(ByVal Main As frmMain, ByVal Handler As String, ByVal e As EventArgs)
+        GetType(frmMain).GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, e})
+    End Sub
+
+End Class
+
+''' <summary>
+''' Answers each message box shown while it lives with Result (its timer runs inside the box's
+''' modal loop) and keeps their captions.
+''' </summary>
+Public Class MessageBoxAnswer
+    Implements IDisposable
+
+    Public ReadOnly Captions As New List(Of String)
+    Private ReadOnly Result As DialogResult
+    Private WithEvents Clock As New Timer With {.Interval = 100}
+
+    Public Sub New(ByVal Result As DialogResult)
+        Me.Result = Result
+        Clock.Start()
+    End Sub
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs) Handles Clock.Tick
+        For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList
+            Captions.Add(Box.Text)
+            Box.DialogResult = Result
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Clock.Dispose()
+    End Sub
+End Class

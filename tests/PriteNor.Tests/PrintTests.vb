@@ -1,0 +1,222 @@
+Imports System.Drawing
+Imports System.Drawing.Printing
+Imports PriteNor
+
+''' <summary>
+''' Printing from the OTDR tab: Print, Print Preview and Print Batch, as the menu runs them. The
+''' pages are drawn on bitmaps by a print controller put on the document while its dialog is open,
+''' so nothing reaches the printer; Mono still wants one installed (cups-pdf, see .ci/run).
+''' </summary>
+Public Class PrintTests
+
+    ''' <summary>
+    ''' A TTI .TRC of a fibre falling 8 per point, with a 0.6 dB splice at point 400 and a reflective
+    ''' end at 700, then noise. It has no [EventTable], so loading analyses it.
+    ''' </summary>
+    Private Shared Function Trace(ByVal Name As String) As String
+        Dim Text As New System.Text.StringBuilder("[TTI Trace File]" & vbCrLf)
+        Dim Tags() As String = {"Name", Name, "Wavelength", "1310", "IOR", "1468", "PulseWidth", "Short", "Range", "Long", _
+                                "Averages", "100", "CurrentAverage", "100", "ZeroOffset", "0", "TimeStamp", "12/15/2026 10:00"}
+        For i As Integer = 0 To Tags.Length - 1 Step 2
+            Text.Append("[" & Tags(i) & "]" & vbCrLf & Tags(i + 1) & vbCrLf & "[/" & Tags(i) & "]" & vbCrLf)
+        Next
+        Text.Append("[TraceData]" & vbCrLf)
+        For i As Integer = 0 To 999
+            Text.Append(If(i < 700, 25000 - i * 8 - If(i >= 400, 600, 0) + If(i >= 697, 8000, 0), 1700 + (i * 37) Mod 600) & vbCrLf)
+        Next
+        Text.Append("[/TraceData]" & vbCrLf & "[Header_CompanyName]" & vbCrLf & "Co " & Name & vbCrLf & "[/Header_CompanyName]" & vbCrLf)
+        Return Text.ToString
+    End Function
+
+    Private Shared Function StartWith(ByVal Dir As TestFolder, ByVal ParamArray Names() As String) As frmMain
+        For Each Name As String In Names
+            Dir.Write(Name, Trace(Name))
+        Next
+        Dim Main As frmMain = TestApp.Start(Dir.Path)
+        Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes(0).Nodes.Count = Names.Length))
+        Return Main
+    End Function
+
+    Private Shared Function Node(ByVal Main As frmMain, ByVal Name As String) As TreeNode
+        Return Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = Name)
+    End Function
+
+    ''' <summary>Double-clicks a trace in the tree, as the tree's handler does.</summary>
+    Private Shared Sub Open(ByVal Main As frmMain, ByVal Name As String)
+        Main.TreeView1.SelectedNodes.Clear()
+        Main.TreeView1.SelectedNodes.Add(Node(Main, Name))
+        Main.OTDR_TreeViewDoubleClick()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next modal dialog (print dialog, preview or message box) from a timer that ticks
+    ''' inside the dialog's own message loop.
+    ''' </summary>
+    Private Shared Sub OnDialog(ByVal Answer As Action(Of Form))
+        Dim Tick As New Timer With {.Interval = 200}
+        AddHandler Tick.Tick, Sub()
+                                  For Each Dialog As Form In Application.OpenForms
+                                      If Dialog.Modal Then
+                                          Tick.Stop()
+                                          Answer(Dialog)
+                                          Exit For
+                                      End If
+                                  Next
+                              End Sub
+        Tick.Start()
+    End Sub
+
+    ''' <summary>Takes the printer's place: OK on the print dialog, with the pages kept as images.</summary>
+    Private Shared Function PrintToImages(ByVal Main As frmMain, ByVal Pages As PrintController) As Action(Of Form)
+        Return Sub(Dialog)
+                   Main.PrintDialog1.Document.PrintController = Pages
+                   DirectCast(Dialog.AcceptButton, Button).PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>Red marks the primary trace's curve and the failed splice row.</summary>
+    Private Shared Function RedPixels(ByVal Image As Bitmap) As Integer
+        For x As Integer = 0 To Image.Width - 1 Step 2
+            For y As Integer = 0 To Image.Height - 1 Step 2
+                Dim c As Color = Image.GetPixel(x, y)
+                If c.R > 200 And c.G < 90 And c.B < 90 Then RedPixels += 1
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Draws each page on a page-sized bitmap and notes the tree node selected as the page ends.
+    ''' </summary>
+    Private Class ImagePages
+        Inherits PrintController
+        Public Main As frmMain
+        Public ReadOnly Pages As New List(Of Bitmap)
+        Public ReadOnly Names As New List(Of String)
+
+        Public Overrides Function OnStartPage(ByVal document As PrintDocument, ByVal e As PrintPageEventArgs) As Graphics
+            Pages.Add(New Bitmap(e.PageBounds.Width, e.PageBounds.Height))
+            Dim Page As Graphics = Graphics.FromImage(Pages.Last)
+            Page.Clear(Color.White)
+            Return Page
+        End Function
+
+        Public Overrides Sub OnEndPage(ByVal document As PrintDocument, ByVal e As PrintPageEventArgs)
+            Names.Add(Main.TreeView1.SelectedNodes(0).Text)
+            e.Graphics.Dispose()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub PrintSendsTheReportOfThePrimaryTraceWithItsGraph()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartWith(Dir, "a_1550.TRC", "B_1310.TRC")
+            Try
+                Open(Main, "a_1550.TRC")
+                Open(Main, "B_1310.TRC")
+                Assert.Equal(2, Main.LoadedTraces.Count)
+                Dim Printed As New ImagePages With {.Main = Main}
+                OnDialog(PrintToImages(Main, Printed))
+                Main.Menu_File_Print.PerformClick()
+
+                ' Page 1: header, thresholds, overview and the event table with its failed splice;
+                ' page 2: the graph, taken from the graph control.
+                Assert.Equal(2, Printed.Pages.Count)
+                ' The first trace loaded stays the primary one.
+                Assert.Equal("Co a_1550.TRC", Main.Header.CompanyName)
+                Assert.True(RedPixels(Printed.Pages(0)) > 10)
+                Assert.True(RedPixels(Printed.Pages(1)) > 100)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PreviewShowsTheReportAndItsPrintButtonPrintsItAgainWithTheGraph()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartWith(Dir, "a_1550.TRC", "B_1310.TRC")
+            Try
+                Open(Main, "a_1550.TRC")
+                Open(Main, "B_1310.TRC")
+                Dim Shown As Integer
+                Dim Printed As New ImagePages With {.Main = Main}
+                OnDialog(Sub(Dialog)
+                             Dim Preview As PrintPreviewDialog = DirectCast(Dialog, PrintPreviewDialog)
+                             AddHandler Preview.Document.PrintPage, Sub() Shown += 1
+                             Preview.PrintPreviewControl.InvalidatePreview()
+                             TestApp.WaitFor(Function() Shown = 2, 10)
+                             ' The preview's print button prints the same document again.
+                             Preview.Document.PrintController = Printed
+                             Preview.Document.Print()
+                             Preview.Close()
+                         End Sub)
+                Main.Menu_File_PrintPreview.PerformClick()
+
+                Assert.Equal(4, Shown)
+                Assert.Equal(2, Printed.Pages.Count)
+                Assert.True(RedPixels(Printed.Pages(1)) > 100)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintBatchPrintsOnePagePerSelectedTraceInPathOrder()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartWith(Dir, "C_1625.TRC", "a_1550.TRC", "B_1310.TRC")
+            Try
+                Main.TreeView1.SelectedNodes.Clear()
+                For Each Name As String In {"C_1625.TRC", "B_1310.TRC", "a_1550.TRC"}
+                    Main.TreeView1.SelectedNodes.Add(Node(Main, Name))
+                Next
+                Dim Printed As New ImagePages With {.Main = Main}
+                OnDialog(PrintToImages(Main, Printed))
+                Main.Menu_File_PrintBatch.PerformClick()
+
+                Assert.Equal({"a_1550.TRC", "B_1310.TRC", "C_1625.TRC"}, Printed.Names.ToArray)
+                For Each Page As Bitmap In Printed.Pages
+                    Assert.True(RedPixels(Page) > 100)
+                Next
+                ' Each trace is unloaded again after its page.
+                Assert.Equal(0, Main.LoadedTraces.Count)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>With no trace loaded, or no file selected, the menu shows an error and no print dialog.</summary>
+    <Theory>
+    <InlineData(0)>
+    <InlineData(1)>
+    <InlineData(2)>
+    Public Sub NothingToPrintShowsAnErrorInsteadOfADialog(ByVal Item As Integer)
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartWith(Dir, "a_1550.TRC")
+            Try
+                Main.TreeView1.SelectedNodes.Clear()
+                Dim Title As String = Nothing
+                OnDialog(Sub(Dialog)
+                             Title = Dialog.Text
+                             Dialog.Close()
+                         End Sub)
+                Dim Items() As ToolStripMenuItem = {Main.Menu_File_Print, Main.Menu_File_PrintPreview, Main.Menu_File_PrintBatch}
+                Items(Item).PerformClick()
+                Assert.Equal("Error", Title)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("/d/a.TRC", "/d/B.TRC", -1)>
+    <InlineData("/d/C.TRC", "/d/b.TRC", 1)>
+    <InlineData("/d/b.TRC", "/d/b.TRC", 0)>
+    <InlineData("/d/A.TRC", "/d/a.TRC", -1)>
+    Public Sub PrintSorterOrdersPathsIgnoringCaseButKeepsCaseOnlyDifferencesApart(ByVal x As String, ByVal y As String, ByVal Sign As Integer)
+        Assert.Equal(Sign, Math.Sign(New PrintSorter().Compare(x, y)))
+    End Sub
+
+End Class

@@ -1,0 +1,235 @@
+Imports PriteNor
+Imports KeyEvent = PriteNor.frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent
+
+''' <summary>
+''' Telcordia .sor files (SR-4731 blocks, little-endian): open, export, header, event editing.
+''' </summary>
+Public Class TelcordiaTests
+
+    ''' <summary>Writes strings NUL-terminated, Char() raw, and numbers little-endian.</summary>
+    Private Shared Function Bytes(ByVal ParamArray Parts As Object()) As Byte()
+        Dim ms As New MemoryStream
+        Dim w As New BinaryWriter(ms)
+        For Each p As Object In Parts
+            If TypeOf p Is String Then
+                w.Write(Text.Encoding.ASCII.GetBytes(CStr(p) & vbNullChar))
+            ElseIf TypeOf p Is Char() Then
+                w.Write(Text.Encoding.ASCII.GetBytes(CType(p, Char())))
+            ElseIf TypeOf p Is UShort() Then
+                For Each v As UShort In CType(p, UShort())
+                    w.Write(v)
+                Next
+            Else
+                w.Write(p)
+            End If
+        Next
+        Return ms.ToArray
+    End Function
+
+    Private Shared Function Ev(ByVal Code As String, ByVal Loss As Short, ByVal Refl As Integer, ByVal Index As Integer) As Byte()
+        Return Bytes(CShort(0), 0, CShort(0), Loss, Refl, Code.ToCharArray, "LS".ToCharArray, 0, 0, 0, 0, 0, "P"c, Loss, CShort(350), CUInt(Index), Index)
+    End Function
+
+    ''' <summary>
+    ''' A .sor of 1000 points 1 m apart (1550 nm, 30 ns, IOR 1.468): 1 dB/km of fibre, a 0.5 dB
+    ''' splice at point 300, the end reflection at 700, and the link event.
+    ''' </summary>
+    Public Shared Function Sor(Optional ByVal Wavelength As Integer = 1550) As Byte()
+        Dim Data(999) As UShort
+        For i As Integer = 0 To 999
+            Data(i) = CUShort(If(i < 700, 10000 + i + If(i >= 300, 500, 0), If(i < 706, 5000, 38000)))
+        Next
+        Dim Blocks As New List(Of Tuple(Of String, Byte()))
+        Blocks.Add(Tuple.Create("GenParams", Bytes("GenParams", "EN".ToCharArray, "C1", "F1", CShort(652), CShort(Wavelength), "A", "B", "CC", "BC".ToCharArray, 0, 0, "Op", "Note")))
+        Blocks.Add(Tuple.Create("FxdParams", Bytes("FxdParams", CUInt(1714557600), "km".ToCharArray, CUShort(Wavelength * 10), 0, 0, CUShort(1), CUShort(30), CUInt(979345), CUInt(1000), CUInt(146800),
+                                                  CUShort(800), CUInt(4096), CUShort(60), CUInt(97934), 0, 0, CUShort(0), CShort(1000), CUShort(40000), CUShort(0), CUShort(0), CUShort(0), "ST".ToCharArray, New Byte(15) {})))
+        Blocks.Add(Tuple.Create("KeyEvents", Bytes("KeyEvents", CShort(3), Ev("0F9999", 500, 0, 300), Ev("1E9999", 0, -14000, 700), Ev("1L9999", 1200, 0, 700), 0, 0, 0, CUShort(0), 0, 0)))
+        Blocks.Add(Tuple.Create("DataPts", Bytes("DataPts", CUInt(1000), CShort(1), CUInt(1000), CShort(1000), Data)))
+        Dim Entries As New List(Of Object)
+        For Each b In Blocks
+            Entries.AddRange({b.Item1, CUShort(200), b.Item2.Length})
+        Next
+        Dim MapLength As Integer = Bytes(Entries.ToArray).Length + 12
+        Dim Map As Byte() = Bytes("Map", CUShort(200), MapLength, CShort(Blocks.Count + 1), Bytes(Entries.ToArray))
+        Return Map.Concat(Blocks.SelectMany(Function(b) b.Item2)).ToArray
+    End Function
+
+    Private Shared Function Trc() As String
+        Dim Data = String.Join(vbCrLf, Enumerable.Range(0, 1000).Select(Function(i) If(i < 700, 30000 - i, 2000).ToString))
+        Return String.Join(vbCrLf, "[TTI Trace File]", "[Wavelength]", "1310", "[/Wavelength]", "[IOR]", "1468", "[/IOR]", "[PulseWidth]", "Short", "[/PulseWidth]",
+                           "[Range]", "Long", "[/Range]", "[Averages]", "2048", "[/Averages]", "[CurrentAverage]", "2048", "[/CurrentAverage]", "[ZeroOffset]", "0", "[/ZeroOffset]",
+                           "[TimeStamp]", "2024-05-01 10:00", "[/TimeStamp]", "[TraceData]", Data, "[/TraceData]",
+                           "[EventTable]", "300,0.300Km,0.50 dB,0.35dB,0.50dB,Splice", "700,0.700Km,N/A,0.35dB,0.70dB,End", "[/EventTable]", "[Header_CableID]", "CAB", "[/Header_CableID]", "")
+    End Function
+
+    Private Shared Function NodeOf(ByVal Main As frmMain, ByVal Name As String) As TreeNode
+        TestApp.WaitFor(Function() Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(n) n.Text = Name))
+        Return Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = Name)
+    End Function
+
+    ''' <summary>Selects the node and double-clicks it as the tree does.</summary>
+    Private Shared Sub Open(ByVal Main As frmMain, ByVal Name As String)
+        Dim Node As TreeNode = NodeOf(Main, Name)
+        Main.TreeView1.SelectedNodes.Clear()
+        Main.TreeView1.SelectedNodes.Add(Node)
+        Main.NodeMouseDoubleClick(Main.TreeView1, New TreeNodeMouseClickEventArgs(Node, MouseButtons.Left, 2, 0, 0))
+    End Sub
+
+    Private Shared Function Points(ByVal Main As frmMain) As ZedGraph.PointPair()
+        Dim Curve As ZedGraph.IPointList = Main.OTDR_Graph.GraphPane.CurveList(Main.PrimaryTrace.FilePath).Points
+        Return Enumerable.Range(0, Curve.Count).Select(Function(i) Curve(i)).ToArray
+    End Function
+
+    Private Shared Function Rows(ByVal List As ListView) As String()
+        Return List.Items.Cast(Of ListViewItem).Select(Function(r) String.Join("|", r.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub OpenSorDrawsItsPointsAndEventsAndSaveWritesThemBack()
+        Using Dir As New TestFolder
+            Dir.Write("a.sor", Sor())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "a.sor")
+                Assert.Equal(1, Main.LoadedTraces.Count)
+                Assert.Equal({"1550", "30ns", "1km", "1.468"}, {Main.PrimaryTrace.Wavelength, Main.PrimaryTrace.PulseWidth, Main.PrimaryTrace.Range, Main.PrimaryTrace.IOR})
+                Assert.Equal(1000, Points(Main).Length)
+                Assert.Equal(0.7, Points(Main)(700).X, 4)
+                Assert.Equal(29.9, Points(Main)(100).Y, 4)
+                Assert.Equal({"Splice", "End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(r) r.SubItems(5).Text).ToArray)
+                Assert.Equal({300, 700}, Main.EventIndex.Cast(Of Integer).ToArray)
+                Assert.Equal("0.700" & PriteNor.My.MySettings.Default.Units, Main.LinkList.Items(0).SubItems(2).Text)
+                Dim Before = Points(Main).Select(Function(p) p.ToString).ToArray
+                Dim EventsBefore = Rows(Main.EventList).Concat(Rows(Main.LinkList)).ToArray
+
+                Call New clsTelcordiaFile().SaveTelcordiaFile(Path.Combine(Dir.Path, "b.sor"))
+                Dim Saved As New frmTelcordiaHeader.TelcordiaFile(Path.Combine(Dir.Path, "b.sor"))
+                Saved.Load()
+                Assert.Equal(3, Saved.KeyEventsBlock.NumberOfEvents)
+                Open(Main, "a.sor")
+                Open(Main, "b.sor")
+                Assert.Equal(Path.Combine(Dir.Path, "b.sor"), Main.PrimaryTrace.FilePath)
+                Assert.Equal(Before, Points(Main).Select(Function(p) p.ToString).ToArray)
+                Assert.Equal(EventsBefore, Rows(Main.EventList).Concat(Rows(Main.LinkList)).ToArray)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(0)>
+    <InlineData(10)>
+    <InlineData(100)>
+    <InlineData(2000)>
+    Public Sub TruncatedSorIsNotLoaded(ByVal Length As Integer)
+        Using Dir As New TestFolder
+            Dir.Write("cut.sor", Sor().Take(Length).ToArray)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "cut.sor")
+                Assert.Equal(0, Main.LoadedTraces.Count)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportTelcordiaWritesEachSelectedTraceAsSor()
+        Using Dir As New TestFolder
+            Dir.Write("t.TRC", Trc())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "t.TRC")
+                Dim Before = Points(Main).ToArray
+                Dim EventCount As Integer = Main.EventList.Items.Count + Main.LinkList.Items.Count
+                Main.Menu_File_ExportTelcordia.PerformClick()
+                Assert.Equal(0, Main.LoadedTraces.Count)
+                Dim Sor As New frmTelcordiaHeader.TelcordiaFile(Path.Combine(Dir.Path, "t.TRC.sor"))
+                Sor.Load()
+                Assert.Equal("CAB", Sor.GeneralParamsBlock.CableID)
+                Assert.Equal(EventCount, Sor.KeyEventsBlock.NumberOfEvents)
+                Open(Main, "t.TRC.sor")
+                Dim After = Points(Main).ToArray
+                Assert.Equal(Before.Select(Function(p) p.Y), After.Select(Function(p) p.Y))
+                Assert.True(Before.Zip(After, Function(a, b) Math.Abs(a.X - b.X)).Max < 0.00001)
+                Assert.Equal("0.300" & PriteNor.My.MySettings.Default.Units, Main.EventList.Items(0).SubItems(1).Text)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HeaderOnSorSavesGenParams()
+        Using Dir As New TestFolder
+            Dim File As String = Dir.Write("a.sor", Sor())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "a.sor")
+                Main.OTDR_Header()
+                Dim Header As frmTelcordiaHeader = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Assert.Equal("C1", Header.txtCableId.Text)
+                Assert.True(Header.btnApplyToDirectory.Visible And Header.btnApplyToChecked.Visible)
+                Header.txtCableId.Text = "NEW"
+                Header.btnSaveChanges.PerformClick()
+                Dim Saved As New frmTelcordiaHeader.TelcordiaFile(File)
+                Saved.Load()
+                Assert.Equal("NEW", Saved.GeneralParamsBlock.CableID)
+                Assert.Equal("F1", Saved.GeneralParamsBlock.FiberID)
+                Assert.Equal(3, Saved.KeyEventsBlock.NumberOfEvents)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EventEditsOnSorAreSavedIntoKeyEvents()
+        Using Dir As New TestFolder
+            Dim File As String = Dir.Write("a.sor", Sor())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "a.sor")
+                Main.EventList.Items(0).Selected = True
+                Main.SetLaunch.PerformClick()
+                Assert.True(IO.File.Exists(File & ".orig"))
+                Dim Saved As New frmTelcordiaHeader.TelcordiaFile(File)
+                Saved.Load()
+                Assert.Equal(300, Saved.GeneralParamsBlock.UserOffsetDistance)
+                Assert.Equal("6A", Saved.KeyEventsBlock.Events(0).EventCode(0) & Saved.KeyEventsBlock.Events(0).EventCode(1))
+                Assert.Equal(400, Saved.KeyEventsBlock.Events(1).DistanceInKmX1000)
+
+                Main.EventList.Items(0).Selected = False
+                Main.EventList.Items(1).Selected = True
+                Main.RemoveEvent.PerformClick()
+                ' Removing the end event also drops the link row at its distance.
+                Saved.Load()
+                Assert.Equal(1, Saved.KeyEventsBlock.NumberOfEvents)
+
+                Main.AddEvent.PerformClick()
+                Dim AddForm As frmAddEvent = PriteNor.My.MyProject.Forms.frmAddEvent
+                AddForm.Location.Text = "0.100"
+                AddForm.cmbEventType.SelectedIndex = 1
+                AddForm.OK_Button.PerformClick()
+                Main.RefreshAnalysisToolStripMenuItem.PerformClick()
+                Saved.Load()
+                Assert.Equal(2, Saved.KeyEventsBlock.NumberOfEvents)
+                Assert.Equal(100, Saved.KeyEventsBlock.Events(1).DistanceInKmX1000)
+                Main.EventList.SelectedItems.Cast(Of ListViewItem).ToList.ForEach(Sub(r) r.Selected = False)
+                Main.EventList.Items(1).Selected = True
+                Main.SetReceive.PerformClick()
+                Saved.Load()
+                Assert.Equal("9"c, Saved.KeyEventsBlock.Events(1).EventCode(0))
+                Open(Main, "a.sor")
+                Open(Main, "a.sor")
+                Assert.Equal("L", Main.EventList.Items(0).Text)
+                Assert.Equal(-0.3, Points(Main)(0).X, 4)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+End Class

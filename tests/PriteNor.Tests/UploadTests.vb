@@ -1,0 +1,219 @@
+Imports System.Reflection
+Imports PriteNor
+
+''' <summary>
+''' The Help menu's uploads to the instrument (firmware, help file, resource files) against the
+''' instrument stand-in (stubs/instrument), which keeps what it receives in its --upload-dir.
+''' The test process needs LD_PRELOAD=stubs/instrument/preload.so for Mono's SerialPort to open the pty.
+''' </summary>
+Public Class UploadTests
+
+    Private Shared ReadOnly Random As New Random(11)
+
+    Public Shared Function RandomBytes(ByVal Count As Integer) As Byte()
+        Dim Data(Count - 1) As Byte
+        Random.NextBytes(Data)
+        Return Data
+    End Function
+
+    ''' <summary>Starts the program, then the stand-in (InstrumentTests.vb) keeping uploads in
+    ''' Dir/up (the program connects to a port that appears).</summary>
+    Public Shared Function Connect(ByVal Dir As TestFolder, ByVal Args As String, ByRef Instrument As StandIn) As frmMain
+        Dim Main As frmMain = TestApp.Start(Dir.Path)
+        Instrument = New StandIn(Args & " --upload-dir """ & IO.Path.Combine(Dir.Path, "up") & """")
+        Assert.True(TestApp.WaitFor(Function() Main.Connection.Connected, 40), "not connected")
+        Return Main
+    End Function
+
+    Public Shared Function WaitFor(ByVal Instrument As StandIn, ByVal Text As String) As Boolean
+        Return TestApp.WaitFor(Function() Instrument.Said(Text), 60)
+    End Function
+
+    ''' <summary>The file the stand-in kept under this name.</summary>
+    Public Shared Function Kept(ByVal Dir As TestFolder, ByVal Name As String) As Byte()
+        Return File.ReadAllBytes(Directory.GetFiles(IO.Path.Combine(Dir.Path, "up"), "*_" & Name).Single())
+    End Function
+
+    <Fact>
+    Public Sub FirmwareUpgradeSendsTheImageAndItsChecksum()
+        Using Dir As New TestFolder, Answer As New DialogAnswerer
+            Dim Image As Byte() = RandomBytes(262144)
+            Dim Bin As String = Dir.Write("fw.bin", Image)
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model ov4", Instrument)
+            Try
+                Main.Menu_Help_7000AFirmwareUpdate.PerformClick()
+                Dim Form = PriteNor.My.MyProject.Forms._7000A_FirmwareUpgradeUI
+                Answer.File(Form.OpenFileDialog1, Bin)
+                Form.Button1.PerformClick()
+                Assert.True(WaitFor(Instrument, "kept firmware (method 3)"))
+                Assert.True(Instrument.Said("firmware checksum correct"))
+                Assert.Equal(Image, Kept(Dir, "firmware.bin"))
+                Assert.Contains("Upload complete, please turn your attention to the instrument.", Answer.Messages)
+            Finally
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Methods 2 and 3 take only a 262144-byte image; nothing is sent otherwise.</summary>
+    <Theory>
+    <InlineData("FTE-5100-A")>
+    <InlineData("OV4")>
+    Public Sub FirmwareOfAnotherSizeIsRefused(ByVal Model As String)
+        Using Dir As New TestFolder, Answer As New DialogAnswerer
+            Dim Bin As String = Dir.Write("short.bin", RandomBytes(1000))
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.Connection.InstrumentModel = Model
+                Dim Form As New _7000A_FirmwareUpgradeUI
+                Form.Show()
+                Answer.File(Form.OpenFileDialog1, Bin)
+                Form.Button1.PerformClick()
+                Assert.Equal({"Invalid file selected: File size must be exactly 262144 bytes."}, Answer.Messages)
+                Form.Close()
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpFileUploadSendsTheFile()
+        Using Dir As New TestFolder, Answer As New DialogAnswerer
+            Dim Help As Byte() = RandomBytes(3000)
+            Dim Hlp As String = Dir.Write("a.hlp", Help)
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model fte5100", Instrument)
+            Try
+                Main.Menu_Help_Upload.PerformClick()
+                Dim Form = PriteNor.My.MyProject.Forms._7000A_HelpUploadUi
+                Answer.File(Form.OpenFileDialog1, Hlp)
+                Form.Button1.PerformClick()
+                Assert.True(WaitFor(Instrument, "kept help file"))
+                Assert.Equal(Help, Kept(Dir, "help.hlp"))
+                Assert.Equal({"Upload complete"}, Answer.Messages)
+            Finally
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A .zip holding command.txt (lines "command|path|description" split by CR) and the files.</summary>
+    Public Shared Function Zip(ByVal Dir As TestFolder, ByVal Command As String, ByVal Files As Dictionary(Of String, Byte())) As String
+        Dim ZipPath As String = IO.Path.Combine(Dir.Path, "res.zip")
+        Using Archive As New Ionic.Zip.ZipFile
+            Archive.AddEntry("command.txt", Command)
+            For Each Entry In Files
+                Archive.AddEntry(Entry.Key, Entry.Value)
+            Next
+            Archive.Save(ZipPath)
+        End Using
+        Return ZipPath
+    End Function
+
+    ''' <summary>Opens Upload Resource Files (modal) and picks the .zip with Select Resource File.</summary>
+    Public Shared Sub UploadResources(ByVal Main As frmMain, ByVal Answer As DialogAnswerer, ByVal ZipPath As String)
+        Answer.When(Function() PriteNor.My.MyProject.Forms.UploadResourcesUI.Visible,
+                    Sub()
+                        Answer.File(PriteNor.My.MyProject.Forms.UploadResourcesUI.OpenFileDialog1, ZipPath)
+                        PriteNor.My.MyProject.Forms.UploadResourcesUI.Button_Go.PerformClick()
+                    End Sub)
+        Main.Menu_Help_LoadResourceFiles.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ResourceFilesUploadSendsEachFileOfCommandTxt()
+        Using Dir As New TestFolder, Answer As New DialogAnswerer
+            Dim One As Byte() = RandomBytes(600), Two As Byte() = RandomBytes(70000)
+            Dim ZipPath As String = Zip(Dir, "3|one.bin|First" & vbCr & "5|sub\two.bin|Second",
+                                        New Dictionary(Of String, Byte()) From {{"one.bin", One}, {"sub/two.bin", Two}})
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model ovr", Instrument)
+            Try
+                UploadResources(Main, Answer, ZipPath)
+                Assert.True(WaitFor(Instrument, "resource upload ended: 2 file(s)"))
+                Assert.Equal(One, Kept(Dir, "resource_command3.bin"))
+                Assert.Equal(Two, Kept(Dir, "resource_command5.bin"))
+                Assert.Equal({"Transfer Complete." & vbCrLf & "Please manually restart the instrument."}, Answer.Messages)
+            Finally
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A bad line rejects the whole command.txt before anything is sent; the extracted
+    ''' folder is removed.</summary>
+    <Theory>
+    <InlineData("x|one.bin|First", "Could not determine the command code")>
+    <InlineData("3|one.bin|First" & vbCr, "Could not determine the command code")>
+    <InlineData("3|missing.bin|First", "Could not find one or more resource files")>
+    <InlineData("3|..\PriteNorTest_outside.bin|First", "Could not find one or more resource files")>
+    Public Sub BadCommandTxtIsRefused(ByVal Command As String, ByVal Message As String)
+        Using Dir As New TestFolder, Answer As New DialogAnswerer
+            Dim Outside As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriteNorTest_outside.bin")
+            File.WriteAllBytes(Outside, RandomBytes(10))
+            Dim ZipPath As String = Zip(Dir, Command, New Dictionary(Of String, Byte()) From {{"one.bin", RandomBytes(10)}})
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Dim Before = Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length
+                UploadResources(Main, Answer, ZipPath)
+                Assert.True(Answer.Messages.Single().StartsWith(Message), Answer.Messages.Single())
+                Assert.Equal(Before, Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length)
+            Finally
+                File.Delete(Outside)
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+End Class
+
+''' <summary>
+''' Answers the modal dialogs the program opens, from a timer that runs inside their message
+''' loops: a file dialog given to File gets its path and Open/Save; steps given to When run once
+''' their condition holds; every message box is recorded and answered Yes or OK.
+''' </summary>
+Public Class DialogAnswerer
+    Implements IDisposable
+
+    Public ReadOnly Messages As New List(Of String)
+    Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Boolean), Action))
+    Private WithEvents Ticker As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Shared Function Field(ByVal Owner As Object, ByVal Name As String) As Object
+        Return Owner.GetType.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Owner)
+    End Function
+
+    Public Sub [When](ByVal Ready As Func(Of Boolean), ByVal Act As Action)
+        Steps.Enqueue(New KeyValuePair(Of Func(Of Boolean), Action)(Ready, Act))
+    End Sub
+
+    ''' <summary>Mono's file dialog: its form, file name box and Open/Save button.</summary>
+    Public Sub File(ByVal Dialog As FileDialog, ByVal FilePath As String)
+        Dim Fd As Type = GetType(FileDialog)
+        Dim Get_ = Function(Name As String) Fd.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog)
+        [When](Function() CType(Get_("form"), Form).Visible,
+               Sub()
+                   CType(Get_("fileNameComboBox"), ComboBox).Text = FilePath
+                   CType(Get_("openSaveButton"), Button).PerformClick()
+               End Sub)
+    End Sub
+
+    Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
+        For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm" AndAlso f.Visible).ToList
+            Messages.Add(CStr(Field(Box, "msgbox_text")))
+            Dim Buttons = CType(Field(Box, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray
+            Dim Yes = Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes)
+            If Yes IsNot Nothing Then Yes.PerformClick() Else Buttons(0).PerformClick()
+        Next
+        If Steps.Count > 0 AndAlso Steps.Peek.Key.Invoke() Then Steps.Dequeue().Value.Invoke()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ticker.Dispose()
+    End Sub
+End Class
