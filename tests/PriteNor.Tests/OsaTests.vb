@@ -44,7 +44,12 @@ Public Class OsaTests
 
     ''' <summary>Selects the file's node as a click in the tree does (SelectedNodes, then AfterSelect).</summary>
     Public Shared Sub SelectFile(ByVal Main As frmMain, ByVal Root As Integer, ByVal Name As String)
-        Dim Node As TreeNode = Main.TreeView1.Nodes(Root).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = Name)
+        Dim Node As TreeNode = Nothing
+        ' The start's disk scan may still be rebuilding the roots.
+        TestApp.WaitFor(Function()
+                            If Main.TreeView1.Nodes.Count > Root Then Node = Main.TreeView1.Nodes(Root).Nodes.Cast(Of TreeNode).FirstOrDefault(Function(n) n.Text = Name)
+                            Return Node IsNot Nothing
+                        End Function, 10)
         Main.TreeView1.SelectedNodes.Clear()
         Main.TreeView1.SelectedNodes.Add(Node)
         Main.TreeViewAfterSelect(Main.TreeView1, New TreeViewEventArgs(Node))

@@ -74,7 +74,7 @@ Public Class OtdrTests
 
     Public Shared Function StartOn(ByVal Dir As TestFolder, ByVal ParamArray Names As String()) As frmMain
         Dim Main As frmMain = TestApp.Start(Dir.Path)
-        TestApp.WaitFor(Function() Main.TreeView1.Nodes(0).Nodes.Count >= Names.Length)
+        TestApp.WaitFor(Function() Names.All(Function(n) Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = n)))
         Return Main
     End Function
 
@@ -105,7 +105,7 @@ Public Class OtdrTests
                 Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "b.TRC"))
                 Main.TreeViewMouseClick(Main.TreeView1, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
                 Assert.Equal(NoTable, Main.PrimaryTrace.FilePath)
-                Assert.Contains(",End" & vbCrLf, MyGetParamOf(Main, IO.File.ReadAllText(NoTable), "EventTable"))
+                Assert.Equal({"298", "699", "0"}, MyGetParamOf(Main, IO.File.ReadAllText(NoTable), "EventTable").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(","c)(0)).ToArray)
                 Open(Main, "c.trc")
                 Assert.Equal(3, Main.LoadedTraces.Count)
             Finally
@@ -156,22 +156,25 @@ Public Class OtdrTests
             Dim Types = Function() MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(","c).Last.Trim).ToArray
             Try
                 Open(Main, "a.TRC")
-                ' The schematic labels the end row "E".
+                Dim Add As frmAddEvent = PriteNor.My.MyProject.Forms.frmAddEvent
+                ' The schematic labels the end row "E"; Remove, Add and Modify renumber around it.
                 Assert.Equal("E", Main.EventList.Items(1).Text)
                 Main.EventList.Items(0).Selected = True
-                Main.ModifyEvent.PerformClick()
-                PriteNor.My.MyProject.Forms.frmAddEvent.Location.Text = "0.400"
-                PriteNor.My.MyProject.Forms.frmAddEvent.OK_Button.PerformClick()
-                Assert.StartsWith(vbCrLf & "3", MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Substring(0, 3).Insert(0, vbCrLf))
+                Main.RemoveEvent.PerformClick()
+                Assert.Equal({"End", "Link"}, Types())
                 Main.AddEvent.PerformClick()
-                Dim Add As frmAddEvent = PriteNor.My.MyProject.Forms.frmAddEvent
                 Add.Location.Text = "0.500"
                 Add.cmbEventType.SelectedIndex = 4
                 Add.OK_Button.PerformClick()
-                Assert.Equal({"Splice", "Ghost", "End", "Link"}, Types())
-                Main.EventList.Items(1).Selected = True
-                Main.RemoveEvent.PerformClick()
-                Assert.Equal({"Splice", "End", "Link"}, Types())
+                Assert.Equal({"Ghost", "End", "Link"}, Types())
+                Assert.Equal("E", Main.EventList.Items(1).Text)
+                Main.EventList.Items(0).Selected = True
+                Main.ModifyEvent.PerformClick()
+                Add = PriteNor.My.MyProject.Forms.frmAddEvent
+                Add.Location.Text = "0.400"
+                Add.OK_Button.PerformClick()
+                Assert.StartsWith("392,", MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable"))
+                Assert.Equal({"Ghost", "End", "Link"}, Types())
                 Main.EventList.Items(0).Selected = True
                 Invoke(Main, "EventList_KeyDown", New KeyEventArgs(Keys.Delete))
                 Assert.Equal({"End", "Link"}, Types())
