@@ -25,18 +25,21 @@ Public Class Screen
     Private collected As New List(Of Byte)
     Private speedAcked As Boolean              ' the new rate was acked: the next 4B asks for a test frame
     ''' <summary>Lead byte of the next frames; BADFRAME spoils the checksum of the next one.</summary>
-    Public Kind As Char = "G"c
-    Public Spoil As Boolean
+    Private Kind As Char = "G"c
+    Private Spoil As Boolean
 
     ''' <summary>The first eight entries of the windows' built-in palette 0 (BuildPalette), whose
     ''' order the menu's indices follow; PAL 1 sends them with a dark blue background instead of black.</summary>
     Private Shared ReadOnly BuiltIn As Color() = {Color.FromArgb(0, 0, 0), Color.FromArgb(255, 0, 0), Color.FromArgb(255, 255, 0),
         Color.FromArgb(0, 255, 0), Color.FromArgb(0, 255, 255), Color.FromArgb(0, 0, 255), Color.FromArgb(255, 0, 255), Color.FromArgb(255, 255, 255)}
-    Public Shared ReadOnly Pal1Background As Color = Color.FromArgb(0, 32, 96)
+    Private Shared ReadOnly Pal1Background As Color = Color.FromArgb(0, 32, 96)
     Private Const Back As Byte = 0, Yellow As Byte = 2, Green As Byte = 3, Cyan As Byte = 4, Blue As Byte = 5, White As Byte = 7
 
     Public Sub New(modelByte As Byte, name As String, hostLink As HostLink)
         model = modelByte : modelName = name : link = hostLink
+        ' The 8100 window has no palette 0 (F and G frames draw black) and reads the 'K' that
+        ' answers its Connect button as a palette 4 frame: its frames select palette 1 each time.
+        If model = &HD Then Kind = "H"c
     End Sub
 
     ''' <summary>OVP, OTR700 (Bobcat, OVR, OV4) and 8100 (OSR-80) screens are upright 240 x 320.</summary>
@@ -85,6 +88,8 @@ Public Class Screen
                 link.Send(Palette(), "PAL 1 (768 bytes)")
                 SendFrame("H"c)
             Case &HC8
+                ' Drawing takes a moment: a window that has just refused a frame has read its rest first.
+                Threading.Thread.Sleep(50)
                 SendFrame(Kind)
             Case &H12
                 collecting = &H12 : collected.Clear()
@@ -151,7 +156,7 @@ Public Class Screen
         Return True
     End Function
 
-    Public Shared Function Palette() As Byte()
+    Private Shared Function Palette() As Byte()
         Dim p(3 + 1 + 768 - 1) As Byte
         System.Text.Encoding.ASCII.GetBytes("PAL").CopyTo(p, 0)
         p(3) = 1
@@ -171,7 +176,7 @@ Public Class Screen
     End Sub
 
     ''' <summary>The screen as palette indices, row-major from the top left.</summary>
-    Public Function Draw() As Byte()
+    Private Function Draw() As Byte()
         Dim w = If(Portrait, 240, 320), h = If(Portrait, 320, 240)
         Using bmp As New Bitmap(w, h, PixelFormat.Format32bppArgb), g As Graphics = Graphics.FromImage(bmp), f As New Font(FontFamily.GenericSansSerif, 11, FontStyle.Regular, GraphicsUnit.Pixel)
             g.TextRenderingHint = TextRenderingHint.SingleBitPerPixelGridFit
@@ -205,7 +210,7 @@ Public Class Screen
 
     ''' <summary>A frame: runs of at most 255 pixels as (count, index) pairs behind the lead byte,
     ''' the FF marker and checksum (all but 'F'), and the u32 length.</summary>
-    Public Shared Function Encode(lead As Char, indices As Byte(), osa As Boolean, Optional spoil As Boolean = False) As Byte()
+    Private Shared Function Encode(lead As Char, indices As Byte(), osa As Boolean, Optional spoil As Boolean = False) As Byte()
         Dim data As New List(Of Byte)
         Dim i = 0
         While i < indices.Length

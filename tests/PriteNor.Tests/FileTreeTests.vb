@@ -62,7 +62,7 @@ Public Class FileTreeTests
                     Dim Clicked As Button = Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = Button)
                     If Clicked Is Nothing Then Continue For
                     Tick.Stop()
-                    If Text IsNot Nothing Then Controls.First(Function(c) TypeOf c Is ComboBox OrElse TypeOf c Is TextBox).Text = Text
+                    If Text IsNot Nothing Then Controls.First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown)).Text = Text
                     Clicked.PerformClick()
                     Tick.Dispose()
                     Exit Sub

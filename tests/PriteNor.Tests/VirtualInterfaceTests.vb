@@ -56,7 +56,7 @@ Public Class VirtualInterfaceTests
                     Assert.True(Instrument.Said("<- F5"))
 
                     Instrument.Send("BADFRAME")
-                    Assert.True(TestApp.WaitFor(Function() Instrument.Said("frames: G, next one with a wrong checksum")))
+                    Assert.True(TestApp.WaitFor(Function() Instrument.Said("next one with a wrong checksum")))
                     Raise(VI, "OnKeyDown", New KeyEventArgs(Keys.Down))
                     Assert.True(Marked(Screen, 2))
                     Assert.True(Instrument.Said("with a wrong checksum, marked Files"))
