@@ -58,7 +58,7 @@ Partial Public Class frmMain
 
                 ' The fallback path is the user's Documents folder plus "\WELSAVO\Download". It
                 ' is saved at once so the next start uses it.
-                My.Settings.FileDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download"
+                My.Settings.FileDirectory = IO.Path.GetFullPath(My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download")
                 If Not System.IO.Directory.Exists(My.Settings.FileDirectory) Then System.IO.Directory.CreateDirectory(My.Settings.FileDirectory)
                 My.Settings.Save()
                 UpdateFileList()
@@ -72,7 +72,7 @@ Partial Public Class frmMain
             EventSensitivity = My.Settings.EventSense ' Sets the sensitivity of the next otdr trace
         Else ' Set default file directory
             My.Settings.FirstRun = False
-            My.Settings.FileDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download" 'Sets default file directory if none found on previous start.
+            My.Settings.FileDirectory = IO.Path.GetFullPath(My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download") 'Sets default file directory if none found on previous start.
             If Not System.IO.Directory.Exists(My.Settings.FileDirectory) Then System.IO.Directory.CreateDirectory(My.Settings.FileDirectory)   'Checks if file != exist then creates it.
             My.Settings.Save()
             UpdateFileList() 'Updates all files on the treeview
@@ -157,7 +157,7 @@ Partial Public Class frmMain
 MessageBoxButtons.OK, MessageBoxIcon.Warning, _
 MessageBoxDefaultButton.Button1)
 
-                My.Settings.FileDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download"
+                My.Settings.FileDirectory = IO.Path.GetFullPath(My.Computer.FileSystem.SpecialDirectories.MyDocuments.ToString + "\WELSAVO\Download")
                 My.Settings.FirstRun = True
 
             End Try

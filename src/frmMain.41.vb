@@ -235,6 +235,9 @@ Partial Public Class frmMain
             TLS_Sub3_TextBox.ReadOnly = True
             ScriptInterruptFlag = False
             TLS_RunScript_Button.Text = "Stop"
+            ' As in frmTLSVI, the connection thread is suspended while the script talks to the
+            ' instrument, so that it does not take the K and D answers.
+            ConnectionManagerThread.Suspend()
             RunScript(TLS_Script_TextBox)
 
 
@@ -245,6 +248,7 @@ Partial Public Class frmMain
             TLS_Sub3_TextBox.ReadOnly = False
             ScriptInterruptFlag = True
             RunScriptThread.Abort()
+            ConnectionManagerThread.Resume()
             TLS_RunScript_Button.Text = "Run Script"
         End If
     End Sub
@@ -312,6 +316,7 @@ Partial Public Class frmMain
             TLS_Sub1_TextBox.ReadOnly = False
             TLS_Sub2_TextBox.ReadOnly = False
             TLS_Sub3_TextBox.ReadOnly = False
+            If (ConnectionManagerThread.ThreadState And Threading.ThreadState.Suspended) <> 0 Then ConnectionManagerThread.Resume()
             TLS_RunScript_Button.Text = "Run Script"
         End If
     End Sub

@@ -212,11 +212,11 @@ skip:
             End If
         Next
 
+        'mark it for special attention in the BeforeLabelEdit handler, which BeginEdit raises
+        Me.RenameFromRightClickMenuFlag = True
+
         selectedNode.TreeView.LabelEdit = True
         selectedNode.BeginEdit()
-
-        'mark it for special attention in the AfterLabelEdit handler
-        Me.RenameFromRightClickMenuFlag = True
 
     End Sub
 

@@ -60,6 +60,8 @@ Namespace Global.CodersLab.Windows.Controls
 
         Public Sub New()
             _selectedNodes.Owner = Me
+            ' Mono leaves a hidden selection unpainted, which hides its light text on the white.
+            HideSelection = False
         End Sub
 
         Public Property SelectionMode As TreeViewSelectionMode = TreeViewSelectionMode.MultiSelectSameRootBranch

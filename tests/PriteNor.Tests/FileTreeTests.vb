@@ -41,10 +41,12 @@ Public Class FileTreeTests
     End Sub
 
     ''' <summary>
-    ''' Answers the next modal dialog as its user would: types Text into its first text box, if
+    ''' Answers the next modal dialog as its user would: types Text into its file name box, if
     ''' given, and clicks the button showing Button (message boxes and file dialogs block otherwise).
     ''' </summary>
     Private Shared Sub Answer(ByVal Button As String, Optional ByVal Text As String = Nothing)
+        ' Mono's file dialog refuses a typed path while its start folder, the Desktop, is missing.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Dim Tick As New Timer With {.Interval = 300}
         AddHandler Tick.Tick,
             Sub()
@@ -110,9 +112,10 @@ Public Class FileTreeTests
                 Dim Raw(8447) As Byte
                 Raw(&H1FDE) = 5 : Raw(&H1FDF) = 1 : Raw(&H1FE0) = 20
                 Dir.Write("t.001", Raw)
+                TestApp.WaitFor(Function() Not Main.HDDMonitor.IsAlive)
                 Main.Menu_File_Refresh.PerformClick()
-                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC"))
-                Console.WriteLine("DBG " & String.Join(",", Directory.GetFiles(Dir.Path)) & String.Join(",", Listing(Main)))
+                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC") AndAlso Not Main.HDDMonitor.IsAlive)
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/t.001.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
                 ' The list is kept in FileListSave.xml, read back at the next start, then rescanned.
                 TestApp.Close(Main)
                 File.Delete(Dir.Path & "/d.TRC")
@@ -152,7 +155,8 @@ Public Class FileTreeTests
                 ' Rename: in place for one node, frmMassRename for several.
                 SelectNodes(Main, Dir.Path & "/a.TRC")
                 Main.RenameToolStripMenuItem.PerformClick()
-                Main.TreeView1_AfterLabelEdit(Main.TreeView1, New NodeLabelEditEventArgs(Node(Main, Dir.Path & "/a.TRC"), "z.TRC"))
+                Main.TreeView1.Controls.OfType(Of TextBox).Single.Text = "z.TRC"
+                Node(Main, Dir.Path & "/a.TRC").EndEdit(False)
                 SelectNodes(Main, Dir.Path & "/Sub/c1.TRC", Dir.Path & "/Sub/c2.TRC")
                 Main.RenameToolStripMenuItem.PerformClick()
                 Dim Mass As frmMassRename = PriteNor.My.MyProject.Forms.frmMassRename
@@ -220,7 +224,6 @@ Public Class FileTreeTests
                 Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
                 Answer("Open", Scope2)
                 Main.ScopeToolStripMenuItem.PerformClick()
-                Console.WriteLine("DBG " & File.ReadAllBytes(TracePath).Length & " " & Split(File.ReadAllText(TracePath), "[scope]").Length)
                 Main.ViewScopeToolStripMenuItem.PerformClick()
                 Dim View As frmScopeView = PriteNor.My.MyProject.Forms.frmScopeView
                 Assert.Equal(Color.Blue.ToArgb, CType(View.PictureBox1.Image, Bitmap).GetPixel(10, 10).ToArgb)
@@ -231,6 +234,102 @@ Public Class FileTreeTests
                 Main.DeleteToolStripMenuItem1.PerformClick()
                 Assert.Equal(LoadableTrace() & vbCrLf, File.ReadAllText(TracePath))
                 Assert.Empty(Node(Main, TracePath).Nodes)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The window's code without its start, for the rules that need no window.</summary>
+    Private Shared Function Code() As frmMain
+        Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(frmMain)), frmMain)
+    End Function
+
+    <Theory>
+    <InlineData("/data/a.trc", True)>
+    <InlineData("/data\sub\a.trc", True)>
+    <InlineData("/data", False)>
+    <InlineData("/database/a.trc", False)>
+    <InlineData("/data/../etc/a.trc", False)>
+    Public Sub DownloadsMustLandInsideTheirFolder(ByVal Target As String, ByVal Inside As Boolean)
+        Dim Check As Reflection.MethodInfo = GetType(frmMain).GetMethod("IsPathInsideFolder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.Equal(Inside, Check.Invoke(Code(), {Target, "/data"}))
+    End Sub
+
+    <Theory>
+    <InlineData("a.TRC", ".TRC", True)>
+    <InlineData("a.sor", ".TRC", True)>
+    <InlineData("a.007", ".TRC", True)>
+    <InlineData("a.osa", ".TRC", False)>
+    <InlineData("a.trcx", ".TRC", False)>
+    <InlineData("a.007", "###", True)>
+    <InlineData("a.TRC", "###", False)>
+    <InlineData("a.osa", ".OSA", True)>
+    <InlineData("a.lts", ".OSA", False)>
+    Public Sub TreeRootsTakeTheirExtensions(ByVal Name As String, ByVal Root As String, ByVal Taken As Boolean)
+        Assert.Equal(Taken, Code().ExtensionEquals(Name, Root))
+    End Sub
+
+    <Fact>
+    Public Sub ScopeBlockFollowsTheTraceOnceAndGoes()
+        Using Dir As New TestFolder
+            Dim TracePath As String = Dir.Write("a.TRC", Trace)
+            Dim Main As New frmMain
+            Main.AppendScopeImageToTrace(TracePath, Bmp(Dir, "1.bmp", Color.Red))
+            Main.AppendScopeImageToTrace(TracePath, Bmp(Dir, "2.bmp", Color.Blue))
+            ' The image starts right after "[scope]" and its CR LF, where SetupScopeDataStream reads it.
+            Dim Expected As New List(Of Byte)(System.Text.Encoding.ASCII.GetBytes(Trace & "[scope]" & vbCrLf))
+            Expected.AddRange(File.ReadAllBytes(Dir.Path & "/2.bmp"))
+            Expected.AddRange(System.Text.Encoding.ASCII.GetBytes(vbCrLf & "[/scope]" & vbCrLf))
+            Assert.Equal(Expected.ToArray, File.ReadAllBytes(TracePath))
+            Main.RemoveScopeLink(TracePath)
+            Assert.Equal(Trace & vbCrLf, File.ReadAllText(TracePath))
+            Main.Dispose()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FileListSaveKeepsTheTreeAndFallsBackToTheRoots()
+        Using Dir As New TestFolder
+            Dim Main As New frmMain
+            Main.TreeView1.Nodes.Add(Dir.Path, "OTDR Files", 10, 10)
+            Dim Folder As TreeNode = Main.TreeView1.Nodes(0).Nodes.Add(Dir.Path & "/Sub", "Sub", 11, 11)
+            Folder.Nodes.Add(Dir.Path & "/Sub/a.TRC", "a.TRC", 5, 5).Nodes.Add("[Scope Image]")
+            Dim Saved As String = Dir.Path & "/FileListSave.xml"
+            Main.SaveTreeView(Saved)
+            Main.TreeView1.Nodes.Clear()
+            Main.LoadTreeView(Saved)
+            Dim Loaded As TreeNode = Main.TreeView1.Nodes(0).Nodes(0)
+            Assert.Equal({"OTDR Files", Dir.Path, "Sub", Dir.Path & "/Sub", "a.TRC", Dir.Path & "/Sub/a.TRC"}, {Main.TreeView1.Nodes(0).Text, Main.TreeView1.Nodes(0).Name, Loaded.Text, Loaded.Name, Loaded.Nodes(0).Text, Loaded.Nodes(0).Name})
+            Assert.Equal({10, 12}, {Loaded.ImageIndex, Loaded.Nodes(0).ImageIndex})
+            Assert.Empty(Loaded.Nodes(0).Nodes)
+            ' A damaged list gives the three empty roots on the file directory.
+            File.WriteAllText(Saved, "<TreeView><Node Text=""a"" ImageIndex=""x"">")
+            Main.TreeView1.Nodes.Clear()
+            Main.LoadTreeView(Saved)
+            Assert.Equal({"OTDR Files", "OSA Files", "LTS Files"}, Main.TreeView1.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray)
+            Main.Dispose()
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("b.TRC")>
+    <InlineData("")>
+    Public Sub RenameToATakenOrEmptyNameIsRefused(ByVal NewName As String)
+        Using Dir As New TestFolder
+            Dir.Write("a.TRC", Trace)
+            Dir.Write("b.TRC", Trace.Replace("TTI", "OVXA"))
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                TestApp.WaitFor(Function() Listing(Main).Length = 2)
+                SelectNodes(Main, Dir.Path & "/a.TRC")
+                Main.RenameToolStripMenuItem.PerformClick()
+                Dim Edit As New NodeLabelEditEventArgs(Node(Main, Dir.Path & "/a.TRC"), NewName)
+                Answer("OK")
+                Main.TreeView1_AfterLabelEdit(Main.TreeView1, Edit)
+                Assert.True(Edit.CancelEdit)
+                Assert.Equal({Trace, Trace.Replace("TTI", "OVXA")}, {File.ReadAllText(Dir.Path & "/a.TRC"), File.ReadAllText(Dir.Path & "/b.TRC")})
+                Assert.Equal({"OTDR/a.TRC", "OTDR/b.TRC"}, Listing(Main))
             Finally
                 TestApp.Close(Main)
             End Try

@@ -16,7 +16,7 @@ Public Class StandIn
         Dim n As Integer = 60 + New Random().Next(40)
         While File.Exists("/dev/ttyUSB" & n) : n += 1 : End While
         Port = "/dev/ttyUSB" & n
-        Dim Info As New ProcessStartInfo("bash", Script() & " " & n & " " & Args) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Dim Info As New ProcessStartInfo("bash", Script() & " " & n & " " & Args) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .WorkingDirectory = Path.GetTempPath}
         Proc = Process.Start(Info)
         AddHandler Proc.OutputDataReceived, Sub(s, e)
                                                 SyncLock Log

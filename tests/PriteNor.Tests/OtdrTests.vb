@@ -74,7 +74,9 @@ Public Class OtdrTests
 
     Public Shared Function StartOn(ByVal Dir As TestFolder, ByVal ParamArray Names As String()) As frmMain
         Dim Main As frmMain = TestApp.Start(Dir.Path)
-        TestApp.WaitFor(Function() Names.All(Function(n) Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = n)))
+        ' The start is over when MainLoadTimer has run and the disk scan has listed the files.
+        TestApp.WaitFor(Function() Not Main.MainLoadTimer.Enabled AndAlso Main.HDDMonitor IsNot Nothing AndAlso Not Main.HDDMonitor.IsAlive AndAlso
+                            Names.All(Function(n) Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = n)))
         Return Main
     End Function
 
@@ -89,8 +91,12 @@ Public Class OtdrTests
             Dim NoTable As String = Dir.Write("b.TRC", Trc(1550))
             Dir.Write("c.trc", Trc(1550, Nothing, True))
             Dir.Write("e.001", Raw())
-            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.trc", "e.001.TRC")
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.trc")
             Try
+                ' The scan converts e.001 to e.001.TRC; the watcher may read that file while it is
+                ' still being written and skip it, and File > Refresh lists it then.
+                Main.Menu_File_Refresh.PerformClick()
+                TestApp.WaitFor(Function() Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = "e.001.TRC"))
                 Open(Main, "a.TRC")
                 Open(Main, "b.TRC")
                 Open(Main, "c.trc")

@@ -16,12 +16,21 @@ Public Class UploadTests
         Return Data
     End Function
 
+    ''' <summary>TestApp.Start, then also the end of MainLoadTimer's tick (it fills the LTS grid),
+    ''' which a short test could otherwise meet during Close.</summary>
+    Public Shared Function Start(ByVal Dir As String) As frmMain
+        Dim Main As frmMain = TestApp.Start(Dir)
+        TestApp.WaitFor(Function() Main.DataGridView1.RowCount >= 10000)
+        Return Main
+    End Function
+
     ''' <summary>Starts the program, then the stand-in (InstrumentTests.vb) keeping uploads in
     ''' Dir/up (the program connects to a port that appears).</summary>
     Public Shared Function Connect(ByVal Dir As TestFolder, ByVal Args As String, ByRef Instrument As StandIn) As frmMain
-        Dim Main As frmMain = TestApp.Start(Dir.Path)
+        Dim Main As frmMain = Start(Dir.Path)
         Instrument = New StandIn(Args & " --upload-dir """ & IO.Path.Combine(Dir.Path, "up") & """")
-        Assert.True(TestApp.WaitFor(Function() Main.Connection.Connected, 40), "not connected")
+        ' The port is closed after the model answer and opened again by the next poll.
+        Assert.True(TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen, 40), "not connected")
         Return Main
     End Function
 
@@ -64,7 +73,7 @@ Public Class UploadTests
     Public Sub FirmwareOfAnotherSizeIsRefused(ByVal Model As String)
         Using Dir As New TestFolder, Answer As New DialogAnswerer
             Dim Bin As String = Dir.Write("short.bin", RandomBytes(1000))
-            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Dim Main As frmMain = Start(Dir.Path)
             Try
                 Main.Connection.InstrumentModel = Model
                 Dim Form As New _7000A_FirmwareUpgradeUI
@@ -157,7 +166,7 @@ Public Class UploadTests
             Dim Outside As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriteNorTest_outside.bin")
             File.WriteAllBytes(Outside, RandomBytes(10))
             Dim ZipPath As String = Zip(Dir, Command, New Dictionary(Of String, Byte()) From {{"one.bin", RandomBytes(10)}})
-            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Dim Main As frmMain = Start(Dir.Path)
             Try
                 Dim Before = Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length
                 UploadResources(Main, Answer, ZipPath)
@@ -210,7 +219,12 @@ Public Class DialogAnswerer
             Dim Yes = Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes)
             If Yes IsNot Nothing Then Yes.PerformClick() Else Buttons(0).PerformClick()
         Next
-        If Steps.Count > 0 AndAlso Steps.Peek.Key.Invoke() Then Steps.Dequeue().Value.Invoke()
+        ' Posted, so that dialogs the step opens run outside this tick (Mono does not tick inside it).
+        If Steps.Count > 0 AndAlso Steps.Peek.Key.Invoke() Then Threading.SynchronizationContext.Current.Post(AddressOf Run, Steps.Dequeue().Value)
+    End Sub
+
+    Private Shared Sub Run(ByVal Act As Object)
+        CType(Act, Action).Invoke()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
