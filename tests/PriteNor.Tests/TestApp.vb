@@ -45,7 +45,7 @@ Public Module TestApp
         Dim Main As frmMain = PriteNor.My.MyProject.Forms.frmMain
         Main.Show()
         ' MainLoadTimer (1 s) finishes the start: settings, watcher, disk scan.
-        WaitFor(Function() Main.FileSystemWatcher.EnableRaisingEvents)
+        WaitFor(Function() Main.FileSystemWatcher.Path = FileDirectory AndAlso Main.HDDMonitor IsNot Nothing AndAlso Not Main.HDDMonitor.IsAlive)
         Return Main
     End Function
 
