@@ -60,6 +60,9 @@ Public Module TestApp
     End Function
 
     Public Sub Close(ByVal Main As frmMain)
+        ' The program ends with its window; here the watcher's inotify instance is given back.
+        Main.FileSystemWatcher.EnableRaisingEvents = False
+        Main.FileSystemWatcher.Dispose()
         Main.Close()
         Application.DoEvents()
         PriteNor.My.MyProject.Forms.frmMain = Nothing
