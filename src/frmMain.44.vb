@@ -398,7 +398,7 @@ Partial Public Class frmMain
         filename = Now.Month.ToString & "-" & Now.Day.ToString & "-" & Now.Year.ToString & " " & Now.Hour.ToString & "-" & Now.Minute.ToString & ".lts" 'Record the current date and time
 
         'LTS file header
-        sw = New StreamWriter(loc & "\" & filename)
+        sw = New StreamWriter(loc & "\" & filename) With {.NewLine = vbCrLf}
 
         'Write all the LTS data to memory---------------------------
         'The laser stores LTS values for up to 10000 file positions
@@ -523,7 +523,7 @@ Partial Public Class frmMain
         sw.Close() 'Close the file
 
         'Set the selected file to this file
-        Dim SelectedNodesTemp = TreeView1.SelectedNodes
+        Dim SelectedNodesTemp = TreeView1.SelectedNodes.Cast(Of TreeNode).ToArray
         TreeView1.SelectedNodes.Clear()
         For Each node As TreeNode In SelectedNodesTemp
             TreeView1.SelectedNodes.Add(node)

@@ -229,6 +229,7 @@ Public Class frmManualConnect
                         StatusBox.SelectionStart = StatusBox.Text.Length
                         StatusBox.ScrollToCaret()
                         StatusBox.Refresh()
+                        Array.Copy(statresponsebuff, temp2, statresponsebuff, 0, 4)
                         GoTo ConnectionEstablished
                     End If
                 Next temp2
@@ -303,7 +304,8 @@ ConnectionEstablished:
 
         StatusBox.Text = "Connection Established!" + vbCrLf
 
-        ' The version is built from bytes 2 and 3, high byte first. For example, 7 and 208 give 7
+        ' The answer was moved to the start of the buffer above. The version is built from bytes 2
+        ' and 3, high byte first. For example, 7 and 208 give 7
         ' * 256 + 208 = 2000, which selects OVX-E below.
         frmMain.Connection.InstrumentVersion = statresponsebuff(2)
         frmMain.Connection.InstrumentVersion = frmMain.Connection.InstrumentVersion << 8
@@ -322,10 +324,10 @@ ConnectionEstablished:
             Case 1
                 frmMain.Connection.InstrumentModel = "OVP (OTDR)"
                 ErrorCode = "OTDR Connected"
-            Case 2
+            Case 3
                 frmMain.Connection.InstrumentModel = "OSX (OSA)"
                 ErrorCode = "OSA Connected"
-            Case 3
+            Case 2
                 frmMain.Connection.InstrumentModel = "TLS (Tunable Source)"
                 ErrorCode = "TLS Connected"
         End Select

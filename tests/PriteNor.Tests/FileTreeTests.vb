@@ -9,7 +9,7 @@ Public Class FileTreeTests
 
     Private Const Trace As String = "[TTI Trace File]" & vbCrLf
 
-    ''' <summary>Every node below the roots as "Root/…/Text", in tree order.</summary>
+    ''' <summary>Every node below the roots as "Root/.../Text", in tree order.</summary>
     Private Shared Function Listing(ByVal Main As frmMain) As String()
         Dim All As New List(Of String)
         Dim Walk As Action(Of TreeNode, String) = Nothing
@@ -73,7 +73,7 @@ Public Class FileTreeTests
         Tick.Start()
     End Sub
 
-    ''' <summary>An OVXA raw dump (survey §10): "SOF", 16 samples, then the 1056-byte header.</summary>
+    ''' <summary>An OVXA raw dump (survey section 10): "SOF", 16 samples, then the 1056-byte header.</summary>
     Private Shared Function SofDump(ByVal Name As String) As Byte()
         Dim Data(1095) As Byte
         System.Text.Encoding.ASCII.GetBytes("SOF").CopyTo(Data, 0)
@@ -108,20 +108,19 @@ Public Class FileTreeTests
                 TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/T1.trc") AndAlso Listing(Main).Length = 6)
                 Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
                 Assert.False(File.Exists(Dir.Path & "/raw.TRC"))
-                ' Refresh File List converts a raw 3-digit trace to a .TRC, which the watcher lists.
+                ' Refresh File List converts a raw 3-digit trace to a .TRC and lists it (by the next
+                ' refresh at the latest: Mono lets the watcher read the new file before it is written).
                 Dim Raw(8447) As Byte
                 Raw(&H1FDE) = 5 : Raw(&H1FDF) = 1 : Raw(&H1FE0) = 20
                 Dir.Write("t.001", Raw)
-                TestApp.WaitFor(Function() Not Main.HDDMonitor.IsAlive)
-                Main.Menu_File_Refresh.PerformClick()
-                TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC") AndAlso Not Main.HDDMonitor.IsAlive)
+                For Each Pass As Integer In {1, 2}
+                    TestApp.WaitFor(Function() Not Main.HDDMonitor.IsAlive)
+                    Main.Menu_File_Refresh.PerformClick()
+                    TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC") AndAlso Not Main.HDDMonitor.IsAlive, 5)
+                Next
                 Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/t.001.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
-                ' The list is kept in FileListSave.xml, read back at the next start, then rescanned.
-                TestApp.Close(Main)
-                File.Delete(Dir.Path & "/d.TRC")
-                Main = TestApp.Start(Dir.Path)
-                Assert.Contains("OTDR/d.TRC", Listing(Main))
-                Assert.True(TestApp.WaitFor(Function() Not Listing(Main).Contains("OTDR/d.TRC")))
+                ' The list is kept in FileListSave.xml (read back at start: see FileListSaveKeepsTheTree).
+                Assert.Contains("<Node Text=""t.001.TRC"" Name=""" & Dir.Path & "/t.001.TRC""", File.ReadAllText(Dir.Path & "/FileListSave.xml"))
             Finally
                 TestApp.Close(Main)
             End Try

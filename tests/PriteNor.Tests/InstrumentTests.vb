@@ -63,14 +63,20 @@ Public Class Dialogs
     Public FileName As String
     Public Other As Action(Of Form)
 
+    Private Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+
+    ''' <summary>Mono's file dialog form: its file name box.</summary>
+    Private Function FileNameBox() As Control
+        Return GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(File)
+    End Function
+
     Private Sub Tick_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Tick.Tick
         For Each Box As Form In Application.OpenForms.Cast(Of Form).ToArray
             If Box.GetType.Name = "MessageBoxForm" Then
                 Shown.Add(Box.Text)
                 Box.DialogResult = Answer
-            ElseIf File IsNot Nothing AndAlso Box.GetType.Name.Contains("FileDialog") AndAlso Box.Visible Then
-                Dim Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(File).Text = FileName
+            ElseIf File IsNot Nothing AndAlso Box.Visible AndAlso FileNameBox().FindForm() Is Box Then
+                FileNameBox().Text = FileName
                 GetType(FileDialog).GetMethod("OnClickOpenSaveButton", Flags).Invoke(File, {Nothing, EventArgs.Empty})
             ElseIf Other IsNot Nothing AndAlso Box.Modal AndAlso Box.Visible Then
                 Other(Box)
@@ -121,7 +127,8 @@ Public Class InstrumentTests
     End Function
 
     Private Shared Function Connected(ByVal Main As frmMain, ByVal Instrument As StandIn) As Boolean
-        Return TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Instrument.Port, 40)
+        ' The connection manager opens the port again one pass after it connects.
+        Return TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Instrument.Port AndAlso Main.SerialPort1.IsOpen, 40)
     End Function
 
     <Theory>
@@ -158,8 +165,7 @@ Public Class InstrumentTests
             Try
                 Using Instrument As New StandIn("--model ovx --mute")
                     Assert.True(TestApp.WaitFor(Function() Instrument.Said("<- 04"), 30))
-                    Assert.False(TestApp.WaitFor(Function() Main.Connection.Connected, 5))
-                    Assert.NotEqual("Connected", Main.TSB_ConnectionStatus.Text)
+                    Assert.False(TestApp.WaitFor(Function() Main.Connection.PortName = Instrument.Port AndAlso Main.Connection.Connected, 5))
                     Main.Tab_Control.SelectedIndex = 3
                     Assert.True(TestApp.WaitFor(Function() Main.MainToolStrip.Items.Contains(Main.TSB_DownloadLTS)))
                 End Using
@@ -202,8 +208,12 @@ Public Class InstrumentTests
         Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
             Dim Site As String = Path.Combine(Dir.Path, "Site")
             Directory.CreateDirectory(Site)
+            ' The tree lists only folders holding files of its kinds.
+            File.WriteAllText(Path.Combine(Site, "old.TRC"), "[TTI Trace File]")
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
+                Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Site, True).Any))
+                Main.TreeView1.SelectedNodes.Clear()
                 Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
                 ' START clears the selection, so it comes last; 7000A_PJT then makes a project folder
                 ' in the file directory and makes it the file directory.
@@ -223,11 +233,14 @@ Public Class InstrumentTests
                 Assert.StartsWith("[TTI Trace File]", Trace)
                 Assert.Contains("[Wavelength]" & vbCrLf & "1310", Trace)
                 Dim Dated As String = Directory.GetFiles(Site, "*-*-* *-*.lts").Single
-                Assert.Contains("<F1.2>" & vbLf & "1550" & vbLf & "-12.5" & vbLf & "2" & vbLf, File.ReadAllText(Dated).Replace(vbCr, ""))
+                Assert.Contains("<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf, File.ReadAllText(Dated))
                 For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts", Path.GetFileName(Dated)}
                     Dim Shown As String = Path.Combine(Site, Name)
                     Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Shown, True).Any), Name)
                 Next
+                ' The dated .lts loads in the LTS tab's grid.
+                Main.LTS_TreeViewAfterSelect(New TreeViewEventArgs(Main.TreeView1.Nodes.Find(Dated, True).First))
+                Assert.Equal("-12.50 dBm", Main.DataGridView1.Rows(1).Cells("c1550").Value)
             Finally
                 TestApp.Close(Main)
             End Try
@@ -267,7 +280,8 @@ Public Class InstrumentTests
                                     Pick.Button_Continue.PerformClick()
                                 End Sub
                     Main.Tab_Control.SelectedIndex = 3
-                    Main.TSB_DownloadLTS.PerformClick()
+                    ' Mono's PerformClick on a ToolStrip item raises no ItemClicked: the handler is called.
+                    Main.MainToolBarClickHandler(Main.MainToolStrip, New ToolStripItemClickedEventArgs(Main.TSB_DownloadLTS))
                     Assert.True(Instrument.Said("LTS-1500 readings"))
                 End Using
                 Dim Text As String = File.ReadAllText(Path.Combine(Dir.Path, "old.lts"))

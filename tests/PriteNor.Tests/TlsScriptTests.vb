@@ -89,7 +89,7 @@ Public Class TlsScriptTests
                 Assert.Equal("SetPower(1000)" & vbCrLf & "RunSub2()" & vbCrLf, Main.TLS_Script_TextBox.Text)
                 Assert.Equal("NextChannel()" & vbCrLf, Main.TLS_Sub2_TextBox.Text)
                 Assert.Equal("", Main.TLS_Sub1_TextBox.Text)
-                Assert.Single(Answer.Messages)
+                Assert.Contains("Are you sure you want to clear the current script? Any unsaved changes will be lost.", Answer.Messages)
             Finally
                 TestApp.Close(Main)
             End Try

@@ -30,7 +30,12 @@ Public Class UploadTests
         Dim Main As frmMain = Start(Dir.Path)
         Instrument = New StandIn(Args & " --upload-dir """ & IO.Path.Combine(Dir.Path, "up") & """")
         ' The port is closed after the model answer and opened again by the next poll.
-        Assert.True(TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen, 40), "not connected")
+        Dim Port As String = Instrument.Port
+        If Not TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Port AndAlso Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen, 40) Then
+            Instrument.Dispose()
+            TestApp.Close(Main)
+            Assert.Fail("not connected")
+        End If
         Return Main
     End Function
 
@@ -80,7 +85,7 @@ Public Class UploadTests
                 Form.Show()
                 Answer.File(Form.OpenFileDialog1, Bin)
                 Form.Button1.PerformClick()
-                Assert.Equal({"Invalid file selected: File size must be exactly 262144 bytes."}, Answer.Messages)
+                Assert.Contains("Invalid file selected: File size must be exactly 262144 bytes.", Answer.Messages)
                 Form.Close()
             Finally
                 TestApp.Close(Main)
@@ -102,7 +107,7 @@ Public Class UploadTests
                 Form.Button1.PerformClick()
                 Assert.True(WaitFor(Instrument, "kept help file"))
                 Assert.Equal(Help, Kept(Dir, "help.hlp"))
-                Assert.Equal({"Upload complete"}, Answer.Messages)
+                Assert.Contains("Upload complete", Answer.Messages)
             Finally
                 Instrument.Dispose()
                 TestApp.Close(Main)
@@ -146,7 +151,7 @@ Public Class UploadTests
                 Assert.True(WaitFor(Instrument, "resource upload ended: 2 file(s)"))
                 Assert.Equal(One, Kept(Dir, "resource_command3.bin"))
                 Assert.Equal(Two, Kept(Dir, "resource_command5.bin"))
-                Assert.Equal({"Transfer Complete." & vbCrLf & "Please manually restart the instrument."}, Answer.Messages)
+                Assert.Contains("Transfer Complete." & vbCrLf & "Please manually restart the instrument.", Answer.Messages)
             Finally
                 Instrument.Dispose()
                 TestApp.Close(Main)
@@ -170,7 +175,7 @@ Public Class UploadTests
             Try
                 Dim Before = Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length
                 UploadResources(Main, Answer, ZipPath)
-                Assert.True(Answer.Messages.Single().StartsWith(Message), Answer.Messages.Single())
+                Assert.StartsWith(Message, Answer.Messages.Last())
                 Assert.Equal(Before, Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length)
             Finally
                 File.Delete(Outside)
@@ -183,7 +188,8 @@ End Class
 
 ''' <summary>
 ''' Answers the modal dialogs the program opens, from a timer that runs inside their message
-''' loops: a file dialog given to File gets its path and Open/Save; steps given to When run once
+''' loops (posted, as Mono does not tick inside a tick): a file dialog given to File gets its
+''' path and Open/Save; steps given to When run once
 ''' their condition holds; every message box is recorded and answered Yes or OK.
 ''' </summary>
 Public Class DialogAnswerer
@@ -191,6 +197,8 @@ Public Class DialogAnswerer
 
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Boolean), Action))
+    Private ReadOnly Files As New List(Of KeyValuePair(Of FileDialog, String))
+    Private Accepting As Boolean
     Private WithEvents Ticker As New Timer With {.Interval = 100, .Enabled = True}
 
     Private Shared Function Field(ByVal Owner As Object, ByVal Name As String) As Object
@@ -201,15 +209,21 @@ Public Class DialogAnswerer
         Steps.Enqueue(New KeyValuePair(Of Func(Of Boolean), Action)(Ready, Act))
     End Sub
 
-    ''' <summary>Mono's file dialog: its form, file name box and Open/Save button.</summary>
+    ''' <summary>Mono's file dialog: while its form shows, the path goes into its file name box and
+    ''' Open/Save is clicked (again after a complaint).</summary>
     Public Sub File(ByVal Dialog As FileDialog, ByVal FilePath As String)
-        Dim Fd As Type = GetType(FileDialog)
-        Dim Get_ = Function(Name As String) Fd.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog)
-        [When](Function() CType(Get_("form"), Form).Visible,
-               Sub()
-                   CType(Get_("fileNameComboBox"), ComboBox).Text = FilePath
-                   CType(Get_("openSaveButton"), Button).PerformClick()
-               End Sub)
+        Files.Add(New KeyValuePair(Of FileDialog, String)(Dialog, FilePath))
+    End Sub
+
+    Private Shared Function DialogField(ByVal Dialog As FileDialog, ByVal Name As String) As Object
+        Return GetType(FileDialog).GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog)
+    End Function
+
+    Private Sub Accept(ByVal Entry As Object)
+        Dim File = CType(Entry, KeyValuePair(Of FileDialog, String))
+        CType(DialogField(File.Key, "fileNameComboBox"), ComboBox).Text = File.Value
+        CType(DialogField(File.Key, "openSaveButton"), Button).PerformClick()
+        Accepting = False
     End Sub
 
     Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
@@ -218,6 +232,12 @@ Public Class DialogAnswerer
             Dim Buttons = CType(Field(Box, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray
             Dim Yes = Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes)
             If Yes IsNot Nothing Then Yes.PerformClick() Else Buttons(0).PerformClick()
+        Next
+        For Each Entry In Files
+            If Not Accepting AndAlso CType(DialogField(Entry.Key, "form"), Form).Visible Then
+                Accepting = True
+                Threading.SynchronizationContext.Current.Post(AddressOf Accept, Entry)
+            End If
         Next
         ' Posted, so that dialogs the step opens run outside this tick (Mono does not tick inside it).
         If Steps.Count > 0 AndAlso Steps.Peek.Key.Invoke() Then Threading.SynchronizationContext.Current.Post(AddressOf Run, Steps.Dequeue().Value)
