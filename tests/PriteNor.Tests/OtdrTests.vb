@@ -143,7 +143,7 @@ Public Class OtdrTests
                 Assert.Equal("Fail", Main.EventList.Items(0).SubItems(6).Text)
                 Assert.Equal(0.3, PriteNor.My.MySettings.Default.PassFailThreshSplice)
                 Main.TSB_IOR_Box.Text = "1.500"
-                Using New MessageBoxAnswer(DialogResult.OK)
+                Using New Dialogs With {.Answer = DialogResult.OK}
                     Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
                 End Using
                 Assert.Equal("1500", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
@@ -215,7 +215,7 @@ Public Class OtdrTests
                 Main.OTDR_Header()
                 Form = PriteNor.My.MyProject.Forms.frmOTDRHeader
                 Form.txtOperator.Text = "Ann"
-                Using New MessageBoxAnswer(DialogResult.Yes)
+                Using New Dialogs
                     Form.btnApplyToDirectory.PerformClick()
                 End Using
                 Assert.Equal("Ann", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
@@ -235,9 +235,9 @@ Public Class OtdrTests
             Try
                 Open(Main, "a.TRC")
                 Open(Main, "b.TRC")
-                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
                     Main.Menu_Features_MacroBend.PerformClick()
-                    Assert.Equal({"Results"}, Answer.Captions.ToArray)
+                    Assert.Equal({"Results"}, Answer.Shown.ToArray)
                 End Using
                 Assert.Contains("+0.6", MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
                 Assert.Contains("Macro", Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text))
@@ -257,9 +257,9 @@ Public Class OtdrTests
                 Assert.Equal("Hide Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
                 Main.Menu_Help_Tutorial.PerformClick()
                 Assert.Equal("Show Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
-                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
                     Main.Menu_Help_About.PerformClick()
-                    Assert.Equal({"About"}, Answer.Captions.ToArray)
+                    Assert.Equal({"About"}, Answer.Shown.ToArray)
                 End Using
             Finally
                 Finish(Main)
@@ -278,9 +278,9 @@ Public Class OtdrTests
             Try
                 Open(Main, "a.TRC")
                 Main.TSB_IOR_Box.Text = Typed
-                Using Answer As New MessageBoxAnswer(DialogResult.OK)
+                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
                     Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
-                    Assert.Equal({"Warning", ""}, Answer.Captions.ToArray)
+                    Assert.Equal({"Warning", ""}, Answer.Shown.ToArray)
                 End Using
                 Assert.Equal("1.468", Main.TSB_IOR_Box.Text)
                 Assert.Equal("1468", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
@@ -360,32 +360,4 @@ Public Class OtdrTests
         GetType(frmMain).GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, e})
     End Sub
 
-End Class
-
-''' <summary>
-''' Answers each message box shown while it lives with Result (its timer runs inside the box's
-''' modal loop) and keeps their captions.
-''' </summary>
-Public Class MessageBoxAnswer
-    Implements IDisposable
-
-    Public ReadOnly Captions As New List(Of String)
-    Private ReadOnly Result As DialogResult
-    Private WithEvents Clock As New Timer With {.Interval = 100}
-
-    Public Sub New(ByVal Result As DialogResult)
-        Me.Result = Result
-        Clock.Start()
-    End Sub
-
-    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs) Handles Clock.Tick
-        For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList
-            Captions.Add(Box.Text)
-            Box.DialogResult = Result
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Clock.Dispose()
-    End Sub
 End Class

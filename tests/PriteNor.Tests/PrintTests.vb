@@ -37,17 +37,6 @@ Public Class PrintTests
         Return Main
     End Function
 
-    Private Shared Function Node(ByVal Main As frmMain, ByVal Name As String) As TreeNode
-        Return Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = Name)
-    End Function
-
-    ''' <summary>Double-clicks a trace in the tree, as the tree's handler does.</summary>
-    Private Shared Sub Open(ByVal Main As frmMain, ByVal Name As String)
-        Main.TreeView1.SelectedNodes.Clear()
-        Main.TreeView1.SelectedNodes.Add(Node(Main, Name))
-        Main.OTDR_TreeViewDoubleClick()
-    End Sub
-
     ''' <summary>
     ''' Answers the next modal dialog (print dialog, preview or message box) from a timer that ticks
     ''' inside the dialog's own message loop.
@@ -111,8 +100,8 @@ Public Class PrintTests
         Using Dir As New TestFolder
             Dim Main As frmMain = StartWith(Dir, "a_1550.TRC", "B_1310.TRC")
             Try
-                Open(Main, "a_1550.TRC")
-                Open(Main, "B_1310.TRC")
+                OtdrTests.Open(Main, "a_1550.TRC")
+                OtdrTests.Open(Main, "B_1310.TRC")
                 Assert.Equal(2, Main.LoadedTraces.Count)
                 Dim Printed As New ImagePages With {.Main = Main}
                 OnDialog(PrintToImages(Main, Printed))
@@ -136,8 +125,8 @@ Public Class PrintTests
         Using Dir As New TestFolder
             Dim Main As frmMain = StartWith(Dir, "a_1550.TRC", "B_1310.TRC")
             Try
-                Open(Main, "a_1550.TRC")
-                Open(Main, "B_1310.TRC")
+                OtdrTests.Open(Main, "a_1550.TRC")
+                OtdrTests.Open(Main, "B_1310.TRC")
                 Dim Shown As Integer
                 Dim Printed As New ImagePages With {.Main = Main}
                 OnDialog(Sub(Dialog)
@@ -168,7 +157,7 @@ Public Class PrintTests
             Try
                 Main.TreeView1.SelectedNodes.Clear()
                 For Each Name As String In {"C_1625.TRC", "B_1310.TRC", "a_1550.TRC"}
-                    Main.TreeView1.SelectedNodes.Add(Node(Main, Name))
+                    Main.TreeView1.SelectedNodes.Add(OtdrTests.NodeOf(Main, Name))
                 Next
                 Dim Printed As New ImagePages With {.Main = Main}
                 OnDialog(PrintToImages(Main, Printed))
