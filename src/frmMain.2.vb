@@ -431,14 +431,21 @@ Partial Public Class frmMain
          Dim fullFile As String = ""
 
          ' The writer may still hold the file when Created fires, so opening is retried at once
-         ' until a reader is created, with no delay and no limit. If ReadToEnd fails after the
-         ' reader exists, the loop ends with fullFile empty. No marker then matches and the node
-         ' is not inserted.
+         ' until a reader is created, with no delay and no limit. Mono, unlike Windows, lets the
+         ' reader in while the writer holds the file, so an empty read is retried for up to a
+         ' second. If ReadToEnd fails after the reader exists, the loop ends with fullFile empty.
+         ' No marker then matches and the node is not inserted.
+         Dim EmptyReads As Integer = 0
          While fd Is Nothing
             Try
                fd = New StreamReader(e.FullPath)
                fullFile = fd.ReadToEnd()
                fd.Close()
+               If fullFile = "" And EmptyReads < 100 Then
+                  fd = Nothing
+                  EmptyReads += 1
+                  Thread.Sleep(10)
+               End If
             Catch ex As Exception
 
             End Try

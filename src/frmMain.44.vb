@@ -523,7 +523,7 @@ Partial Public Class frmMain
         sw.Close() 'Close the file
 
         'Set the selected file to this file
-        Dim SelectedNodesTemp = TreeView1.SelectedNodes.Cast(Of TreeNode).ToArray
+        Dim SelectedNodesTemp = TreeView1.SelectedNodes
         TreeView1.SelectedNodes.Clear()
         For Each node As TreeNode In SelectedNodesTemp
             TreeView1.SelectedNodes.Add(node)

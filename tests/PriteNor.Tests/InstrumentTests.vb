@@ -45,6 +45,8 @@ Public Class StandIn
     Public Sub Dispose() Implements IDisposable.Dispose
         Send("QUIT")
         If Not Proc.WaitForExit(10000) Then Proc.Kill()
+        ' The program finds the port gone on its next pass and reports it on its window first.
+        TestApp.WaitFor(Function() Not PriteNor.My.MyProject.Forms.frmMain.Connection.Connected, 5)
     End Sub
 End Class
 
@@ -214,11 +216,17 @@ Public Class InstrumentTests
             Try
                 Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Site, True).Any))
                 Main.TreeView1.SelectedNodes.Clear()
-                Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
-                ' START clears the selection, so it comes last; 7000A_PJT then makes a project folder
-                ' in the file directory and makes it the file directory.
-                Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;LTS;START;7000A_PJT PROJ""")
-                    Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 90))
+                ' With nothing selected, 7000A_PJT makes a project folder in the file directory and
+                ' makes it the file directory. START and LTS clear the selection, so each comes last
+                ' after Site is selected.
+                Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""7000A_PJT PROJ""")
+                    Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 40))
+                    For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"}), ({"LTS", "*-*-* *-*.lts"})}
+                        Main.TreeView1.SelectedNodes.Clear()
+                        Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
+                        Instrument.Send(Batch(0))
+                        Assert.True(TestApp.WaitFor(Function() Directory.GetFiles(Site, Batch(1)).Any(Function(f) Main.TreeView1.Nodes.Find(f, True).Any), 60), Batch(0))
+                    Next
                 End Using
                 Assert.Equal(Path.Combine(Dir.Path, "PROJ"), Path.GetFullPath(PriteNor.My.MySettings.Default.FileDirectory.Replace("\", "/")).TrimEnd("/"c))
                 Assert.Empty(Box.Shown)
@@ -233,7 +241,7 @@ Public Class InstrumentTests
                 Assert.StartsWith("[TTI Trace File]", Trace)
                 Assert.Contains("[Wavelength]" & vbCrLf & "1310", Trace)
                 Dim Dated As String = Directory.GetFiles(Site, "*-*-* *-*.lts").Single
-                Assert.Contains("<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf, File.ReadAllText(Dated))
+                Assert.True(TestApp.WaitFor(Function() File.ReadAllText(Dated).Contains("<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf)))
                 For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts", Path.GetFileName(Dated)}
                     Dim Shown As String = Path.Combine(Site, Name)
                     Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Shown, True).Any), Name)
@@ -253,7 +261,8 @@ Public Class InstrumentTests
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Main.FolderBrowserDialog_ScopeSave.SelectedPath = Dir.Path
-                Box.Other = Sub(f) f.DialogResult = DialogResult.OK
+                ' The folder is chosen once the port is open again after connecting, as a user's pace gives.
+                Box.Other = Sub(f) If Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen Then f.DialogResult = DialogResult.OK
                 Using Instrument As New StandIn("--model scope " & Held(Files))
                     Dim Image As New FileInfo(Path.Combine(Dir.Path, "eye.bmp"))
                     Assert.True(TestApp.WaitFor(Function() Instrument.Said("SCOPE, 1 image") AndAlso File.Exists(Image.FullName) AndAlso New FileInfo(Image.FullName).Length = 54 + 54889 * 3, 90))

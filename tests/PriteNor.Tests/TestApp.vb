@@ -65,6 +65,8 @@ Public Module TestApp
         Main.FileSystemWatcher.Dispose()
         Main.Close()
         Application.DoEvents()
+        ' Closing aborts the connection thread; the next test starts when it has ended.
+        If Main.ConnectionManagerThread IsNot Nothing Then Main.ConnectionManagerThread.Join(5000)
         PriteNor.My.MyProject.Forms.frmMain = Nothing
     End Sub
 End Module
