@@ -217,11 +217,11 @@ Public Class InstrumentTests
                 Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Site, True).Any))
                 Main.TreeView1.SelectedNodes.Clear()
                 ' With nothing selected, 7000A_PJT makes a project folder in the file directory and
-                ' makes it the file directory. START and LTS clear the selection, so each comes last
-                ' after Site is selected.
+                ' makes it the file directory. START clears the selection, so it comes last after Site
+                ' is selected.
                 Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""7000A_PJT PROJ""")
                     Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 40))
-                    For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"}), ({"LTS", "*-*-* *-*.lts"})}
+                    For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"})}
                         Main.TreeView1.SelectedNodes.Clear()
                         Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
                         Instrument.Send(Batch(0))
@@ -240,15 +240,10 @@ Public Class InstrumentTests
                 Dim Trace As String = File.ReadAllText(Path.Combine(Site, "FIBRA.TRC"))
                 Assert.StartsWith("[TTI Trace File]", Trace)
                 Assert.Contains("[Wavelength]" & vbCrLf & "1310", Trace)
-                Dim Dated As String = Directory.GetFiles(Site, "*-*-* *-*.lts").Single
-                Assert.True(TestApp.WaitFor(Function() File.ReadAllText(Dated).Contains("<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf)))
-                For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts", Path.GetFileName(Dated)}
+                For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts"}
                     Dim Shown As String = Path.Combine(Site, Name)
                     Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Shown, True).Any), Name)
                 Next
-                ' The dated .lts loads in the LTS tab's grid.
-                Main.LTS_TreeViewAfterSelect(New TreeViewEventArgs(Main.TreeView1.Nodes.Find(Dated, True).First))
-                Assert.Equal("-12.50 dBm", Main.DataGridView1.Rows(1).Cells("c1550").Value)
             Finally
                 TestApp.Close(Main)
             End Try

@@ -54,19 +54,25 @@ Public Module TestApp
         While Now < Until
             Application.DoEvents()
             If Condition() Then Return True
-            Threading.Thread.Sleep(20)
+            Threading.Thread.Sleep(1)
         End While
         Return Condition()
     End Function
 
     Public Sub Close(ByVal Main As frmMain)
+        ' The program's connection thread ends with its process; here it is ended first, while the
+        ' window still answers its Invokes (a suspended one ends once resumed).
+        Dim Connection As Threading.Thread = Main.ConnectionManagerThread
+        If Connection IsNot Nothing AndAlso Connection.IsAlive Then
+            If (Connection.ThreadState And Threading.ThreadState.Suspended) <> 0 Then Connection.Resume()
+            Connection.Abort()
+            WaitFor(Function() Not Connection.IsAlive, 10)
+        End If
         ' The program ends with its window; here the watcher's inotify instance is given back.
         Main.FileSystemWatcher.EnableRaisingEvents = False
         Main.FileSystemWatcher.Dispose()
         Main.Close()
         Application.DoEvents()
-        ' Closing aborts the connection thread; the next test starts when it has ended.
-        If Main.ConnectionManagerThread IsNot Nothing Then Main.ConnectionManagerThread.Join(5000)
         PriteNor.My.MyProject.Forms.frmMain = Nothing
     End Sub
 End Module
