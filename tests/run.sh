@@ -8,11 +8,14 @@ bash stubs/instrument/run.sh --help >/dev/null
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 RESULT=$(mktemp)
 STATUS=0
-LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
+# The tests run with a home of their own, so settings left by earlier runs of the program
+# (~/.local/share/PriteNor*) do not change what they see.
+TESTHOME=$(mktemp -d)
+HOME="$TESTHOME" LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
 python3 - "$RESULT" <<'PY'
 import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find('assembly')
 print('%s passed, %s failed' % (a.get('passed'), int(a.get('failed')) + int(a.get('errors', 0))))
 PY
-rm -f "$RESULT"
+rm -rf "$RESULT" "$TESTHOME"
 exit $STATUS
