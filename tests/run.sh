@@ -8,14 +8,15 @@ bash stubs/instrument/run.sh --help >/dev/null
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 RESULT=$(mktemp)
 STATUS=0
-# The tests run with a home of their own, so settings left by earlier runs of the program
-# (~/.local/share/PriteNor*) do not change what they see.
-TESTHOME=$(mktemp -d)
-HOME="$TESTHOME" LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
+# Each run starts from the default settings (earlier runs leave theirs behind), and with a
+# Desktop folder, where Mono's file dialog starts and without which it refuses a typed path.
+rm -rf "$HOME/.local/share/Mono development team/PriteNor.Tests_"*
+mkdir -p "$HOME/Desktop"
+LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
 python3 - "$RESULT" <<'PY'
 import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find('assembly')
 print('%s passed, %s failed' % (a.get('passed'), int(a.get('failed')) + int(a.get('errors', 0))))
 PY
-rm -rf "$RESULT" "$TESTHOME"
+rm -f "$RESULT"
 exit $STATUS
