@@ -212,21 +212,25 @@ Public Class InstrumentTests
             Directory.CreateDirectory(Site)
             ' The tree lists only folders holding files of its kinds.
             File.WriteAllText(Path.Combine(Site, "old.TRC"), "[TTI Trace File]")
+            Dim Dated As String = Nothing
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Site, True).Any))
                 Main.TreeView1.SelectedNodes.Clear()
                 ' With nothing selected, 7000A_PJT makes a project folder in the file directory and
-                ' makes it the file directory. START clears the selection, so it comes last after Site
-                ' is selected.
+                ' makes it the file directory. START and LTS clear the selection, so each comes last
+                ' after Site is selected.
                 Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""7000A_PJT PROJ""")
                     Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 40))
-                    For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"})}
+                    For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"}), ({"LTS", "*-*-* *-*.lts"})}
                         Main.TreeView1.SelectedNodes.Clear()
                         Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
                         Instrument.Send(Batch(0))
                         Assert.True(TestApp.WaitFor(Function() Directory.GetFiles(Site, Batch(1)).Any(Function(f) Main.TreeView1.Nodes.Find(f, True).Any), 60), Batch(0))
                     Next
+                    ' The dated .lts is made before the table arrives: the instrument stays until it is written.
+                    Dated = Directory.GetFiles(Site, "*-*-* *-*.lts").Single
+                    Assert.True(TestApp.WaitFor(Function() File.ReadAllText(Dated).Contains("<F1.2>" & vbCrLf & "1550" & vbCrLf & "-12.5" & vbCrLf & "2" & vbCrLf), 60))
                 End Using
                 Assert.Equal(Path.Combine(Dir.Path, "PROJ"), Path.GetFullPath(PriteNor.My.MySettings.Default.FileDirectory.Replace("\", "/")).TrimEnd("/"c))
                 Assert.Empty(Box.Shown)
@@ -240,10 +244,13 @@ Public Class InstrumentTests
                 Dim Trace As String = File.ReadAllText(Path.Combine(Site, "FIBRA.TRC"))
                 Assert.StartsWith("[TTI Trace File]", Trace)
                 Assert.Contains("[Wavelength]" & vbCrLf & "1310", Trace)
-                For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts"}
+                For Each Name As String In {"FIBRA.TRC", "link.sor", "SPECTR.osa", "meter.lts", Path.GetFileName(Dated)}
                     Dim Shown As String = Path.Combine(Site, Name)
                     Assert.True(TestApp.WaitFor(Function() Main.TreeView1.Nodes.Find(Shown, True).Any), Name)
                 Next
+                ' The dated .lts loads in the LTS tab's grid.
+                Main.LTS_TreeViewAfterSelect(New TreeViewEventArgs(Main.TreeView1.Nodes.Find(Dated, True).First))
+                Assert.Equal("-12.50 dBm", Main.DataGridView1.Rows(1).Cells("c1550").Value)
             Finally
                 TestApp.Close(Main)
             End Try
