@@ -21,7 +21,7 @@ Public Class TlsScriptTests
     <Fact>
     Public Sub ComposedLinesGoToScriptSubsAndHistory()
         Using Dir As New TestFolder
-            Dim Main As frmMain = StartOnTls(UploadTests.Start(Dir.Path))
+            Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
             Try
                 Compose(Main, 3, "1000", Main.TLS_AddToScript_Button)
                 Compose(Main, 0, "12", Main.TLS_AddToSub1_Button)
@@ -54,7 +54,7 @@ Public Class TlsScriptTests
     <InlineData(11, "10000", "", "", False)>
     Public Sub AddNeedsParametersInRange(ByVal Command As Integer, ByVal P1 As String, ByVal P2 As String, ByVal P3 As String, ByVal Enabled As Boolean)
         Using Dir As New TestFolder
-            Dim Main As frmMain = StartOnTls(UploadTests.Start(Dir.Path))
+            Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
             Try
                 Main.TLS_Command_ComboBox.SelectedIndex = Command
                 Main.TLS_Parameter2_TextBox.Text = P2
@@ -72,7 +72,7 @@ Public Class TlsScriptTests
     Public Sub SaveAsClearAndLoadKeepTheFourSections()
         Using Dir As New TestFolder, Answer As New DialogAnswerer
             Dim Tls As String = IO.Path.Combine(Dir.Path, "a.tls")
-            Dim Main As frmMain = StartOnTls(UploadTests.Start(Dir.Path))
+            Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
             Try
                 Main.TLS_Script_TextBox.Text = "SetPower(1000)" & vbCrLf & "RunSub2()" & vbCrLf
                 Main.TLS_Sub2_TextBox.Text = "NextChannel()" & vbCrLf
@@ -100,14 +100,14 @@ Public Class TlsScriptTests
     <Fact>
     Public Sub TypedScriptIsKeptForTheNextStart()
         Using Dir As New TestFolder
-            Dim Main As frmMain = StartOnTls(UploadTests.Start(Dir.Path))
+            Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
             Dim LastScript As String = Main.LastScriptPath
             Try
                 Main.TLS_Sub1_TextBox.Text = "EnableLaser()"
                 Dim OnKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 OnKeyPress.Invoke(Main.TLS_Sub1_TextBox, {New KeyPressEventArgs(ChrW(13))})
                 TestApp.Close(Main)
-                Main = UploadTests.Start(Dir.Path)
+                Main = TestApp.Start(Dir.Path)
                 Assert.Equal("EnableLaser()" & vbCrLf, Main.TLS_Sub1_TextBox.Text)
             Finally
                 TestApp.Close(Main)

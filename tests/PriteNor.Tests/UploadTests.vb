@@ -16,18 +16,10 @@ Public Class UploadTests
         Return Data
     End Function
 
-    ''' <summary>TestApp.Start, then also the end of MainLoadTimer's tick (it fills the LTS grid),
-    ''' which a short test could otherwise meet during Close.</summary>
-    Public Shared Function Start(ByVal Dir As String) As frmMain
-        Dim Main As frmMain = TestApp.Start(Dir)
-        TestApp.WaitFor(Function() Main.DataGridView1.RowCount >= 10000)
-        Return Main
-    End Function
-
     ''' <summary>Starts the program, then the stand-in (InstrumentTests.vb) keeping uploads in
     ''' Dir/up (the program connects to a port that appears).</summary>
     Public Shared Function Connect(ByVal Dir As TestFolder, ByVal Args As String, ByRef Instrument As StandIn) As frmMain
-        Dim Main As frmMain = Start(Dir.Path)
+        Dim Main As frmMain = TestApp.Start(Dir.Path)
         Instrument = New StandIn(Args & " --upload-dir """ & IO.Path.Combine(Dir.Path, "up") & """")
         ' The port is closed after the model answer and opened again by the next poll.
         Dim Port As String = Instrument.Port
@@ -78,7 +70,7 @@ Public Class UploadTests
     Public Sub FirmwareOfAnotherSizeIsRefused(ByVal Model As String)
         Using Dir As New TestFolder, Answer As New DialogAnswerer
             Dim Bin As String = Dir.Write("short.bin", RandomBytes(1000))
-            Dim Main As frmMain = Start(Dir.Path)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Main.Connection.InstrumentModel = Model
                 Dim Form As New _7000A_FirmwareUpgradeUI
@@ -171,7 +163,7 @@ Public Class UploadTests
             Dim Outside As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriteNorTest_outside.bin")
             File.WriteAllBytes(Outside, RandomBytes(10))
             Dim ZipPath As String = Zip(Dir, Command, New Dictionary(Of String, Byte()) From {{"one.bin", RandomBytes(10)}})
-            Dim Main As frmMain = Start(Dir.Path)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Dim Before = Directory.GetDirectories(IO.Path.GetTempPath(), "Temp_*").Length
                 UploadResources(Main, Answer, ZipPath)
