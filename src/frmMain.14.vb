@@ -512,7 +512,6 @@ SkipBaudRate:
 
         While SerialPortData.GetWriteIndex < 4
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
         Dim Length As Integer
         Length = SerialPortData.Read(0)
@@ -528,7 +527,6 @@ SkipBaudRate:
 
         While SerialPortData.GetWriteIndex() < Length
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
         Dim Buffer(Length - 1) As Byte
         For i As Integer = 0 To Length - 1
@@ -594,7 +592,6 @@ SkipBaudRate:
         SerialPortData.Clear()
         While SerialPortData.GetWriteIndex < 4
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
         DataLength = SerialPortData.Read(0)
         DataLength <<= 8
@@ -612,7 +609,6 @@ SkipBaudRate:
 
         While SerialPortData.GetWriteIndex() < DataLength
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         Array.Resize(Data, DataLength)

@@ -49,7 +49,6 @@ Partial Public Class frmMain
             ' next header is read.
             Do While SerialPortData.GetWriteIndex < 4
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
             ' Invoke runs the tooltip update on the thread that owns the form.
             Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), "Downloading trace " & (t + 1).ToString & " of " & NumberOfFiles.ToString, TSB_ConnectionStatus.Bounds.X, TSB_ConnectionStatus.Bounds.Y + 30)
@@ -70,7 +69,6 @@ Partial Public Class frmMain
             Array.Resize(buffer, NumberOfBytes)
             Do While SerialPortData.GetWriteIndex < NumberOfBytes
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
             buffer = SerialPortData.Read(0, NumberOfBytes)
             SerialPortData.Remove(0, NumberOfBytes)
@@ -171,7 +169,6 @@ Partial Public Class frmMain
             ' buffered past the current offset before reading it.
             Do While SerialPortData.GetWriteIndex() - index < 8448
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
 
             ReDim buffer(8447)
@@ -250,7 +247,6 @@ Partial Public Class frmMain
 
             Do While SerialPortData.GetWriteIndex() < 54912
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
 
             Array.Resize(buffer, 54912)
@@ -446,7 +442,6 @@ Partial Public Class frmMain
             ' Each screen is 65120 bytes, one grey byte per pixel.
             Do While SerialPortData.GetWriteIndex() < 65120
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
             max = 0
             count = 0
@@ -585,7 +580,6 @@ Partial Public Class frmMain
             ' Each OSA record is exactly 1056 bytes and is saved unchanged.
             Do While SerialPortData.GetWriteIndex() - LOO < 1056
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
             ReDim buff2(1056)
             buff2 = SerialPortData.Read(LOO, 1056)

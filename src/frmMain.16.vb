@@ -68,7 +68,6 @@ Partial Public Class frmMain
 
             Do Until SerialPortData.GetWriteIndex - i >= 320
                 GetNewBytes(False)
-                My.Application.DoEvents()
             Loop
 
             Dim tempstring(320) As Byte

@@ -416,7 +416,6 @@ Partial Public Class frmMain
         ' next step is to read the name itself
         While SerialPortData.GetWriteIndex < lenInt + 4
             Me.GetNewBytes(False)
-            Application.DoEvents()
         End While
         For bin = 0 To lenInt - 1
             chr = CByte(SerialPortData.Read(bin))
@@ -441,7 +440,6 @@ Partial Public Class frmMain
         Array.Resize(lenBin, binLen)
         While SerialPortData.GetWriteIndex < binLen
             GetNewBytes(False)
-            Application.DoEvents()
         End While
         For bin = 0 To binLen - 1
             lenBin(bin) = SerialPortData.Read(bin)
@@ -504,7 +502,6 @@ Partial Public Class frmMain
         ' next step is to read the name itself
         While SerialPortData.GetWriteIndex < lenInt + 4
             Me.GetNewBytes(False)
-            Application.DoEvents()
         End While
         For idx = 0 To lenInt - 1
             Dim chr = CByte(SerialPortData.Read(idx))
@@ -529,7 +526,6 @@ Partial Public Class frmMain
         Array.Resize(lenBin, binLen)
         While SerialPortData.GetWriteIndex < binLen
             GetNewBytes(False)
-            Application.DoEvents()
         End While
         For idx = 0 To binLen - 1
             lenBin(idx) = SerialPortData.Read(idx)
@@ -605,7 +601,6 @@ Partial Public Class frmMain
         ' next step is to read the name itself
         While SerialPortData.GetWriteIndex < lenInt
             Me.GetNewBytes(False)
-            Application.DoEvents()
         End While
         For idx = 0 To lenInt - 1
             chr = CByte(SerialPortData.Read(idx))
@@ -669,7 +664,6 @@ Partial Public Class frmMain
         ' next step is to read the name itself
         While SerialPortData.GetWriteIndex < lenInt + 4
             Me.GetNewBytes(False)
-            Application.DoEvents()
         End While
         For bin = 0 To lenInt - 1
             chr = CByte(SerialPortData.Read(bin))
@@ -696,7 +690,6 @@ Partial Public Class frmMain
         Array.Resize(lenBin, binLen)
         While SerialPortData.GetWriteIndex < binLen
             GetNewBytes(False)
-            Application.DoEvents()
         End While
         For bin = 0 To binLen - 1
             lenBin(bin) = SerialPortData.Read(bin)

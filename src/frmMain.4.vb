@@ -196,7 +196,6 @@ Partial Public Class frmMain
 
         While SerialPortData.GetWriteIndex < Byte1Len + 4
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         For FoundNull = 0 To Byte1Len - 1
@@ -221,7 +220,6 @@ Partial Public Class frmMain
 
         While SerialPortData.GetWriteIndex < Byte2Len
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         For FoundNull = 0 To Byte2Len - 1
@@ -280,7 +278,6 @@ Partial Public Class frmMain
 
         While SerialPortData.GetWriteIndex < Byte1Len + 4
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         For FoundNull = 0 To Byte1Len - 1
@@ -305,7 +302,6 @@ Partial Public Class frmMain
 
         While SerialPortData.GetWriteIndex < Byte2Len
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         For FoundNull = 0 To Byte2Len - 1
@@ -385,7 +381,6 @@ Partial Public Class frmMain
 
             While SerialPortData.GetWriteIndex - ByteIndex < 156
                 GetNewBytes(False)
-                My.Application.DoEvents()
             End While
 
             Dim TempArray1(156) As Byte
@@ -442,7 +437,6 @@ Partial Public Class frmMain
 
             While SerialPortData.GetWriteIndex < 65120
                 GetNewBytes(False)
-                My.Application.DoEvents()
             End While
 
             Dim intTemp As Integer
@@ -555,7 +549,6 @@ Partial Public Class frmMain
 
         While SerialPortData.GetWriteIndex < 1056
             GetNewBytes(False)
-            My.Application.DoEvents()
         End While
 
         For i = 0 To 1055
