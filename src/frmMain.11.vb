@@ -62,6 +62,8 @@ Partial Public Class frmMain
     ''' Update the Menu bar
     ''' </summary>
     Sub MenuBar_Update()
+        ' The connection thread calls this too; the menu is rebuilt on the window's thread (Mono).
+        If InvokeRequired Then Invoke(New MethodInvoker(AddressOf MenuBar_Update)) : Exit Sub
         'Delete the current menuitems
         MainMenu.Items.Clear()
         'Draw New Ones

@@ -78,9 +78,12 @@ Partial Public Class frmMain
                                 End If
                             Next
 
+                            ' On the window's thread: Mono's controls changed from the connection thread corrupt its painting.
+                            Me.Invoke(New MethodInvoker(Sub()
                             TSB_ConnectionStatus.Image = My.Resources.Connect_Pending
                             TSB_ConnectionStatus.Text = "Connected"
                             TSB_ConnectionStatus.ToolTipText = "New device detected" & vbCr & "Connection pending authentication"
+                            End Sub))
 
                             Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 141, TSB_ConnectionStatus.Bounds.Y + 27)
 
@@ -243,11 +246,13 @@ Partial Public Class frmMain
                                     Connection.Connected = True
 
                                     'Update the MainToolstrip
+                                    Me.Invoke(New MethodInvoker(Sub()
                                     TSB_ConnectionStatus.Image = My.Resources.Connected
                                     TSB_Connect.ToolTipText = "Start VI: " & Connection.InstrumentModel
                                     MainToolStrip.Refresh()
                                     TSB_ConnectionStatus.Text = "Connected"
                                     TSB_ConnectionStatus.ToolTipText = "Connected to " & Connection.InstrumentModel & " v." & Connection.InstrumentVersion.ToString & vbCrLf & "on " & Connection.PortName & " at " & Connection.BaudRate.ToString & " bits/second"
+                                    End Sub))
                                     Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 139, TSB_ConnectionStatus.Bounds.Y + 27)
                                     Thread.Sleep(500)
                                     Continue While
@@ -258,9 +263,11 @@ Partial Public Class frmMain
                             Else
                                 'Update the MainToolstrip
                                 If TSB_ConnectionStatus.Text = "Connected" Then
+                                    Me.Invoke(New MethodInvoker(Sub()
                                     TSB_ConnectionStatus.Image = My.Resources.Disconnected
                                     TSB_ConnectionStatus.Text = "Disconnected"
                                     TSB_ConnectionStatus.ToolTipText = "Connection Failed"
+                                    End Sub))
                                     ScopeConnectionCheckTimer.Enabled = True
                                     Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 141, TSB_ConnectionStatus.Bounds.Y + 27)
                                 End If
@@ -335,17 +342,22 @@ SkipBaudRate:
                 SerialPort1 = Nothing
                 SafeBaseStream = Nothing
             End If
+            ' On the window's thread: Mono's controls changed from the connection thread corrupt its painting.
+            Me.Invoke(New MethodInvoker(Sub()
             TSB_ConnectionStatus.Image = My.Resources.Disconnected
             TSB_ConnectionStatus.Text = "Disconnected"
             TSB_ConnectionStatus.ToolTipText = "Disconnected" & vbCr & "Click to manually connect"
+            End Sub))
             ScopeConnectionCheckTimer.Enabled = True
             Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 95, TSB_ConnectionStatus.Bounds.Y + 27)
 
 
             Connection.Connected = False
             MenuBar_Update()
+            Me.Invoke(New MethodInvoker(Sub()
             TSB_LiveScan.Checked = False
             TSB_Connect.ToolTipText = "Start VI: *Instrument not connected*"
+            End Sub))
         End Try
     End Sub
 

@@ -74,6 +74,8 @@ Namespace Global.CodersLab.Windows.Controls
         End Property
 
         Friend Sub PaintNode(ByVal Node As System.Windows.Forms.TreeNode, ByVal Selected As Boolean)
+            ' Downloads change the selection from the connection thread: painted on the tree's thread.
+            If InvokeRequired Then Invoke(New System.Windows.Forms.MethodInvoker(Sub() PaintNode(Node, Selected))) : Exit Sub
             If Selected Then
                 Node.BackColor = SelectionBackColor
                 Node.ForeColor = System.Drawing.SystemColors.HighlightText

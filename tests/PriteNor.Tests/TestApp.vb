@@ -68,6 +68,9 @@ Public Module TestApp
             Connection.Abort()
             WaitFor(Function() Not Connection.IsAlive, 10)
         End If
+        ' A disconnect re-arms the scope check from the connection thread; Mono hands such a timer to
+        ' the next window shown, where it would ask this window's question.
+        Main.ScopeConnectionCheckTimer.Enabled = False
         ' The program ends with its window; here the watcher's inotify instance is given back.
         Main.FileSystemWatcher.EnableRaisingEvents = False
         Main.FileSystemWatcher.Dispose()
