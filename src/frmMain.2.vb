@@ -666,8 +666,11 @@ Partial Public Class frmMain
    End Sub
 
    Public Sub HDDMonitorMain()
+      ' The scan runs on its own thread; the progress bar is shown on the window's thread (Mono).
+      Invoke(New MethodInvoker(Sub()
       ProgressBar1.Visible = True
       ProgressBar1.Refresh()
+      End Sub))
       TreeNodesModified.Clear()
       ' .TRC and .SOR files are both listed under the OTDR root, Nodes(0): ExtensionEquals'
       ' ".TRC" takes .SOR and 3-digit files too, so one pass lists them and keeps their folders.
@@ -691,7 +694,7 @@ Partial Public Class frmMain
          SaveTreeView("FileListSave.xml")
       End If
       ' The progress bar is hidden only after all three passes, just before completion is raised.
-      ProgressBar1.Visible = False
+      Invoke(New MethodInvoker(Sub() ProgressBar1.Visible = False))
       RaiseEvent HDDMonitorThreadComplete()
    End Sub
 

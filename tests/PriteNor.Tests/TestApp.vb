@@ -65,6 +65,9 @@ Public Module TestApp
         Dim Connection As Threading.Thread = Main.ConnectionManagerThread
         If Connection IsNot Nothing AndAlso Connection.IsAlive Then
             If (Connection.ThreadState And Threading.ThreadState.Suspended) <> 0 Then Connection.Resume()
+            ' It is aborted while it waits: aborted inside Mono's SerialPort.Open, it leaves a stream
+            ' whose finalizer closes fd 0, and the runner aborts at the next file it opens.
+            WaitFor(Function() (Connection.ThreadState And Threading.ThreadState.WaitSleepJoin) <> 0, 5)
             Connection.Abort()
             WaitFor(Function() Not Connection.IsAlive, 10)
         End If
