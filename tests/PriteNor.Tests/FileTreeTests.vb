@@ -45,8 +45,6 @@ Public Class FileTreeTests
     ''' given, and clicks the button showing Button (message boxes and file dialogs block otherwise).
     ''' </summary>
     Private Shared Sub Answer(ByVal Button As String, Optional ByVal Text As String = Nothing)
-        ' Mono's file dialog refuses a typed path while its start folder, the Desktop, is missing.
-        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Dim Tick As New Timer With {.Interval = 300}
         AddHandler Tick.Tick,
             Sub()

@@ -37,6 +37,12 @@ Public Class StandIn
         End SyncLock
     End Function
 
+    ''' <summary>Waits until the program is connected to this stand-in; the connection manager opens
+    ''' the port again one pass after it connects.</summary>
+    Public Function Connected(ByVal Main As frmMain) As Boolean
+        Return TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Port AndAlso Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen, 40)
+    End Function
+
     ''' <summary>Types commands to the stand-in (START, LTS, IDLE ...).</summary>
     Public Sub Send(ByVal Commands As String)
         Proc.StandardInput.WriteLine(Commands)
@@ -128,11 +134,6 @@ Public Class InstrumentTests
                              Dir.Write("link.sor", Text.Encoding.ASCII.GetBytes("Map" & New String("s"c, 300))))
     End Function
 
-    Private Shared Function Connected(ByVal Main As frmMain, ByVal Instrument As StandIn) As Boolean
-        ' The connection manager opens the port again one pass after it connects.
-        Return TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Instrument.Port AndAlso Main.SerialPort1.IsOpen, 40)
-    End Function
-
     <Theory>
     <InlineData("ovx", 1500, "OVX (OTDR)", &H18, 500000)>
     <InlineData("ovx", 2100, "OVX-E (OTDR)", &H35, 231481)>
@@ -142,7 +143,7 @@ Public Class InstrumentTests
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Using Instrument As New StandIn("--model " & Model & " --version " & Version & " --rate " & Rate)
-                    Assert.True(Connected(Main, Instrument))
+                    Assert.True(Instrument.Connected(Main))
                     Assert.Equal(Expected, Main.Connection.InstrumentModel)
                     Assert.Equal(Version, Main.Connection.InstrumentVersion)
                     Assert.Equal(Baud, Main.Connection.BaudRate)
@@ -316,7 +317,7 @@ Public Class InstrumentTests
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Using Instrument As New StandIn("--model ovx --dataflash " & Dir.Write("flash.img", Flash))
-                    Assert.True(Connected(Main, Instrument))
+                    Assert.True(Instrument.Connected(Main))
                     Dim KeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                     For Each c As Char In "dbg"
                         KeyPress.Invoke(Main, {New KeyPressEventArgs(c)})

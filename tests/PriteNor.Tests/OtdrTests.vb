@@ -74,9 +74,7 @@ Public Class OtdrTests
 
     Public Shared Function StartOn(ByVal Dir As TestFolder, ByVal ParamArray Names As String()) As frmMain
         Dim Main As frmMain = TestApp.Start(Dir.Path)
-        ' The start is over when MainLoadTimer has run and the disk scan has listed the files.
-        TestApp.WaitFor(Function() Not Main.MainLoadTimer.Enabled AndAlso Main.HDDMonitor IsNot Nothing AndAlso Not Main.HDDMonitor.IsAlive AndAlso
-                            Names.All(Function(n) Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = n)))
+        TestApp.WaitFor(Function() Names.All(Function(n) Main.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Any(Function(x) x.Text = n)))
         Return Main
     End Function
 

@@ -21,9 +21,7 @@ Public Class UploadTests
     Public Shared Function Connect(ByVal Dir As TestFolder, ByVal Args As String, ByRef Instrument As StandIn) As frmMain
         Dim Main As frmMain = TestApp.Start(Dir.Path)
         Instrument = New StandIn(Args & " --upload-dir """ & IO.Path.Combine(Dir.Path, "up") & """")
-        ' The port is closed after the model answer and opened again by the next poll.
-        Dim Port As String = Instrument.Port
-        If Not TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Port AndAlso Main.SerialPort1 IsNot Nothing AndAlso Main.SerialPort1.IsOpen, 40) Then
+        If Not Instrument.Connected(Main) Then
             Instrument.Dispose()
             TestApp.Close(Main)
             Assert.Fail("not connected")

@@ -11,7 +11,7 @@ Public Class VirtualInterfaceTests
     ''' <summary>Connects the program to the stand-in and opens the model's window from the OTDR
     ''' tab's VI button.</summary>
     Private Shared Function Open(ByVal Main As frmMain, ByVal Instrument As StandIn, ByVal FormName As String) As Form
-        Assert.True(TestApp.WaitFor(Function() Main.Connection.Connected AndAlso Main.Connection.PortName = Instrument.Port AndAlso Main.SerialPort1.IsOpen, 40))
+        Assert.True(Instrument.Connected(Main))
         Main.MainToolBarClickHandler(Main.MainToolStrip, New ToolStripItemClickedEventArgs(Main.MainToolStrip.Items(5)))
         Return Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType.Name = FormName)
     End Function
