@@ -222,7 +222,10 @@ Public Class InstrumentTests
                 ' makes it the file directory. START and LTS clear the selection, so each comes last
                 ' after Site is selected.
                 Using Instrument As New StandIn("--model ovx " & Held(Files) & " --after-connect ""7000A_PJT PROJ""")
-                    Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")), 40))
+                    ' The project download sets the file directory, then clears the selection, and the
+                    ' connection thread goes back to waiting: only then is Site selected.
+                    Assert.True(TestApp.WaitFor(Function() Directory.Exists(Path.Combine(Dir.Path, "PROJ")) AndAlso PriteNor.My.MySettings.Default.FileDirectory.EndsWith("PROJ\") AndAlso
+                                                    (Main.ConnectionManagerThread.ThreadState And Threading.ThreadState.WaitSleepJoin) <> 0, 40))
                     For Each Batch As String() In {({"SCP;7000A_LTS;7000A_SCP;OSA;7000A_SOR;START", "FIBRA.TRC"}), ({"LTS", "*-*-* *-*.lts"})}
                         Main.TreeView1.SelectedNodes.Clear()
                         Main.TreeView1.SelectedNodes.Add(Main.TreeView1.Nodes.Find(Site, True).First)
