@@ -24,7 +24,7 @@ Public Class StandIn
                                                 End SyncLock
                                             End Sub
         Proc.BeginOutputReadLine()
-        Assert.True(TestApp.WaitFor(Function() Said("commands:"), 120), "the stand-in did not start")
+        If Not TestApp.WaitFor(Function() Said("commands:"), 120) Then Dispose() : Assert.Fail("the stand-in did not start")
     End Sub
 
     Private Shared Function Script(<CallerFilePath> Optional ByVal Here As String = "") As String
@@ -50,6 +50,8 @@ Public Class StandIn
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Send("QUIT")
+        ' TERM lets run.sh's trap end the stand-in and socat with it; a Kill of run.sh would leave both.
+        If Not Proc.WaitForExit(10000) Then Process.Start("kill", "-TERM " & Proc.Id).WaitForExit()
         If Not Proc.WaitForExit(10000) Then Proc.Kill()
         ' The program finds the port gone on its next pass and reports it on its window first.
         TestApp.WaitFor(Function() Not PriteNor.My.MyProject.Forms.frmMain.Connection.Connected, 5)
