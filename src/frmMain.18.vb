@@ -179,7 +179,7 @@ Partial Public Class frmMain
         Day = FileData(FilePtr + 36)
         ' If the bytes do not form a parsable date, the current local time is written instead.
         Try
-            CurrentDateTime = DateTime.Parse(Year.ToString & "/" & Month.ToString & "/" & Day.ToString & " " & Minute.ToString & ":" & Hour.ToString)
+            CurrentDateTime = DateTime.Parse(Month.ToString & "/" & Day.ToString & "/" & Year.ToString & " " & Hour.ToString & ":" & Minute.ToString)
         Catch ex As Exception
             CurrentDateTime = Now
         End Try

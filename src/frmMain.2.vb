@@ -490,13 +490,13 @@ Partial Public Class frmMain
       ' Expands the nodes based on which page need the information.
 
       If parentNode.Text = "OTDR Files" And Tab_Control.SelectedIndex = 0 Then
-         TreeView1.SelectedNodes.Add(node1)
+         TreeView1.SelectedNodes.Add(newNode)
          TreeView1.Nodes(0).Expand()
          node1.EnsureVisible()
       End If
 
       If parentNode.Text = "OSA Files" And Tab_Control.SelectedIndex = 1 Then
-         TreeView1.SelectedNodes.Add(node1)
+         TreeView1.SelectedNodes.Add(newNode)
          TreeView1.Nodes(1).Expand()
          node1.EnsureVisible()
       End If

@@ -200,10 +200,6 @@ Partial Public Class frmMain
                     'We don't want to invoke this because it will cause threads to wait for the function to execute since this form falls under the UI thread 
                     'The other threads in this call fall under a different control's UI thread according to our design
 
-                    TreeView1.Invoke(New TreeViewNodesAddIndirect_Delegate(AddressOf TreeViewNodesAddIndirect), ParentNode, _
-                   System.IO.Path.GetFullPath(sfilename & ".TRC"), _
-                       System.IO.Path.GetFileName(sfilename & ".TRC"), _
-                        12)
                 End If
 
             ElseIf ExtensionEquals(sfilename.ToUpper, ".LTS") Then

@@ -71,7 +71,8 @@ Public Class FileTreeTests
         Tick.Start()
     End Sub
 
-    ''' <summary>An OVXA raw dump (survey section 10): "SOF", 16 samples, then the 1056-byte header.</summary>
+    ''' <summary>An OVXA raw dump (survey section 10): "SOF", 16 samples, then the 1056-byte header
+    ''' (taken at 10:30 on 1 May 2020).</summary>
     Private Shared Function SofDump(ByVal Name As String) As Byte()
         Dim Data(1095) As Byte
         System.Text.Encoding.ASCII.GetBytes("SOF").CopyTo(Data, 0)
@@ -79,7 +80,7 @@ Public Class FileTreeTests
         System.Text.Encoding.ASCII.GetBytes(Name).CopyTo(Data, 40)
         Data(40 + 17) = &H5 : Data(40 + 18) = &H1E
         Data(40 + 19) = &H5 : Data(40 + 20) = &HBC
-        Data(40 + 34) = 20 : Data(40 + 35) = 5 : Data(40 + 36) = 1
+        Data(40 + 32) = 30 : Data(40 + 33) = 10 : Data(40 + 34) = 20 : Data(40 + 35) = 5 : Data(40 + 36) = 1
         Data(40 + 100) = &HFF
         Return Data
     End Function
@@ -106,17 +107,23 @@ Public Class FileTreeTests
                 TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/T1.trc") AndAlso Listing(Main).Length = 6)
                 Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
                 Assert.False(File.Exists(Dir.Path & "/raw.TRC"))
+                Assert.Contains("[TimeStamp]" & vbCrLf & New DateTime(2020, 5, 1, 10, 30, 0).ToString & vbCrLf, File.ReadAllText(Dir.Path & "/T1.trc"))
+                ' A file that appears is selected as the tree's own node (Print Batch takes each once).
+                Assert.All(Main.TreeView1.SelectedNodes.Cast(Of TreeNode), Sub(n) Assert.Same(Main.TreeView1, n.TreeView))
                 ' Refresh File List converts a raw 3-digit trace to a .TRC and lists it (by the next
-                ' refresh at the latest: Mono lets the watcher read the new file before it is written).
+                ' refresh at the latest: Mono lets the watcher read the new file before it is written),
+                ' once also in a new folder.
                 Dim Raw(8447) As Byte
                 Raw(&H1FDE) = 5 : Raw(&H1FDF) = 1 : Raw(&H1FE0) = 20
                 Dir.Write("t.001", Raw)
+                Directory.CreateDirectory(Dir.Path & "/Raw")
+                Dir.Write("Raw/u.002", Raw)
                 For Each Pass As Integer In {1, 2}
                     TestApp.WaitFor(Function() Not Main.HDDMonitor.IsAlive)
                     Main.Menu_File_Refresh.PerformClick()
-                    TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC") AndAlso Not Main.HDDMonitor.IsAlive, 5)
+                    TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/t.001.TRC") AndAlso Listing(Main).Contains("OTDR/Raw/u.002.TRC") AndAlso Not Main.HDDMonitor.IsAlive, 5)
                 Next
-                Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/t.001.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
+                Assert.Equal({"OTDR/Raw", "OTDR/Raw/u.002.TRC", "OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/t.001.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
                 ' The list is kept in FileListSave.xml (read back at start: see FileListSaveKeepsTheTree).
                 Assert.Contains("<Node Text=""t.001.TRC"" Name=""" & Dir.Path & "/t.001.TRC""", File.ReadAllText(Dir.Path & "/FileListSave.xml"))
             Finally
