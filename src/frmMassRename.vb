@@ -30,7 +30,7 @@ Public Class frmMassRename
                 End If
             Next
 
-            If tn.Name <> strNewName Then
+            If System.IO.Path.GetFileName(tn.Name) <> System.IO.Path.GetFileName(strNewName) Then
                 Try
                     My.Computer.FileSystem.RenameFile(tn.Name, strNewName)
                 Catch ex As Exception

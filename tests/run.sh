@@ -12,7 +12,8 @@ STATUS=0
 # Desktop folder, where Mono's file dialog starts and without which it refuses a typed path.
 rm -rf "$HOME/.local/share/Mono development team/PriteNor.Tests_"*
 mkdir -p "$HOME/Desktop"
-LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
+# Windows Explorer's stand-in (Locate on Disk) is found on the PATH.
+PATH="$PWD/stubs/explorer:$PATH" LD_PRELOAD="$PWD/stubs/instrument/preload.so" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" tests/PriteNor.Tests/bin/Debug/net48/PriteNor.Tests.dll -parallel none -xml "$RESULT" "$@" || STATUS=$?
 python3 - "$RESULT" <<'PY'
 import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find('assembly')

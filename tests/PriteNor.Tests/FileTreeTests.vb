@@ -161,14 +161,21 @@ Public Class FileTreeTests
                 Main.RenameToolStripMenuItem.PerformClick()
                 Main.TreeView1.Controls.OfType(Of TextBox).Single.Text = "z.TRC"
                 Node(Main, Dir.Path & "/a.TRC").EndEdit(False)
-                SelectNodes(Main, Dir.Path & "/Sub/c1.TRC", Dir.Path & "/Sub/c2.TRC")
+                SelectNodes(Main, Dir.Path & "/Sub/b.TRC", Dir.Path & "/Sub/c1.TRC", Dir.Path & "/Sub/c2.TRC")
                 Main.RenameToolStripMenuItem.PerformClick()
                 Dim Mass As frmMassRename = PriteNor.My.MyProject.Forms.frmMassRename
                 Mass.tbFind.Text = "c"
                 Mass.tbReplace.Text = "m"
-                Mass.btnOK.PerformClick()
+                ' A name that the find text leaves as it is, is left alone without a word.
+                Using Box As New Dialogs
+                    Mass.btnOK.PerformClick()
+                    Assert.Empty(Box.Shown)
+                End Using
                 TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/Sub/m2.TRC"))
                 Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/m1.TRC", "OTDR/Sub/m2.TRC", "OTDR/z.TRC"}, Listing(Main))
+                ' Locate on Disk starts Explorer (its stand-in, stubs/explorer, on the PATH).
+                SelectNodes(Main, Dir.Path & "/Sub")
+                Main.LocateOnDiskToolStripMenuItem.PerformClick()
                 ' Delete: several files after the question, then one file.
                 SelectNodes(Main, Dir.Path & "/Sub/m1.TRC", Dir.Path & "/Sub/m2.TRC")
                 Answer("Yes")
