@@ -458,7 +458,7 @@ Partial Public Class frmMain
                 filebin(max) = temp
                 max = max + 1
             Loop
-            SerialPortData.Remove(0, 65120)
+            SerialPortData.Remove(0, 65119)
 
             Try
                 bw = New System.IO.BinaryWriter(New System.IO.FileStream(destdir & "\" & filename, System.IO.FileMode.Create))

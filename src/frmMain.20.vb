@@ -268,7 +268,7 @@ Partial Public Class frmMain
            (Connection.InstrumentModel = "OTR-700") Or _
            (Connection.InstrumentModel = "OVR Bobcat II") Or _
            (Connection.InstrumentModel = "FTE-8100 (OSA)") Or _
-           (Connection.InstrumentModel = "WELSAVO OSR-80 (OSA)") Or _
+           (Connection.InstrumentModel = "FIS OSR-80 (OSA)") Or _
            (Connection.InstrumentModel = "OFT DWDM-2 (OSA)") Or _
            (Connection.InstrumentModel = "??? (8100 OSA)") Or _
            (Connection.InstrumentModel = "FTE-5100-A") Or _

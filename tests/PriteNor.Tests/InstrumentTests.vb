@@ -262,6 +262,34 @@ Public Class InstrumentTests
     End Sub
 
     <Fact>
+    Public Sub ScpImagesAreTakenWholeAndTheNextDownloadFollows()
+        Using Dir As New TestFolder, Files As New TestFolder
+            Dim Args As String = "--model ovx --trace " & Files.Write("fibra.raw", Record("FIBRA"))
+            For Each Shade As Drawing.Color In {Drawing.Color.Red, Drawing.Color.Gray}
+                Using Bmp As New Drawing.Bitmap(4, 4, Drawing.Imaging.PixelFormat.Format24bppRgb), g As Drawing.Graphics = Drawing.Graphics.FromImage(Bmp)
+                    g.Clear(Shade)
+                    Bmp.Save(Path.Combine(Files.Path, Shade.Name & ".bmp"), Drawing.Imaging.ImageFormat.Bmp)
+                End Using
+                Args &= " --bmp " & Path.Combine(Files.Path, Shade.Name & ".bmp")
+            Next
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn(Args)
+                    Assert.True(Instrument.Connected(Main))
+                    Instrument.Send("SCP;START")
+                    Assert.True(TestApp.WaitFor(Function() File.Exists(Path.Combine(Dir.Path, "FIBRA.TRC")), 60))
+                End Using
+                ' The second image is all of one grey, none of it taken from the next packet.
+                Dim Second As Byte() = File.ReadAllBytes(Path.Combine(Dir.Path, "SCOPE2.bmp"))
+                Assert.Equal(54 + 195360, Second.Length)
+                Assert.Single(Second.Skip(54).Distinct)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub VideoScopePromptsAndItsImagesLandInTheChosenFolder()
         Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
             Dim Main As frmMain = TestApp.Start(Dir.Path)

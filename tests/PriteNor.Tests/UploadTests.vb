@@ -83,6 +83,26 @@ Public Class UploadTests
         End Using
     End Sub
 
+    ''' <summary>The OSR-80 is offered both in the OTDR tab's menu, drawn on connecting, and in the
+    ''' Video Scope tab's (that tab is taken off at start).</summary>
+    <Fact>
+    Public Sub Osr80IsOfferedFirmwareAndResourceUploads()
+        Using Dir As New TestFolder
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model osr80", Instrument)
+            Try
+                Assert.Equal("FIS OSR-80 (OSA)", Main.Connection.InstrumentModel)
+                Dim Offered = Function() Main.Menu_Help.DropDownItems.Contains(Main.Menu_Help_7000AFirmwareUpdate) AndAlso Main.Menu_Help.DropDownItems.Contains(Main.Menu_Help_LoadResourceFiles)
+                Assert.True(Offered())
+                Main.Scope_DrawMenuBar()
+                Assert.True(Offered())
+            Finally
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub HelpFileUploadSendsTheFile()
         Using Dir As New TestFolder, Answer As New DialogAnswerer
