@@ -492,19 +492,19 @@ Partial Public Class frmMain
       If parentNode.Text = "OTDR Files" And Tab_Control.SelectedIndex = 0 Then
          TreeView1.SelectedNodes.Add(newNode)
          TreeView1.Nodes(0).Expand()
-         node1.EnsureVisible()
+         newNode.EnsureVisible()
       End If
 
       If parentNode.Text = "OSA Files" And Tab_Control.SelectedIndex = 1 Then
          TreeView1.SelectedNodes.Add(newNode)
          TreeView1.Nodes(1).Expand()
-         node1.EnsureVisible()
+         newNode.EnsureVisible()
       End If
 
       ' LTS files are expanded and scrolled into view but not added to the selection.
       If parentNode.Text = "LTS Files" And Tab_Control.SelectedIndex = 3 Then
          TreeView1.Nodes(2).Expand()
-         node1.EnsureVisible()
+         newNode.EnsureVisible()
       End If
 
       ' Collapses nodes that are not in view.

@@ -108,8 +108,10 @@ Public Class FileTreeTests
                 Assert.Equal({"OTDR/Sub", "OTDR/Sub/c.TRC", "OTDR/d.TRC", "OTDR/T1.trc", "OSA/x.osa", "LTS/y.lts"}, Listing(Main))
                 Assert.False(File.Exists(Dir.Path & "/raw.TRC"))
                 Assert.Contains("[TimeStamp]" & vbCrLf & New DateTime(2020, 5, 1, 10, 30, 0).ToString & vbCrLf, File.ReadAllText(Dir.Path & "/T1.trc"))
-                ' A file that appears is selected as the tree's own node (Print Batch takes each once).
+                ' A file that appears is selected as the tree's own node (Print Batch takes each once)
+                ' and scrolled into view.
                 Assert.All(Main.TreeView1.SelectedNodes.Cast(Of TreeNode), Sub(n) Assert.Same(Main.TreeView1, n.TreeView))
+                Assert.True(Node(Main, Dir.Path & "/Sub").IsExpanded)
                 ' Refresh File List converts a raw 3-digit trace to a .TRC and lists it (by the next
                 ' refresh at the latest: Mono lets the watcher read the new file before it is written),
                 ' once also in a new folder.
