@@ -100,36 +100,57 @@ Namespace Global.CodersLab.Windows.Controls
             Return True
         End Function
 
+        ' Mono selects a clicked node only as the button is released, after MouseClick: the node is
+        ' taken into SelectedNodes on MouseDown (a plain press on a selected node keeps the selection
+        ' for a drag until the click), before the program's handlers run.
+        Private _clicked As System.Windows.Forms.TreeNode
+
+        Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+            Dim Hit As System.Windows.Forms.TreeViewHitTestInfo = HitTest(e.Location)
+            _clicked = If(e.Button = System.Windows.Forms.MouseButtons.Left AndAlso (Hit.Location = System.Windows.Forms.TreeViewHitTestLocations.Label OrElse Hit.Location = System.Windows.Forms.TreeViewHitTestLocations.Image), Hit.Node, Nothing)
+            If _clicked IsNot Nothing AndAlso (ModifierKeys <> System.Windows.Forms.Keys.None OrElse Not _selectedNodes.Contains(_clicked)) Then Pick(_clicked)
+            MyBase.OnMouseDown(e)
+        End Sub
+
+        Protected Overrides Sub OnMouseClick(ByVal e As System.Windows.Forms.MouseEventArgs)
+            If _clicked IsNot Nothing AndAlso ModifierKeys = System.Windows.Forms.Keys.None Then Pick(_clicked)
+            MyBase.OnMouseClick(e)
+        End Sub
+
         Protected Overrides Sub OnBeforeSelect(ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+            If e.Action <> System.Windows.Forms.TreeViewAction.ByMouse OrElse e.Node IsNot _clicked Then Pick(e.Node)
+            If Not _selectedNodes.Contains(e.Node) Then e.Cancel = True : Return
+            MyBase.OnBeforeSelect(e)
+        End Sub
+
+        Private Sub Pick(ByVal Clicked As System.Windows.Forms.TreeNode)
             Dim Keys As System.Windows.Forms.Keys = System.Windows.Forms.Control.ModifierKeys
-            Dim Multi As Boolean = SelectionMode <> TreeViewSelectionMode.SingleSelect AndAlso SameBranch(e.Node)
+            Dim Multi As Boolean = SelectionMode <> TreeViewSelectionMode.SingleSelect AndAlso SameBranch(Clicked)
             If Multi AndAlso (Keys And System.Windows.Forms.Keys.Control) <> 0 Then
-                If _selectedNodes.Contains(e.Node) Then
-                    _selectedNodes.Remove(e.Node)
-                    e.Cancel = True
+                If _selectedNodes.Contains(Clicked) Then
+                    _selectedNodes.Remove(Clicked)
                     Return
                 End If
-                _selectedNodes.Add(e.Node)
+                _selectedNodes.Add(Clicked)
             ElseIf Multi AndAlso (Keys And System.Windows.Forms.Keys.Shift) <> 0 AndAlso _anchor IsNot Nothing AndAlso _anchor.TreeView Is Me Then
                 _selectedNodes.Clear()
                 Dim First As System.Windows.Forms.TreeNode = _anchor
-                Dim Last As System.Windows.Forms.TreeNode = e.Node
+                Dim Last As System.Windows.Forms.TreeNode = Clicked
                 If First.Bounds.Y > Last.Bounds.Y Then
-                    First = e.Node
+                    First = Clicked
                     Last = _anchor
                 End If
                 Dim Node As System.Windows.Forms.TreeNode = First
                 While Node IsNot Nothing
-                    If RootOf(Node) Is RootOf(e.Node) Then _selectedNodes.Add(Node)
+                    If RootOf(Node) Is RootOf(Clicked) Then _selectedNodes.Add(Node)
                     If Node Is Last Then Exit While
                     Node = Node.NextVisibleNode
                 End While
             Else
                 _selectedNodes.Clear()
-                _selectedNodes.Add(e.Node)
-                _anchor = e.Node
+                _selectedNodes.Add(Clicked)
+                _anchor = Clicked
             End If
-            MyBase.OnBeforeSelect(e)
         End Sub
 
         Protected Overrides Sub OnItemDrag(ByVal e As System.Windows.Forms.ItemDragEventArgs)

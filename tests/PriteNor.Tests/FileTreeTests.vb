@@ -177,6 +177,43 @@ Public Class FileTreeTests
         End Using
     End Sub
 
+    ''' <summary>A plain left click on the node's label, its events in Mono's order (release after MouseClick).</summary>
+    Private Shared Sub Click(ByVal Main As frmMain, ByVal Target As TreeNode)
+        Dim At As New MouseEventArgs(MouseButtons.Left, 1, Target.Bounds.X + 2, Target.Bounds.Y + 2, 0)
+        For Each Raised As String In {"OnMouseDown", "OnMouseClick", "OnMouseUp"}
+            GetType(Control).GetMethod(Raised, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main.TreeView1, {At})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ClickSelectsTheNodeBeforeTheProgramReadsTheSelection()
+        Using Dir As New TestFolder
+            For Each Name As String In {"a.TRC", "b.TRC", "c.TRC"}
+                Dir.Write(Name, LoadableTrace)
+            Next
+            Dim B As String = Path.Combine(Dir.Path, "b.TRC")
+            Dim Main As frmMain = OtdrTests.StartOn(Dir, "a.TRC", "b.TRC", "c.TRC")
+            Try
+                OtdrTests.Open(Main, "a.TRC")
+                OtdrTests.Open(Main, "b.TRC")
+                OtdrTests.Open(Main, "c.TRC")
+                ' One click on a loaded trace makes it primary.
+                Click(Main, Node(Main, B))
+                Assert.Equal(B, Main.PrimaryTrace.FilePath)
+                ' New Folder selects its node besides b; a click on b selects b alone.
+                Main.NewFolderToolStripMenuItem.PerformClick()
+                Click(Main, Node(Main, B))
+                Assert.Equal({Node(Main, B)}, Main.TreeView1.SelectedNodes.Cast(Of TreeNode))
+                ' Copy clears the selection; a click on b, still the tree's own selection, selects it again.
+                Main.CopyToolStripMenuItem.PerformClick()
+                Click(Main, Node(Main, B))
+                Assert.Equal({Node(Main, B)}, Main.TreeView1.SelectedNodes.Cast(Of TreeNode))
+            Finally
+                OtdrTests.Finish(Main)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>A TTI trace that loads: header tags, 1000 points, an empty event table.</summary>
     Private Shared Function LoadableTrace() As String
         Dim Tags As String = ""
