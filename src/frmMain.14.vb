@@ -79,11 +79,7 @@ Partial Public Class frmMain
                             Next
 
                             ' On the window's thread: Mono's controls changed from the connection thread corrupt its painting.
-                            Me.Invoke(New MethodInvoker(Sub()
-                            TSB_ConnectionStatus.Image = My.Resources.Connect_Pending
-                            TSB_ConnectionStatus.Text = "Connected"
-                            TSB_ConnectionStatus.ToolTipText = "New device detected" & vbCr & "Connection pending authentication"
-                            End Sub))
+                            Me.Invoke(New UpdateConnectionStatus_Delegate(AddressOf UpdateConnectionStatus), My.Resources.Connect_Pending, "Connected", "New device detected" & vbCr & "Connection pending authentication")
 
                             Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 141, TSB_ConnectionStatus.Bounds.Y + 27)
 
@@ -246,13 +242,8 @@ Partial Public Class frmMain
                                     Connection.Connected = True
 
                                     'Update the MainToolstrip
-                                    Me.Invoke(New MethodInvoker(Sub()
-                                    TSB_ConnectionStatus.Image = My.Resources.Connected
-                                    TSB_Connect.ToolTipText = "Start VI: " & Connection.InstrumentModel
-                                    MainToolStrip.Refresh()
-                                    TSB_ConnectionStatus.Text = "Connected"
-                                    TSB_ConnectionStatus.ToolTipText = "Connected to " & Connection.InstrumentModel & " v." & Connection.InstrumentVersion.ToString & vbCrLf & "on " & Connection.PortName & " at " & Connection.BaudRate.ToString & " bits/second"
-                                    End Sub))
+                                    Me.Invoke(New UpdateConnectionStatus_Delegate(AddressOf UpdateConnectionStatus), My.Resources.Connected, "Connected", "Connected to " & Connection.InstrumentModel & " v." & Connection.InstrumentVersion.ToString & vbCrLf & "on " & Connection.PortName & " at " & Connection.BaudRate.ToString & " bits/second")
+                                    Me.Invoke(New UpdateConnectButton_Delegate(AddressOf UpdateConnectButton), "Start VI: " & Connection.InstrumentModel, True)
                                     Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 139, TSB_ConnectionStatus.Bounds.Y + 27)
                                     Thread.Sleep(500)
                                     Continue While
@@ -263,11 +254,7 @@ Partial Public Class frmMain
                             Else
                                 'Update the MainToolstrip
                                 If TSB_ConnectionStatus.Text = "Connected" Then
-                                    Me.Invoke(New MethodInvoker(Sub()
-                                    TSB_ConnectionStatus.Image = My.Resources.Disconnected
-                                    TSB_ConnectionStatus.Text = "Disconnected"
-                                    TSB_ConnectionStatus.ToolTipText = "Connection Failed"
-                                    End Sub))
+                                    Me.Invoke(New UpdateConnectionStatus_Delegate(AddressOf UpdateConnectionStatus), My.Resources.Disconnected, "Disconnected", "Connection Failed")
                                     ScopeConnectionCheckTimer.Enabled = True
                                     Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 141, TSB_ConnectionStatus.Bounds.Y + 27)
                                 End If
@@ -343,22 +330,35 @@ SkipBaudRate:
                 SafeBaseStream = Nothing
             End If
             ' On the window's thread: Mono's controls changed from the connection thread corrupt its painting.
-            Me.Invoke(New MethodInvoker(Sub()
-            TSB_ConnectionStatus.Image = My.Resources.Disconnected
-            TSB_ConnectionStatus.Text = "Disconnected"
-            TSB_ConnectionStatus.ToolTipText = "Disconnected" & vbCr & "Click to manually connect"
-            End Sub))
+            Me.Invoke(New UpdateConnectionStatus_Delegate(AddressOf UpdateConnectionStatus), My.Resources.Disconnected, "Disconnected", "Disconnected" & vbCr & "Click to manually connect")
             ScopeConnectionCheckTimer.Enabled = True
             Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), TSB_ConnectionStatus.ToolTipText, TSB_ConnectionStatus.Bounds.X - 95, TSB_ConnectionStatus.Bounds.Y + 27)
 
 
             Connection.Connected = False
             MenuBar_Update()
-            Me.Invoke(New MethodInvoker(Sub()
-            TSB_LiveScan.Checked = False
-            TSB_Connect.ToolTipText = "Start VI: *Instrument not connected*"
-            End Sub))
+            Me.Invoke(New UpdateConnectButton_Delegate(AddressOf UpdateConnectButton), "Start VI: *Instrument not connected*", False)
         End Try
+    End Sub
+
+    Public Delegate Sub UpdateConnectionStatus_Delegate(ByVal Image As System.Drawing.Image, ByVal Text As String, ByVal ToolTipText As String)
+    Public Delegate Sub UpdateConnectButton_Delegate(ByVal ToolTipText As String, ByVal Connected As Boolean)
+
+    ''' <summary>
+    ''' The status icon, its text and tool tip. The connection thread calls these two through
+    ''' Invoke: Mono's controls changed from another thread corrupt its painting.
+    ''' </summary>
+    Sub UpdateConnectionStatus(ByVal Image As System.Drawing.Image, ByVal Text As String, ByVal ToolTipText As String)
+        TSB_ConnectionStatus.Image = Image
+        TSB_ConnectionStatus.Text = Text
+        TSB_ConnectionStatus.ToolTipText = ToolTipText
+    End Sub
+
+    ''' <summary>The VI button's tool tip; Live Scan is unchecked once the instrument is gone.</summary>
+    Sub UpdateConnectButton(ByVal ToolTipText As String, ByVal Connected As Boolean)
+        If Not Connected Then TSB_LiveScan.Checked = False
+        TSB_Connect.ToolTipText = ToolTipText
+        MainToolStrip.Refresh()
     End Sub
 
     Public Sub FindCommands()

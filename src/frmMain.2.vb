@@ -665,12 +665,16 @@ Partial Public Class frmMain
 
    End Sub
 
-   Public Sub HDDMonitorMain()
-      ' The scan runs on its own thread; the progress bar is shown on the window's thread (Mono).
-      Invoke(New MethodInvoker(Sub()
+   Public Delegate Sub ShowProgressBar_Delegate()
+
+   Sub ShowProgressBar()
       ProgressBar1.Visible = True
       ProgressBar1.Refresh()
-      End Sub))
+   End Sub
+
+   Public Sub HDDMonitorMain()
+      ' The scan runs on its own thread; the progress bar is shown on the window's thread (Mono).
+      Invoke(New ShowProgressBar_Delegate(AddressOf ShowProgressBar))
       TreeNodesModified.Clear()
       ' .TRC and .SOR files are both listed under the OTDR root, Nodes(0): ExtensionEquals'
       ' ".TRC" takes .SOR and 3-digit files too, so one pass lists them and keeps their folders.
