@@ -46,24 +46,24 @@ Public Class Instrument
     End Sub
 
     ' ------------------------------------------------------------------ announcing
-    ''' <summary>"TTI"+rate byte every --ping-ms while idle (ConnectionManager, frmMain.14.vb,
+    ''' <summary>"TTI"+rate byte every 200 ms while idle (ConnectionManager, frmMain.14.vb,
     ''' only reads while it scans ports). Stops when the host asks for the model (0xCB).</summary>
     Private Sub HelloLoop()
         Dim wasIdle = False
         While True
-            Dim announce = idle AndAlso opt.Announces AndAlso opt.PingMs > 0
+            Dim announce = idle AndAlso opt.Announces
             If announce AndAlso link.HostBacklog() < 16 Then
-                If Not wasIdle Then Log.Line("idle: sending " & opt.HelloWord & "+" & opt.Rate.ToString("X2") & " every " & opt.PingMs & " ms")
-                link.SendQuiet(Packets.Hello(opt.HelloWord, opt.Rate))
+                If Not wasIdle Then Log.Line("idle: sending TTI+" & opt.Rate.ToString("X2") & " every 200 ms")
+                link.SendQuiet(Packets.Hello(opt.Rate))
             End If
             wasIdle = announce
-            Thread.Sleep(If(opt.PingMs > 0, opt.PingMs, 200))
+            Thread.Sleep(200)
         End While
     End Sub
 
     ' ------------------------------------------------------------------ host bytes
     Private Sub OnHostBytes(chunk As Byte())
-        Log.Line("<- " & Log.Hex(chunk, 48) & Describe(chunk))
+        Log.Line("<- " & Log.Hex(chunk, 48))
         If opt.Mute Then Return
         For Each b In chunk
             OnHostByte(b)
@@ -82,7 +82,7 @@ Public Class Instrument
             Case &H4
                 ' The host's probe when a new port is silent (ConnectionManager); also sent
                 ' when a VI window closes. Answer with one announcement and go back to idle.
-                link.Send(Packets.Hello(opt.HelloWord, opt.Rate), "announce (answer to 04)")
+                link.Send(Packets.Hello(opt.Rate), "announce (answer to 04)")
                 idle = True
             Case &HCB
                 idle = False
@@ -90,7 +90,7 @@ Public Class Instrument
                           "model answer: model " & opt.Model.ToString("X2") & " (" & opt.ModelName & "), version " & opt.Version)
                 If opt.AfterConnect <> "" AndAlso Not afterConnectQueued Then
                     afterConnectQueued = True
-                    jobs.Add("WAIT " & opt.AfterConnectMs)
+                    jobs.Add("WAIT 1500")
                     For Each cmd In opt.AfterConnect.Split(";"c)
                         If cmd.Trim() <> "" Then jobs.Add(cmd.Trim())
                     Next
@@ -99,34 +99,16 @@ Public Class Instrument
                 jobs.Add("DUMP")                       ' frmDebug.Button_DumpDataflash_Click
             Case &H10
                 If opt.Model = 4 Then jobs.Add("SCOPE") ' after the video scope prompt (frmMain.46.vb)
-            Case Else
-                OnVirtualInterfaceByte(b)
+            Case &H3
+                ' A VI window starts its session; the session's bytes (C8 frame request, F4-FE keys,
+                ' 12 touch, 3B speed ...) go to Screen.Takes, which answers with run-length frames.
+                idle = False : screen.Connect()
         End Select
     End Sub
 
-    ''' <summary>03 from a VI window starts its session; the session's bytes (C8 frame request,
-    ''' F4-FE keys, 12 touch, 3B speed ...) go to Screen.Takes, which draws the screen from the
-    ''' instrument's state and answers with run-length frames.</summary>
-    Protected Overridable Sub OnVirtualInterfaceByte(b As Byte)
-        If b = &H3 Then idle = False : screen.Connect()
-    End Sub
-
-    Private Shared ReadOnly Names As New Dictionary(Of Byte, String) From {
-        {&H1, "shutdown"}, {&H3, "VI connect"}, {&H4, "hello/disconnect"}, {&H5, "live scan on / firmware"},
-        {&H6, "live scan off / help upload"}, {&H10, "scope download request"}, {&H12, "LTS-1500 command / touch"},
-        {&H1E, "VI start streaming"}, {&H28, "VI start"}, {&H3B, "speed change"}, {&H3C, "'<' dataflash dump request"},
-        {&H4B, "ack"}, {&HC8, "frame request"}, {&HCB, "model/version request"},
-        {&HF4, "key up"}, {&HF5, "key down"}, {&HF6, "key left"}, {&HF7, "key right"}, {&HF8, "key enter"}}
-
-    Private Shared Function Describe(chunk As Byte()) As String
-        If chunk.Length > 6 Then Return ""
-        Dim parts = chunk.Select(Function(b) If(Names.ContainsKey(b), Names(b), Nothing)).Where(Function(s) s IsNot Nothing)
-        Return If(parts.Any(), "  (" & String.Join(", ", parts) & ")", "")
-    End Function
-
     ' ------------------------------------------------------------------ downloads
     Public Const CommandList As String = "START, LTS, 7000A_LTS, 5000A_LTS, SCP, 7000A_SCP, 5100A_SCP, SCOPE, OSA (= TTI 8100 OSA), " &
-        "7000A_SOR, 7000A_PJT [name], DUMP, FRAME F|G|H|I|J|K, BADFRAME, WAIT ms, IDLE, QUIT"
+        "7000A_SOR, 7000A_PJT [name], DUMP, BADFRAME, WAIT ms, IDLE (announce again, as after a replugged cable), QUIT"
 
     Private Sub JobLoop()
         For Each cmd In jobs.GetConsumingEnumerable()
@@ -149,6 +131,9 @@ Public Class Instrument
                 Return
             Case "IDLE"
                 idle = True
+                Return
+            Case "BADFRAME"
+                screen.SpoilNextFrame()
                 Return
             Case "LTS1500"
                 If Not HasLts() Then Return
@@ -177,24 +162,20 @@ Public Class Instrument
             Case "7000A_SOR"
                 If Need(held.Sor IsNot Nothing, "--sor") Then packet = Packets.Sor7000A(held.SorName, held.Sor) : what = "7000A_SOR " & held.SorName
             Case "7000A_PJT"
-                Dim name = If(arg <> "", arg, opt.Project)
+                Dim name = If(arg <> "", arg, "PROJECT")
                 packet = Packets.Project7000A(name) : what = "7000A_PJT " & name
             Case "DUMP"
                 Dim image = held.DumpImage()
-                Dim dumpText = System.Text.Encoding.ASCII.GetString(image)
-                For Each m In Packets.EarlierMarkers.Where(Function(x) dumpText.Contains(x))
-                    Log.Line("warning: the dump holds """ & m & """, which FindCommands handles before the dump marker")
-                Next
                 packet = Packets.DataflashDump(image) : what = "dataflash dump, " & image.Length & " bytes"
             Case Else
-                If Not screen.RunCommand(cmd, arg) Then Log.Line("unknown command '" & line & "'; commands: " & CommandList)
+                Log.Line("unknown command '" & line & "'; commands: " & CommandList)
         End Select
         If packet Is Nothing Then Return
         idle = False
         link.Send(packet, what)
         ' FindCommands picks downloads by marker kind, not by position, so two packets must never
         ' sit in its buffer together: give the program time to take this one first.
-        Thread.Sleep(opt.GapMs)
+        Thread.Sleep(1000)
     End Sub
 
     Private Function HasLts() As Boolean

@@ -9,11 +9,6 @@ Public Module Packets
     Public Const OsaMarker As String = "TTI 8100 OSA"
     Public Const DumpMarker As String = "Debug_DumpDataflash"
 
-    ''' <summary>Markers FindCommands looks for before the dump marker; a dump holding one of these
-    ''' is taken for that download instead.</summary>
-    Public ReadOnly EarlierMarkers As String() = {"GENERAL_FILE_UPLOAD", "5000A_LTS", "5100A_SCP", "7000A_SOR", "7000A_PJT",
-        "7000A_LTS", "7000A_SCP", OsaMarker, "8100 SCP", "7800_OSA", "7800_SCP", "TRACE", "START", "SCP", "SCOPE", "LTS", "COPY"}
-
     Private Function Join(ParamArray parts As Object()) As Byte()
         Dim ms As New IO.MemoryStream()
         For Each p In parts
@@ -33,10 +28,10 @@ Public Module Packets
     End Function
 
     ' ------------------------------------------------------------ discovery (ConnectionManager, frmMain.14.vb)
-    ''' <summary>"TTI" (or "TLS") + b while idle; the host takes 1e8 / ((b + 1) * 8) baud
+    ''' <summary>"TTI" + b while idle; the host takes 1e8 / ((b + 1) * 8) baud
     ''' (BRRToBaudRate, frmMain.18.vb).</summary>
-    Public Function Hello(word As String, rate As Byte) As Byte()
-        Return Join(word, rate)
+    Public Function Hello(rate As Byte) As Byte()
+        Return Join("TTI", rate)
     End Function
 
     ''' <summary>Answer to 0xCB: 'M', model byte, version high, version low.</summary>

@@ -11,18 +11,13 @@ Public Class Options
     Public IsLts1500 As Boolean
     Public Version As Integer = 1
     Public Rate As Byte = &H18              ' 1e8 / ((0x18 + 1) * 8) = 500000 baud
-    Public HelloWord As String = "TTI"
-    Public PingMs As Integer = 200
     Public Mute As Boolean
     Public AfterConnect As String = ""
-    Public AfterConnectMs As Integer = 1500
-    Public GapMs As Integer = 1000
-    Public Project As String = "PROJECT"
 
     ''' <summary>Model bytes the program knows (ConnectionManager, frmMain.14.vb).</summary>
     Public Shared ReadOnly Models As New Dictionary(Of String, Byte)(StringComparer.OrdinalIgnoreCase) From {
         {"ovx", &H0}, {"ovp", &H1}, {"tls", &H2}, {"osx", &H3}, {"scope", &H4}, {"cwdm", &HA}, {"fis-ovp", &HB},
-        {"bobcat", &HC}, {"osr80", &HD}, {"ovr", &HE}, {"fte5100", &H14}, {"ov4", &H19}, {"bootloader", &HE6}}
+        {"bobcat", &HC}, {"osr80", &HD}, {"ovr", &HE}, {"fte5100", &H14}, {"ov4", &H19}}
 
     Public ReadOnly Property Announces As Boolean
         Get
@@ -37,23 +32,18 @@ end of a pty pair whose other end PriteNor opens as /dev/ttyUSB<n>. Usually star
   --port PATH          the instrument end of the pty pair (e.g. /tmp/instrument0)   [required]
   --host-port PATH     PriteNor's end (/dev/ttyUSB<n>), watched so that announcements do
                        not pile up while the program has the port closed (run.sh sets it)
-  --model M            ovx ovp tls osx scope cwdm fis-ovp bobcat osr80 ovr fte5100 ov4
-                       bootloader, or a model byte (0x0C, 12); or lts1500               [required]
+  --model M            ovx ovp tls osx scope cwdm fis-ovp bobcat osr80 ovr fte5100 ov4,
+                       or a model byte (0x0C, 12); or lts1500                           [required]
   --version N          version answered to 0xCB, 0-65535 (OVX: 2000+ is OVX-E)    [1]
   --rate B             rate byte after ""TTI"": baud = 1e8/((B+1)*8)               [0x18 = 500000]
-  --hello TTI|TLS      announcement word (TLS = FTE-7500A style)                  [TTI]
   --trace FILE         trace held: TTI text .TRC or 8448-byte raw record (repeatable)
   --lts FILE           .lts held (text <Fpos.slot> sections, or binary 7000_A_LTS/5000_A_LTS)
   --bmp FILE           .bmp held: scope image (repeatable; 8/24/32-bit uncompressed)
   --osa FILE           FTE-8100 .osa record (1056 bytes)
   --sor FILE           Telcordia .sor
   --dataflash FILE     answer to frmDebug's dump request     [the held traces, else all held files]
-  --project NAME       name sent by 7000A_PJT without argument                    [PROJECT]
-  --ping-ms N          announce every N ms while idle; 0 = only when the host sends 04  [200]
   --mute               never send anything (the program must stay disconnected)
-  --after-connect CMDS commands to run once the host has asked for the model, e.g. ""START;LTS""
-  --after-connect-ms N wait before those                                           [1500]
-  --gap-ms N           pause after each download packet                            [1000]
+  --after-connect CMDS commands to run 1.5 s after the host has asked for the model, e.g. ""START;LTS""
   --upload-dir DIR     where uploads the program sends are kept    [<temp>/instrument-uploads]
 
 Commands on stdin, one per line or separated by ';': " & Instrument.CommandList & "
@@ -93,26 +83,20 @@ Received bytes and sent packets are printed on stdout."
                     End If
                 Case "--version" : o.Version = ParseNumber(value) And &HFFFF
                 Case "--rate" : o.Rate = CByte(ParseNumber(value))
-                Case "--hello" : o.HelloWord = value.ToUpperInvariant()
                 Case "--trace" : held.AddTrace(value)
                 Case "--lts" : held.SetLts(value)
                 Case "--bmp" : held.AddBmp(value)
                 Case "--osa" : held.SetOsa(value)
                 Case "--sor" : held.SetSor(value)
                 Case "--dataflash" : held.SetDataflash(value)
-                Case "--project" : o.Project = value
-                Case "--ping-ms" : o.PingMs = ParseNumber(value)
                 Case "--mute" : o.Mute = True
                 Case "--after-connect" : o.AfterConnect = value
-                Case "--after-connect-ms" : o.AfterConnectMs = ParseNumber(value)
-                Case "--gap-ms" : o.GapMs = ParseNumber(value)
                 Case "--upload-dir" : o.UploadDir = value
                 Case Else : Throw New ArgumentException("unknown option " & a)
             End Select
             i += 1
         End While
         If o.Port Is Nothing OrElse Not modelGiven Then Throw New ArgumentException("--port and --model are required")
-        If o.HelloWord <> "TTI" AndAlso o.HelloWord <> "TLS" Then Throw New ArgumentException("--hello is TTI or TLS")
         If o.Rate = &H4D Then Log.Line("note: rate byte 0x4D is 'M'; the program may read an announcement as the model answer")
         Return o
     End Function
@@ -133,7 +117,7 @@ Public Module Program
 
         Log.Line("stand-in instrument: " & If(opt.IsLts1500, "LTS-1500 (answers 0x12 at 19200 baud)",
                  "model 0x" & opt.Model.ToString("X2") & " (" & opt.ModelName & "), version " & opt.Version &
-                 ", announces " & opt.HelloWord & "+0x" & opt.Rate.ToString("X2") & " (" & CInt(100000000.0 / ((opt.Rate + 1) * 8)) & " baud)") &
+                 ", announces TTI+0x" & opt.Rate.ToString("X2") & " (" & CInt(100000000.0 / ((opt.Rate + 1) * 8)) & " baud)") &
                  If(opt.Mute, ", MUTE", "") & ", on " & opt.Port)
         Log.Line("holds: " & held.Traces.Count & " trace(s), " & held.Bmps.Count & " bmp(s)" &
                  If(held.LtsBytes IsNot Nothing, ", lts " & held.LtsName & " (" & held.LtsReadings.Count & " readings)", "") &

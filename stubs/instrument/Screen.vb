@@ -1,8 +1,8 @@
 ' Stand-in for a fibre-optic test instrument (not the real device).
 ' Screen: the virtual interface the VI windows (frmOTDRVI, frmOVPVI, frmOSAVI, frmTLSVI,
 ' frmOTR700VI, frm8100VI) mirror. The stand-in keeps a small menu as its screen, draws it from that
-' state and sends it as the run-length frames the windows decode: 'F' (the OSA's 'F' 'R'), or
-' 'G'..'K' + FF + u16 checksum (byte sum mod 65536) + u32 length + (count, palette index) pairs,
+' state and sends it as the run-length frames the windows decode: 'G' (palette 0) or 'H' (palette
+' 1) + FF + u16 checksum (byte sum mod 65536) + u32 length + (count, palette index) pairs,
 ' pixels row-major from the top left. Keys, touches and frame requests change the menu or ask for
 ' the next frame, so a key sent shows up in the next frame.
 
@@ -24,8 +24,8 @@ Public Class Screen
     Private collecting As Byte                 ' 12 (touch) or 3B (speed) while their bytes come
     Private collected As New List(Of Byte)
     Private speedAcked As Boolean              ' the new rate was acked: the next 4B asks for a test frame
-    ''' <summary>Lead byte of the next frames; BADFRAME spoils the checksum of the next one.</summary>
-    Private Kind As Char = "G"c
+    ''' <summary>Lead byte of the frames; BADFRAME spoils the checksum of the next one.</summary>
+    Private ReadOnly Kind As Char = "G"c
     Private Spoil As Boolean
 
     ''' <summary>The first eight entries of the windows' built-in palette 0 (BuildPalette), whose
@@ -145,16 +145,11 @@ Public Class Screen
         SendFrame(Kind)
     End Sub
 
-    ''' <summary>BADFRAME and FRAME F|G|H|I|J|K from stdin; False for other commands.</summary>
-    Public Function RunCommand(cmd As String, arg As String) As Boolean
-        Select Case cmd
-            Case "BADFRAME" : Spoil = True
-            Case "FRAME" : If arg.Length = 1 AndAlso "FGHIJK".Contains(arg.ToUpperInvariant()) Then Kind = arg.ToUpperInvariant()(0)
-            Case Else : Return False
-        End Select
-        Log.Line("frames: " & Kind & If(Spoil, ", next one with a wrong checksum", ""))
-        Return True
-    End Function
+    ''' <summary>BADFRAME from stdin.</summary>
+    Public Sub SpoilNextFrame()
+        Spoil = True
+        Log.Line("frames: " & Kind & ", next one with a wrong checksum")
+    End Sub
 
     Private Shared Function Palette() As Byte()
         Dim p(3 + 1 + 768 - 1) As Byte
@@ -169,8 +164,7 @@ Public Class Screen
 
     Private Sub SendFrame(lead As Char)
         frameCount += 1
-        If Spoil AndAlso lead = "F"c Then lead = "G"c ' an 'F' frame has no checksum to spoil
-        Dim frame = Encode(lead, Draw(), model = &H3 OrElse model = &HA, Spoil)
+        Dim frame = Encode(lead, Draw(), Spoil)
         link.Send(frame, "frame " & frameCount & " '" & lead & "'" & If(Spoil, " with a wrong checksum", "") & ", marked " & items(marked))
         Spoil = False
     End Sub
@@ -209,8 +203,8 @@ Public Class Screen
     End Function
 
     ''' <summary>A frame: runs of at most 255 pixels as (count, index) pairs behind the lead byte,
-    ''' the FF marker and checksum (all but 'F'), and the u32 length.</summary>
-    Private Shared Function Encode(lead As Char, indices As Byte(), osa As Boolean, Optional spoil As Boolean = False) As Byte()
+    ''' the FF marker and checksum, and the u32 length.</summary>
+    Private Shared Function Encode(lead As Char, indices As Byte(), spoil As Boolean) As Byte()
         Dim data As New List(Of Byte)
         Dim i = 0
         While i < indices.Length
@@ -223,12 +217,7 @@ Public Class Screen
         End While
         Dim sum = data.Sum(Function(b) CInt(b)) Mod 65536
         If spoil Then sum = (sum + 1) Mod 65536
-        Dim head As New List(Of Byte) From {CByte(AscW(lead))}
-        If lead = "F"c Then
-            If osa Then head.Add(CByte(AscW("R"c)))
-        Else
-            head.AddRange({CByte(&HFF), CByte(sum >> 8), CByte(sum And &HFF)})
-        End If
+        Dim head As New List(Of Byte) From {CByte(AscW(lead)), CByte(&HFF), CByte(sum >> 8), CByte(sum And &HFF)}
         Dim len = data.Count
         head.AddRange({CByte(len >> 24), CByte((len >> 16) And &HFF), CByte((len >> 8) And &HFF), CByte(len And &HFF)})
         Return head.Concat(data).ToArray()
