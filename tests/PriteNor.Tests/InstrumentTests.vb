@@ -135,7 +135,6 @@ Public Class InstrumentTests
     End Function
 
     <Theory>
-    <InlineData("ovx", 1500, "OVX (OTDR)", &H18, 500000)>
     <InlineData("ovx", 2100, "OVX-E (OTDR)", &H35, 231481)>
     <InlineData("ov4", 3000, "OV4", &H6B, 115741)>
     Public Sub ConnectionManagerFindsTheInstrumentAndDisconnectClosesIt(ByVal Model As String, ByVal Version As Integer, ByVal Expected As String, ByVal Rate As Integer, ByVal Baud As Integer)

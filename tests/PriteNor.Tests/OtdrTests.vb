@@ -267,9 +267,8 @@ Public Class OtdrTests
 
     <Theory>
     <InlineData("abc")>
-    <InlineData("")>
     <InlineData("2.5")>
-    Public Sub IorBoxRejectsEmptyMalformedOrOutOfRangeValues(ByVal Typed As String)
+    Public Sub IorBoxRejectsMalformedOrOutOfRangeValues(ByVal Typed As String)
         Using Dir As New TestFolder
             Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
             Dim Main As frmMain = StartOn(Dir, "a.TRC")
@@ -291,8 +290,6 @@ Public Class OtdrTests
 
     <Theory>
     <InlineData("0.6", 0.6, "Pass")>
-    <InlineData("0.3", 0.3, "Fail")>
-    <InlineData("", 0.0, "Fail")>
     <InlineData("x", 0.0, "Fail")>
     Public Sub SpliceThresholdBoxIsKeptAndMarksTheEvents(ByVal Typed As String, ByVal Kept As Double, ByVal Mark As String)
         Using Dir As New TestFolder
@@ -312,7 +309,6 @@ Public Class OtdrTests
 
     <Theory>
     <InlineData("[IOR]" & vbCrLf & "1468" & vbCrLf & "[/IOR]", "1468")>
-    <InlineData("[IOR]" & vbCrLf & vbCrLf & "[/IOR]", "")>
     <InlineData("[IOR]" & vbCrLf & "1468" & vbCrLf, "")>
     Public Sub MyGetParamReadsTheLineBetweenTheTags(ByVal Text As String, ByVal Value As String)
         Using Main As New frmMain

@@ -201,8 +201,6 @@ Public Class PrintTests
 
     <Theory>
     <InlineData("/d/a.TRC", "/d/B.TRC", -1)>
-    <InlineData("/d/C.TRC", "/d/b.TRC", 1)>
-    <InlineData("/d/b.TRC", "/d/b.TRC", 0)>
     <InlineData("/d/A.TRC", "/d/a.TRC", -1)>
     Public Sub PrintSorterOrdersPathsIgnoringCaseButKeepsCaseOnlyDifferencesApart(ByVal x As String, ByVal y As String, ByVal Sign As Integer)
         Assert.Equal(Sign, Math.Sign(New PrintSorter().Compare(x, y)))

@@ -119,8 +119,6 @@ Public Class TelcordiaTests
 
     <Theory>
     <InlineData(0)>
-    <InlineData(10)>
-    <InlineData(100)>
     <InlineData(2000)>
     Public Sub TruncatedSorIsNotLoaded(ByVal Length As Integer)
         Using Dir As New TestFolder

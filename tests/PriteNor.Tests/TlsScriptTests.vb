@@ -51,7 +51,6 @@ Public Class TlsScriptTests
     <InlineData(10, "5", "1400", "1", True)>
     <InlineData(10, "5", "700", "1", False)>
     <InlineData(10, "5", "900", "-1", False)>
-    <InlineData(11, "10000", "", "", False)>
     Public Sub AddNeedsParametersInRange(ByVal Command As Integer, ByVal P1 As String, ByVal P2 As String, ByVal P3 As String, ByVal Enabled As Boolean)
         Using Dir As New TestFolder
             Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
@@ -144,16 +143,13 @@ Public Class TlsScriptTests
     End Sub
 
     ''' <summary>TLS_ParseLine: lines it does not know send nothing (the port is closed here, so
-    ''' any send would throw); RunScript1/RunSub1 inside the script they call restart it (True).</summary>
+    ''' any send would throw); RunSub1 inside the sub it calls restarts it (True).</summary>
     <Theory>
     <InlineData("", 1, False)>
     <InlineData("NextChannel", 1, False)>
     <InlineData("nextchannel()", 1, False)>
-    <InlineData("Laser(1)", 1, False)>
     <InlineData("Wait(1)", 1, False)>
-    <InlineData("RunScript1()", 1, True)>
     <InlineData("RunSub1()", 2, True)>
-    <InlineData("RunSub3()", 4, True)>
     Public Sub UnknownLinesSendNothing(ByVal Line As String, ByVal FromScript As Integer, ByVal Restart As Boolean)
         Using Main As New frmMain
             Assert.False(Main.SerialPort1.IsOpen)

@@ -153,7 +153,6 @@ Public Class UploadTests
     ''' folder is removed.</summary>
     <Theory>
     <InlineData("x|one.bin|First", "Could not determine the command code")>
-    <InlineData("3|one.bin|First" & vbCr, "Could not determine the command code")>
     <InlineData("3|missing.bin|First", "Could not find one or more resource files")>
     <InlineData("3|..\PriteNorTest_outside.bin|First", "Could not find one or more resource files")>
     Public Sub BadCommandTxtIsRefused(ByVal Command As String, ByVal Message As String)

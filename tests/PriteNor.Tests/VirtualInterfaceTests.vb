@@ -100,12 +100,12 @@ Public Class VirtualInterfaceTests
     End Function
 
     ''' <summary>frmOTDRVI.ReadFrame refuses a frame and asks for another (C8): no FF marker, a
-    ''' negative length, a length over 320 x 240 x 2, a wrong checksum, data that stops coming.</summary>
+    ''' negative length, a length over 320 x 240 x 2, data that stops coming (a wrong checksum is
+    ''' WindowMirrorsTheScreenAndSendsKeysAndTouches's BADFRAME).</summary>
     <Theory>
     <InlineData("47 00")>
     <InlineData("47 FF 00 00 80 00 00 00")>
     <InlineData("47 FF 00 00 00 02 58 01")>
-    <InlineData("47 FF 00 05 00 00 00 02 FF 01")>
     <InlineData("47 FF 01 00 00 00 00 04 FF 01")>
     Public Sub BadFrameIsRefusedAndAskedForAgain(ByVal Frame As String)
         Using Dir As New TestFolder
