@@ -40,37 +40,6 @@ Public Class FileTreeTests
         Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
     End Sub
 
-    ''' <summary>
-    ''' Answers the next modal dialog as its user would: types Text into its file name box, if
-    ''' given, and clicks the button showing Button (message boxes and file dialogs block otherwise).
-    ''' </summary>
-    Private Shared Sub Answer(ByVal Button As String, Optional ByVal Text As String = Nothing)
-        Dim Tick As New Timer With {.Interval = 300}
-        AddHandler Tick.Tick,
-            Sub()
-                For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToArray
-                    If Not Dialog.Modal Then Continue For
-                    Dim Controls As New List(Of Control)
-                    Dim Walk As Action(Of Control) = Nothing
-                    Walk = Sub(c As Control)
-                               Controls.Add(c)
-                               For Each x As Control In c.Controls
-                                   Walk(x)
-                               Next
-                           End Sub
-                    Walk(Dialog)
-                    Dim Clicked As Button = Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = Button)
-                    If Clicked Is Nothing Then Continue For
-                    Tick.Stop()
-                    If Text IsNot Nothing Then Controls.First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown)).Text = Text
-                    Clicked.PerformClick()
-                    Tick.Dispose()
-                    Exit Sub
-                Next
-            End Sub
-        Tick.Start()
-    End Sub
-
     ''' <summary>An OVXA raw dump (survey section 10): "SOF", 16 samples, then the 1056-byte header.</summary>
     Private Shared Function SofDump(ByVal Name As String) As Byte()
         Dim Data(1095) As Byte
@@ -127,7 +96,7 @@ Public Class FileTreeTests
 
     <Fact>
     Public Sub ContextMenuManagesFilesAndFolders()
-        Using Dir As New TestFolder
+        Using Dir As New TestFolder, Box As New Dialogs
             Directory.CreateDirectory(Dir.Path & "/Sub")
             Dir.Write("a.TRC", Trace)
             Dir.Write("b.TRC", Trace)
@@ -164,7 +133,6 @@ Public Class FileTreeTests
                 Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/m1.TRC", "OTDR/Sub/m2.TRC", "OTDR/z.TRC"}, Listing(Main))
                 ' Delete: several files after the question, then one file.
                 SelectNodes(Main, Dir.Path & "/Sub/m1.TRC", Dir.Path & "/Sub/m2.TRC")
-                Answer("Yes")
                 Main.DeleteToolStripMenuItem1.PerformClick()
                 SelectNodes(Main, Dir.Path & "/z.TRC")
                 Main.DeleteToolStripMenuItem1.PerformClick()
@@ -200,7 +168,7 @@ Public Class FileTreeTests
 
     <Fact>
     Public Sub ScopeImageIsLinkedViewedAndRemoved()
-        Using Dir As New TestFolder
+        Using Dir As New TestFolder, Box As New Dialogs
             Dim TracePath As String = Dir.Write("a.TRC", LoadableTrace)
             Dim Scope1 As String = Bmp(Dir, "SCOPE1.bmp", Color.Red)
             Dim Scope2 As String = Bmp(Dir, "SCOPE2.bmp", Color.Blue)
@@ -210,7 +178,7 @@ Public Class FileTreeTests
                 SelectNodes(Main, TracePath)
                 Main.NodeMouseDoubleClick(Main.TreeView1, New TreeNodeMouseClickEventArgs(Node(Main, TracePath), MouseButtons.Left, 2, 0, 0))
                 ' A click on the scope picture links a chosen bitmap.
-                Answer("Open", Scope1)
+                Box.FileName = Scope1
                 Main.ScopeImage_Click(Main.ScopeImage, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
                 Assert.Equal(Color.Red.ToArgb, CType(Main.ScopeImage.Image, Bitmap).GetPixel(10, 10).ToArgb)
                 Dim ScopeNode As TreeNode = Node(Main, TracePath).Nodes(0)
@@ -219,7 +187,7 @@ Public Class FileTreeTests
                 Main.TreeView1.SelectedNodes.Clear()
                 Main.TreeView1.SelectedNodes.Add(ScopeNode)
                 Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
-                Answer("Open", Scope2)
+                Box.FileName = Scope2
                 Main.ScopeToolStripMenuItem.PerformClick()
                 Main.ViewScopeToolStripMenuItem.PerformClick()
                 Dim View As frmScopeView = PriteNor.My.MyProject.Forms.frmScopeView
@@ -227,7 +195,6 @@ Public Class FileTreeTests
                 View.Close()
                 Assert.Equal(1, Split(File.ReadAllText(TracePath), "[scope]").Length - 1)
                 ' Deleting the node removes the link from the file.
-                Answer("Yes")
                 Main.DeleteToolStripMenuItem1.PerformClick()
                 Assert.Equal(LoadableTrace() & vbCrLf, File.ReadAllText(TracePath))
                 Assert.Empty(Node(Main, TracePath).Nodes)
@@ -309,7 +276,7 @@ Public Class FileTreeTests
 
     <Fact>
     Public Sub RenameToATakenNameIsRefused()
-        Using Dir As New TestFolder
+        Using Dir As New TestFolder, Box As New Dialogs
             Dir.Write("a.TRC", Trace)
             Dir.Write("b.TRC", Trace.Replace("TTI", "OVXA"))
             Dim Main As frmMain = TestApp.Start(Dir.Path)
@@ -318,7 +285,6 @@ Public Class FileTreeTests
                 SelectNodes(Main, Dir.Path & "/a.TRC")
                 Main.RenameToolStripMenuItem.PerformClick()
                 Dim Edit As New NodeLabelEditEventArgs(Node(Main, Dir.Path & "/a.TRC"), "b.TRC")
-                Answer("OK")
                 Main.TreeView1_AfterLabelEdit(Main.TreeView1, Edit)
                 Assert.True(Edit.CancelEdit)
                 Assert.Equal({Trace, Trace.Replace("TTI", "OVXA")}, {File.ReadAllText(Dir.Path & "/a.TRC"), File.ReadAllText(Dir.Path & "/b.TRC")})

@@ -57,47 +57,6 @@ Public Class StandIn
 End Class
 
 ''' <summary>
-''' Answers the modal dialogs the program opens (under Mono they are forms in OpenForms): a
-''' message box gets Answer, a file dialog gets FileName typed and accepted, any other modal form
-''' goes to Other.
-''' </summary>
-Public Class Dialogs
-    Implements IDisposable
-
-    Private WithEvents Tick As New Timer With {.Interval = 200, .Enabled = True}
-    Public Answer As DialogResult = DialogResult.Yes
-    Public Shown As New List(Of String)
-    Public File As FileDialog
-    Public FileName As String
-    Public Other As Action(Of Form)
-
-    Private Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-
-    ''' <summary>Mono's file dialog form: its file name box.</summary>
-    Private Function FileNameBox() As Control
-        Return GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(File)
-    End Function
-
-    Private Sub Tick_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Tick.Tick
-        For Each Box As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If Box.GetType.Name = "MessageBoxForm" Then
-                Shown.Add(Box.Text)
-                Box.DialogResult = Answer
-            ElseIf File IsNot Nothing AndAlso Box.Visible AndAlso FileNameBox().FindForm() Is Box Then
-                FileNameBox().Text = FileName
-                GetType(FileDialog).GetMethod("OnClickOpenSaveButton", Flags).Invoke(File, {Nothing, EventArgs.Empty})
-            ElseIf Other IsNot Nothing AndAlso Box.Modal AndAlso Box.Visible Then
-                Other(Box)
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Tick.Dispose()
-    End Sub
-End Class
-
-''' <summary>
 ''' Jobs 15, 17, 18 and 20: connect, downloads the instrument starts, LTS-1500, debug dump.
 ''' </summary>
 Public Class InstrumentTests
@@ -285,7 +244,6 @@ Public Class InstrumentTests
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Using Instrument As New StandIn("--model lts1500 " & Held(Files))
-                    Box.File = Main.SaveFileDialog1
                     Box.FileName = Path.Combine(Dir.Path, "old.lts")
                     Box.Other = Sub(f)
                                     Dim Pick As frmEnterCOMPort = TryCast(f, frmEnterCOMPort)
@@ -326,7 +284,6 @@ Public Class InstrumentTests
                     Next
                     Dim Debug As frmDebug = PriteNor.My.MyProject.Forms.frmDebug
                     Assert.True(Debug.Visible)
-                    Box.File = Debug.SaveFileDialog1
                     Box.FileName = Path.Combine(Dir.Path, "dump.bin")
                     Debug.Button_DumpDataflash.PerformClick()
                     Assert.True(TestApp.WaitFor(Function() File.Exists(Box.FileName) AndAlso New FileInfo(Box.FileName).Length >= Flash.Length))

@@ -141,7 +141,7 @@ Public Class OtdrTests
                 Assert.Equal("Fail", Main.EventList.Items(0).SubItems(6).Text)
                 Assert.Equal(0.3, PriteNor.My.MySettings.Default.PassFailThreshSplice)
                 Main.TSB_IOR_Box.Text = "1.500"
-                Using New Dialogs With {.Answer = DialogResult.OK}
+                Using New Dialogs
                     Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
                 End Using
                 Assert.Equal("1500", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
@@ -233,7 +233,7 @@ Public Class OtdrTests
             Try
                 Open(Main, "a.TRC")
                 Open(Main, "b.TRC")
-                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                Using Answer As New Dialogs
                     Main.Menu_Features_MacroBend.PerformClick()
                     Assert.Equal({"Results"}, Answer.Shown.ToArray)
                 End Using
@@ -255,7 +255,7 @@ Public Class OtdrTests
                 Assert.Equal("Hide Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
                 Main.Menu_Help_Tutorial.PerformClick()
                 Assert.Equal("Show Dynamic Help Window", Main.Menu_Help_Tutorial.Text)
-                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                Using Answer As New Dialogs
                     Main.Menu_Help_About.PerformClick()
                     Assert.Equal({"About"}, Answer.Shown.ToArray)
                 End Using
@@ -275,7 +275,7 @@ Public Class OtdrTests
             Try
                 Open(Main, "a.TRC")
                 Main.TSB_IOR_Box.Text = Typed
-                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                Using Answer As New Dialogs
                     Invoke(Main, "IORbox_KeyDown", New KeyEventArgs(Keys.Enter))
                     Assert.Equal({"Warning", ""}, Answer.Shown.ToArray)
                 End Using

@@ -37,24 +37,6 @@ Public Class PrintTests
         Return Main
     End Function
 
-    ''' <summary>
-    ''' Answers the next modal dialog (print dialog, preview or message box) from a timer that ticks
-    ''' inside the dialog's own message loop.
-    ''' </summary>
-    Private Shared Sub OnDialog(ByVal Answer As Action(Of Form))
-        Dim Tick As New Timer With {.Interval = 200}
-        AddHandler Tick.Tick, Sub()
-                                  For Each Dialog As Form In Application.OpenForms
-                                      If Dialog.Modal Then
-                                          Tick.Stop()
-                                          Answer(Dialog)
-                                          Exit For
-                                      End If
-                                  Next
-                              End Sub
-        Tick.Start()
-    End Sub
-
     ''' <summary>Takes the printer's place: OK on the print dialog, with the pages kept as images.</summary>
     Private Shared Function PrintToImages(ByVal Main As frmMain, ByVal Pages As PrintController) As Action(Of Form)
         Return Sub(Dialog)
@@ -104,8 +86,9 @@ Public Class PrintTests
                 OtdrTests.Open(Main, "B_1310.TRC")
                 Assert.Equal(2, Main.LoadedTraces.Count)
                 Dim Printed As New ImagePages With {.Main = Main}
-                OnDialog(PrintToImages(Main, Printed))
-                Main.Menu_File_Print.PerformClick()
+                Using New Dialogs With {.Other = PrintToImages(Main, Printed)}
+                    Main.Menu_File_Print.PerformClick()
+                End Using
 
                 ' Page 1: header, thresholds, overview and the event table with its failed splice;
                 ' page 2: the graph, taken from the graph control.
@@ -129,17 +112,18 @@ Public Class PrintTests
                 OtdrTests.Open(Main, "B_1310.TRC")
                 Dim Shown As Integer
                 Dim Printed As New ImagePages With {.Main = Main}
-                OnDialog(Sub(Dialog)
-                             Dim Preview As PrintPreviewDialog = DirectCast(Dialog, PrintPreviewDialog)
-                             AddHandler Preview.Document.PrintPage, Sub() Shown += 1
-                             Preview.PrintPreviewControl.InvalidatePreview()
-                             TestApp.WaitFor(Function() Shown = 2, 10)
-                             ' The preview's print button prints the same document again.
-                             Preview.Document.PrintController = Printed
-                             Preview.Document.Print()
-                             Preview.Close()
-                         End Sub)
-                Main.Menu_File_PrintPreview.PerformClick()
+                Using New Dialogs With {.Other = Sub(Dialog)
+                                                     Dim Preview As PrintPreviewDialog = DirectCast(Dialog, PrintPreviewDialog)
+                                                     AddHandler Preview.Document.PrintPage, Sub() Shown += 1
+                                                     Preview.PrintPreviewControl.InvalidatePreview()
+                                                     TestApp.WaitFor(Function() Shown = 2, 10)
+                                                     ' The preview's print button prints the same document again.
+                                                     Preview.Document.PrintController = Printed
+                                                     Preview.Document.Print()
+                                                     Preview.Close()
+                                                 End Sub}
+                    Main.Menu_File_PrintPreview.PerformClick()
+                End Using
 
                 Assert.Equal(4, Shown)
                 Assert.Equal(2, Printed.Pages.Count)
@@ -160,8 +144,9 @@ Public Class PrintTests
                     Main.TreeView1.SelectedNodes.Add(OtdrTests.NodeOf(Main, Name))
                 Next
                 Dim Printed As New ImagePages With {.Main = Main}
-                OnDialog(PrintToImages(Main, Printed))
-                Main.Menu_File_PrintBatch.PerformClick()
+                Using New Dialogs With {.Other = PrintToImages(Main, Printed)}
+                    Main.Menu_File_PrintBatch.PerformClick()
+                End Using
 
                 Assert.Equal({"a_1550.TRC", "B_1310.TRC", "C_1625.TRC"}, Printed.Names.ToArray)
                 For Each Page As Bitmap In Printed.Pages
@@ -185,14 +170,11 @@ Public Class PrintTests
             Dim Main As frmMain = StartWith(Dir, "a_1550.TRC")
             Try
                 Main.TreeView1.SelectedNodes.Clear()
-                Dim Title As String = Nothing
-                OnDialog(Sub(Dialog)
-                             Title = Dialog.Text
-                             Dialog.Close()
-                         End Sub)
                 Dim Items() As ToolStripMenuItem = {Main.Menu_File_Print, Main.Menu_File_PrintPreview, Main.Menu_File_PrintBatch}
-                Items(Item).PerformClick()
-                Assert.Equal("Error", Title)
+                Using Box As New Dialogs With {.Other = Sub(Dialog) Dialog.Close()}
+                    Items(Item).PerformClick()
+                    Assert.Equal({"Error"}, Box.Shown)
+                End Using
             Finally
                 TestApp.Close(Main)
             End Try

@@ -82,3 +82,66 @@ Public Module TestApp
         PriteNor.My.MyProject.Forms.frmMain = Nothing
     End Sub
 End Module
+
+''' <summary>
+''' Answers the modal dialogs the program opens (under Mono they are forms in OpenForms), from a
+''' timer that ticks inside their message loops: a message box is noted (title in Shown, text in
+''' Messages) and answered Yes, else with its first button; a file dialog gets FileName typed and
+''' Open/Save clicked (again after a complaint); any other modal form goes to Other. The last two
+''' are posted, so that dialogs they open run outside the tick (Mono does not tick inside a tick).
+''' </summary>
+Public Class Dialogs
+    Implements IDisposable
+
+    Public ReadOnly Shown As New List(Of String)
+    Public ReadOnly Messages As New List(Of String)
+    Public FileName As String
+    Public Other As Action(Of Form)
+    Private ReadOnly Busy As New HashSet(Of Form)
+    Private WithEvents Tick As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    Private Shared ReadOnly DialogForm As Type = GetType(CommonDialog).GetNestedType("DialogForm", Flags)
+
+    Private Shared Function Field(ByVal Owner As Object, ByVal Type As Type, ByVal Name As String) As Object
+        Return Type.GetField(Name, Flags).GetValue(Owner)
+    End Function
+
+    Private Sub Tick_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Tick.Tick
+        For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToArray
+            If Box.GetType.Name = "MessageBoxForm" Then
+                Shown.Add(Box.Text)
+                Messages.Add(CStr(Field(Box, Box.GetType, "msgbox_text")))
+                Dim Buttons = CType(Field(Box, Box.GetType, "buttons"), Button()).Where(Function(b) b IsNot Nothing)
+                Dim Answer As Button = If(Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes), Buttons.First)
+                Answer.PerformClick()
+            ElseIf Box.Modal AndAlso Not Busy.Contains(Box) Then
+                Dim File As FileDialog = If(DialogForm.IsInstanceOfType(Box), TryCast(Field(Box, DialogForm, "owner"), FileDialog), Nothing)
+                Dim Act As Action = Nothing
+                If File IsNot Nothing AndAlso FileName IsNot Nothing Then
+                    Dim Typed As String = FileName
+                    Act = Sub()
+                              CType(Field(File, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = Typed
+                              CType(Field(File, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
+                          End Sub
+                ElseIf Other IsNot Nothing Then
+                    Dim Answer As Action(Of Form) = Other
+                    Act = Sub() Answer(Box)
+                End If
+                If Act Is Nothing Then Continue For
+                Busy.Add(Box)
+                Threading.SynchronizationContext.Current.Post(Sub(State)
+                                                                  Try
+                                                                      Act()
+                                                                  Finally
+                                                                      Busy.Remove(Box)
+                                                                  End Try
+                                                              End Sub, Nothing)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Tick.Dispose()
+    End Sub
+End Class

@@ -69,13 +69,13 @@ Public Class TlsScriptTests
 
     <Fact>
     Public Sub SaveAsClearAndLoadKeepTheFourSections()
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim Tls As String = IO.Path.Combine(Dir.Path, "a.tls")
             Dim Main As frmMain = StartOnTls(TestApp.Start(Dir.Path))
             Try
                 Main.TLS_Script_TextBox.Text = "SetPower(1000)" & vbCrLf & "RunSub2()" & vbCrLf
                 Main.TLS_Sub2_TextBox.Text = "NextChannel()" & vbCrLf
-                Answer.File(Main.SaveFileDialog1, Tls)
+                Answer.FileName = Tls
                 Main.Menu_File_SaveScript.PerformClick()
                 Dim Saved As String = File.ReadAllText(Tls)
                 Assert.StartsWith("[script]" & vbCrLf & "SetPower(1000)" & vbCrLf & "RunSub2()" & vbCrLf, Saved)
@@ -83,7 +83,6 @@ Public Class TlsScriptTests
                 Assert.Contains(vbCrLf & "[sub3]" & vbCrLf, Saved)
                 Main.Menu_File_ClearScript.PerformClick()
                 Assert.Equal("", Main.TLS_Script_TextBox.Text & Main.TLS_Sub2_TextBox.Text)
-                Answer.File(Main.OpenFileDialog1, Tls)
                 Main.Menu_File_LoadScript.PerformClick()
                 Assert.Equal("SetPower(1000)" & vbCrLf & "RunSub2()" & vbCrLf, Main.TLS_Script_TextBox.Text)
                 Assert.Equal("NextChannel()" & vbCrLf, Main.TLS_Sub2_TextBox.Text)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports PriteNor
 
 ''' <summary>
@@ -40,7 +39,7 @@ Public Class UploadTests
 
     <Fact>
     Public Sub FirmwareUpgradeSendsTheImageAndItsChecksum()
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim Image As Byte() = RandomBytes(262144)
             Dim Bin As String = Dir.Write("fw.bin", Image)
             Dim Instrument As StandIn = Nothing
@@ -48,7 +47,7 @@ Public Class UploadTests
             Try
                 Main.Menu_Help_7000AFirmwareUpdate.PerformClick()
                 Dim Form = PriteNor.My.MyProject.Forms._7000A_FirmwareUpgradeUI
-                Answer.File(Form.OpenFileDialog1, Bin)
+                Answer.FileName = Bin
                 Form.Button1.PerformClick()
                 Assert.True(WaitFor(Instrument, "kept firmware (method 3)"))
                 Assert.True(Instrument.Said("firmware checksum correct"))
@@ -66,14 +65,14 @@ Public Class UploadTests
     <InlineData("FTE-5100-A")>
     <InlineData("OV4")>
     Public Sub FirmwareOfAnotherSizeIsRefused(ByVal Model As String)
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim Bin As String = Dir.Write("short.bin", RandomBytes(1000))
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Main.Connection.InstrumentModel = Model
                 Dim Form As New _7000A_FirmwareUpgradeUI
                 Form.Show()
-                Answer.File(Form.OpenFileDialog1, Bin)
+                Answer.FileName = Bin
                 Form.Button1.PerformClick()
                 Assert.Contains("Invalid file selected: File size must be exactly 262144 bytes.", Answer.Messages)
                 Form.Close()
@@ -85,7 +84,7 @@ Public Class UploadTests
 
     <Fact>
     Public Sub HelpFileUploadSendsTheFile()
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim Help As Byte() = RandomBytes(3000)
             Dim Hlp As String = Dir.Write("a.hlp", Help)
             Dim Instrument As StandIn = Nothing
@@ -93,7 +92,7 @@ Public Class UploadTests
             Try
                 Main.Menu_Help_Upload.PerformClick()
                 Dim Form = PriteNor.My.MyProject.Forms._7000A_HelpUploadUi
-                Answer.File(Form.OpenFileDialog1, Hlp)
+                Answer.FileName = Hlp
                 Form.Button1.PerformClick()
                 Assert.True(WaitFor(Instrument, "kept help file"))
                 Assert.Equal(Help, Kept(Dir, "help.hlp"))
@@ -119,18 +118,18 @@ Public Class UploadTests
     End Function
 
     ''' <summary>Opens Upload Resource Files (modal) and picks the .zip with Select Resource File.</summary>
-    Public Shared Sub UploadResources(ByVal Main As frmMain, ByVal Answer As DialogAnswerer, ByVal ZipPath As String)
-        Answer.When(Function() PriteNor.My.MyProject.Forms.UploadResourcesUI.Visible,
-                    Sub()
-                        Answer.File(PriteNor.My.MyProject.Forms.UploadResourcesUI.OpenFileDialog1, ZipPath)
-                        PriteNor.My.MyProject.Forms.UploadResourcesUI.Button_Go.PerformClick()
-                    End Sub)
+    Public Shared Sub UploadResources(ByVal Main As frmMain, ByVal Answer As Dialogs, ByVal ZipPath As String)
+        Answer.FileName = ZipPath
+        Answer.Other = Sub(f)
+                           Answer.Other = Nothing
+                           CType(f, UploadResourcesUI).Button_Go.PerformClick()
+                       End Sub
         Main.Menu_Help_LoadResourceFiles.PerformClick()
     End Sub
 
     <Fact>
     Public Sub ResourceFilesUploadSendsEachFileOfCommandTxt()
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim One As Byte() = RandomBytes(600), Two As Byte() = RandomBytes(70000)
             Dim ZipPath As String = Zip(Dir, "3|one.bin|First" & vbCr & "5|sub\two.bin|Second",
                                         New Dictionary(Of String, Byte()) From {{"one.bin", One}, {"sub/two.bin", Two}})
@@ -156,7 +155,7 @@ Public Class UploadTests
     <InlineData("3|missing.bin|First", "Could not find one or more resource files")>
     <InlineData("3|..\PriteNorTest_outside.bin|First", "Could not find one or more resource files")>
     Public Sub BadCommandTxtIsRefused(ByVal Command As String, ByVal Message As String)
-        Using Dir As New TestFolder, Answer As New DialogAnswerer
+        Using Dir As New TestFolder, Answer As New Dialogs
             Dim Outside As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriteNorTest_outside.bin")
             File.WriteAllBytes(Outside, RandomBytes(10))
             Dim ZipPath As String = Zip(Dir, Command, New Dictionary(Of String, Byte()) From {{"one.bin", RandomBytes(10)}})
@@ -173,70 +172,4 @@ Public Class UploadTests
         End Using
     End Sub
 
-End Class
-
-''' <summary>
-''' Answers the modal dialogs the program opens, from a timer that runs inside their message
-''' loops (posted, as Mono does not tick inside a tick): a file dialog given to File gets its
-''' path and Open/Save; steps given to When run once
-''' their condition holds; every message box is recorded and answered Yes or OK.
-''' </summary>
-Public Class DialogAnswerer
-    Implements IDisposable
-
-    Public ReadOnly Messages As New List(Of String)
-    Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Boolean), Action))
-    Private ReadOnly Files As New List(Of KeyValuePair(Of FileDialog, String))
-    Private Accepting As Boolean
-    Private WithEvents Ticker As New Timer With {.Interval = 100, .Enabled = True}
-
-    Private Shared Function Field(ByVal Owner As Object, ByVal Name As String) As Object
-        Return Owner.GetType.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Owner)
-    End Function
-
-    Public Sub [When](ByVal Ready As Func(Of Boolean), ByVal Act As Action)
-        Steps.Enqueue(New KeyValuePair(Of Func(Of Boolean), Action)(Ready, Act))
-    End Sub
-
-    ''' <summary>Mono's file dialog: while its form shows, the path goes into its file name box and
-    ''' Open/Save is clicked (again after a complaint).</summary>
-    Public Sub File(ByVal Dialog As FileDialog, ByVal FilePath As String)
-        Files.Add(New KeyValuePair(Of FileDialog, String)(Dialog, FilePath))
-    End Sub
-
-    Private Shared Function DialogField(ByVal Dialog As FileDialog, ByVal Name As String) As Object
-        Return GetType(FileDialog).GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog)
-    End Function
-
-    Private Sub Accept(ByVal Entry As Object)
-        Dim File = CType(Entry, KeyValuePair(Of FileDialog, String))
-        CType(DialogField(File.Key, "fileNameComboBox"), ComboBox).Text = File.Value
-        CType(DialogField(File.Key, "openSaveButton"), Button).PerformClick()
-        Accepting = False
-    End Sub
-
-    Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
-        For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm" AndAlso f.Visible).ToList
-            Messages.Add(CStr(Field(Box, "msgbox_text")))
-            Dim Buttons = CType(Field(Box, "buttons"), Button()).Where(Function(b) b IsNot Nothing).ToArray
-            Dim Yes = Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes)
-            If Yes IsNot Nothing Then Yes.PerformClick() Else Buttons(0).PerformClick()
-        Next
-        For Each Entry In Files
-            If Not Accepting AndAlso CType(DialogField(Entry.Key, "form"), Form).Visible Then
-                Accepting = True
-                Threading.SynchronizationContext.Current.Post(AddressOf Accept, Entry)
-            End If
-        Next
-        ' Posted, so that dialogs the step opens run outside this tick (Mono does not tick inside it).
-        If Steps.Count > 0 AndAlso Steps.Peek.Key.Invoke() Then Threading.SynchronizationContext.Current.Post(AddressOf Run, Steps.Dequeue().Value)
-    End Sub
-
-    Private Shared Sub Run(ByVal Act As Object)
-        CType(Act, Action).Invoke()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Ticker.Dispose()
-    End Sub
 End Class
