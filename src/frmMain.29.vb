@@ -8,11 +8,12 @@ Partial Public Class frmMain
         Dim m_DbPerKmLoss As String
 
         'Find the real index based on the index from the event table
-        If EventType = 0 Then
-            ' Reflection indices are shifted 2 samples and splice indices 3 samples. Gain and
-            ' other types use the index as passed.
+        If EventType = 0 And FromAnalyze Then
+            ' An index from the analysis is shifted 2 samples for a reflection and 3 for a splice.
+            ' An event that ReAddEvent puts back is at its point already, and gain and other types
+            ' use the index as passed.
             IndexOfEvent = IndexOfEvent + 2
-        ElseIf EventType = 1 Then
+        ElseIf EventType = 1 And FromAnalyze Then
             IndexOfEvent = IndexOfEvent + 3
         End If
 

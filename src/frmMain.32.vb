@@ -219,6 +219,7 @@ Partial Public Class frmMain
     OTDR_Graph.Refresh()
 
     If (LabelDist <> 99999) Then ReAddEvent(ReplacementType, LabelDist)
+    Call UpdateSchematicImage()
   End Sub
 
 
@@ -477,6 +478,7 @@ Partial Public Class frmMain
       GetEventsFromFile()
     End If
 
+    UpdateSchematicImage()
     OTDR_Graph.Refresh()
   End Sub
 

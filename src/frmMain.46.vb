@@ -359,6 +359,7 @@ Partial Public Class frmMain
             RenumberEvents()
             SaveEventTable()
             GetEventsFromFile()
+            UpdateSchematicImage()
             OTDR_Graph.Refresh()
         End If
     End Sub

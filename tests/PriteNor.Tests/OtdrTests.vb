@@ -146,6 +146,9 @@ Public Class OtdrTests
                 End Using
                 Assert.Equal("1500", MyGetParamOf(Main, IO.File.ReadAllText(A), "IOR"))
                 Assert.Equal(0.304 * 1.468 / 1.5, Curve.Points(298).X, 2)
+                ' The reanalysed table shows as on load: the end row "E", the link row kept.
+                Assert.Equal({"1", "E"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(r) r.Text).ToArray)
+                Assert.Equal("Link", Main.LinkList.Items(0).SubItems(6).Text)
             Finally
                 Finish(Main)
             End Try
@@ -157,33 +160,34 @@ Public Class OtdrTests
         Using Dir As New TestFolder
             Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
             Dim Main As frmMain = StartOn(Dir, "a.TRC")
-            Dim Types = Function() MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(","c).Last.Trim).ToArray
+            Dim Rows = Function() MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(l) CInt(l.Split(","c)(0))).Select(Function(l) l.Split(","c)(0) & "," & l.Split(","c).Last.Trim).ToArray
             Try
                 Open(Main, "a.TRC")
                 Dim Add As frmAddEvent = PriteNor.My.MyProject.Forms.frmAddEvent
                 ' The schematic labels the end row "E"; Remove, Add and Modify renumber around it.
                 Assert.Equal("E", Main.EventList.Items(1).Text)
-                Main.EventList.Items(0).Selected = True
-                Main.RemoveEvent.PerformClick()
-                Assert.Equal({"End", "Link"}, Types())
+                ' Each edit puts the splice after the edited event back at its point 298 (rows by point).
                 Main.AddEvent.PerformClick()
-                Add.Location.Text = "0.500"
+                Add.Location.Text = "0.100"
                 Add.cmbEventType.SelectedIndex = 4
                 Add.OK_Button.PerformClick()
-                Assert.Equal({"Ghost", "End", "Link"}, Types())
-                Assert.Equal("E", Main.EventList.Items(1).Text)
+                Assert.Equal({"0,Link", "97,Ghost", "298,Splice", "699,End"}, Rows())
                 Main.EventList.Items(0).Selected = True
                 Main.ModifyEvent.PerformClick()
                 Add = PriteNor.My.MyProject.Forms.frmAddEvent
-                Add.Location.Text = "0.400"
+                Add.Location.Text = "0.050"
                 Add.OK_Button.PerformClick()
-                Assert.StartsWith("392,", MyGetParamOf(Main, IO.File.ReadAllText(A), "EventTable"))
-                Assert.Equal({"Ghost", "End", "Link"}, Types())
+                Assert.Equal({"0,Link", "49,Ghost", "298,Splice", "699,End"}, Rows())
+                Main.EventList.Items(0).Selected = True
+                Main.RemoveEvent.PerformClick()
+                Assert.Equal({"0,Link", "298,Splice", "699,End"}, Rows())
+                Assert.Equal({"1", "E"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(r) r.Text).ToArray)
                 Main.EventList.Items(0).Selected = True
                 Invoke(Main, "EventList_KeyDown", New KeyEventArgs(Keys.Delete))
-                Assert.Equal({"End", "Link"}, Types())
+                Assert.Equal({"0,Link", "699,End"}, Rows())
+                Assert.Equal("E", Main.EventList.Items(0).Text)
                 Main.RefreshAnalysisToolStripMenuItem.PerformClick()
-                Assert.Equal({"Splice", "End", "Link"}, Types())
+                Assert.Equal({"0,Link", "298,Splice", "699,End"}, Rows())
             Finally
                 Finish(Main)
             End Try
