@@ -88,7 +88,8 @@ Public Class clsTelcordiaFile
 
     ''' <summary>
     ''' Fills EventList, EventIndex and LinkList from KeyEvents in the columns that
-    ''' frmMain.SaveEventTable_Telcordia reads back; the "1L" event it writes last is the link.
+    ''' frmMain.SaveEventTable_Telcordia reads back; the "1L" event it writes last is the link,
+    ''' or the End event where a file has no "1L".
     ''' </summary>
     Private Sub LoadEvents(ByVal tf As frmTelcordiaHeader.TelcordiaFile, ByVal UnitFactor As Double)
         Dim Markers(6) As PointPairList
@@ -118,15 +119,23 @@ Public Class clsTelcordiaFile
                 Row.SubItems.Add(FormatNumber(ev.TwoPointLoss / 1000, 3, TriState.True, TriState.False, TriState.False) & "dB")
                 Row.SubItems.Add(If(ev.dBPerKm = 0, "N/A", FormatNumber(ev.dBPerKm / 1000, 3, TriState.True, TriState.False, TriState.False) & "dB"))
 
-                If ev.EventCode(1) = "L"c Then
-                    Row.Text = "E"
-                    Row.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Row, If(ev.PassFail = "P"c, "Pass", "Fail")))
-                    Row.SubItems(3).Text = "N/A"
-                    Row.SubItems.Add("Link")
-                    Row.ImageIndex = 3
-                    .LinkList.Items.Add(Row)
+                ' A file of SR-4731 holds its link as the End event and the end-to-end loss; the
+                ' files this program writes hold it as the "1L" event too.
+                If ev.EventCode(1) = "L"c Or (ev.EventCode(1) = "E"c And Not Array.Exists(tf.KeyEventsBlock.Events, Function(e) e.EventCode(1) = "L"c)) Then
+                    Dim Link As ListViewItem = Row
+                    If ev.EventCode(1) = "E"c Then Link = New ListViewItem(Row.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(x) x.Text).ToArray) With {.UseItemStyleForSubItems = False}
+                    Link.Text = "E"
+                    Link.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Link, If(ev.PassFail = "P"c, "Pass", "Fail")))
+                    Link.SubItems(3).Text = "N/A"
+                    If Link IsNot Row Then
+                        Link.SubItems(4).Text = FormatNumber(tf.KeyEventsBlock.LinkLoss / 1000, 3, TriState.True, TriState.False, TriState.False) & "dB"
+                        Link.SubItems(5).Text = FormatNumber(tf.KeyEventsBlock.LinkLoss / ev.DistanceInKmX1000, 3, TriState.True, TriState.False, TriState.False) & "dB"
+                    End If
+                    Link.SubItems.Add("Link")
+                    Link.ImageIndex = 3
+                    .LinkList.Items.Add(Link)
                     .LinkListEmpty.Visible = False
-                    Continue For
+                    If Link Is Row Then Continue For
                 End If
 
                 If "46".Contains(ev.EventCode(0)) Then
@@ -153,6 +162,8 @@ Public Class clsTelcordiaFile
                 Row.SubItems.Add(Kind)
                 Row.SubItems.Add(If(ev.PassFail = "P"c, "Pass", "Fail"))
                 Row.ImageIndex = Image
+                ' SaveEventTable_Telcordia writes back from it what the row does not show.
+                Row.Tag = ev
                 .EventList.Items.Add(Row)
                 .EventIndex.Add(CInt(ev.DataPointIndex))
                 Dim Point As PointPair = Curve.Points(CInt(ev.DataPointIndex))

@@ -350,13 +350,13 @@ Partial Public Class frmMain
     Dim LossPoints As CurveItem
     LossPoints = OTDR_Graph.GraphPane.CurveList.Item(PrimaryTrace.FilePath)
     Dim ZeroDistance As UInteger
-    ' _NextIndex was taken before rows were removed. It is 0 when the launch event was the last
-    ' row.
+    ' The link now runs from past the launch's dead zone to the end point found above, in the
+    ' link row's 2-point and dB/km columns.
     ZeroDistance = _SelectedDistance + _7000A_GetInitialReflectionDeadzone()
-    Dim LossdBperKm As String = dBperKmLoss(ZeroDistance, _NextIndex)
-    Dim LossdBTwoPoint As String = FormatNumber(LossPoints.Points(ZeroDistance).Y - LossPoints.Points(_NextIndex).Y, 3, TriState.True, TriState.False, TriState.False) & "dB"
-    LinkList.Items(0).SubItems(3).Text = LossdBTwoPoint
-    LinkList.Items(0).SubItems(4).Text = LossdBperKm
+    Dim LossdBperKm As String = dBperKmLoss(ZeroDistance, _EndIndex)
+    Dim LossdBTwoPoint As String = FormatNumber(LossPoints.Points(ZeroDistance).Y - LossPoints.Points(_EndIndex).Y, 3, TriState.True, TriState.False, TriState.False) & "dB"
+    LinkList.Items(0).SubItems(4).Text = LossdBTwoPoint
+    LinkList.Items(0).SubItems(5).Text = LossdBperKm
 
     OTDR_Graph.GraphPane.XAxis.Scale.Min = 0 - dblSelectedDistance
     OTDR_Graph.GraphPane.XAxis.Scale.Max -= dblSelectedDistance
@@ -450,9 +450,9 @@ Partial Public Class frmMain
 
   Public Sub RefreshSpliceLossOnEventTable()
     For uindex As Integer = 0 To EventList.Items.Count - 1
-      ' Rows showing "N/A" keep that text. EventIndexes is read by row position.
+      ' Rows showing "N/A" keep that text. EventIndex is read by row position.
       If EventList.Items(uindex).SubItems(2).Text <> "N/A" Then
-        Dim SpliceLossdB As String = SpliceLoss(EventIndexes(uindex), True)
+        Dim SpliceLossdB As String = SpliceLoss(EventIndex(uindex), True)
 
         EventList.Items(uindex).SubItems(2).Text = SpliceLossdB
       End If

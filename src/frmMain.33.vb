@@ -270,7 +270,9 @@ Partial Public Class frmMain
         If EventTableIndex = EventList.Items.Count Then
             TempValue = Me.LinkList.Items(0).SubItems(2).Text.ToUpper
         Else
-            TempValue = Me.EventList.Items(EventTableIndex).SubItems(1).Text.ToUpper
+            ' A row's point is in EventIndex: its distance, rounded to three decimals, can lie a
+            ' hair past that point.
+            Return CUInt(EventIndex(EventTableIndex))
         End If
 
         ' The suffixes with a space are tested first so the space is removed along with the unit.
@@ -360,9 +362,9 @@ Partial Public Class frmMain
         For i As Integer = 0 To f.KeyEventsBlock.NumberOfEvents - 1
 
             f.KeyEventsBlock.Events(i) = New frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent
-            f.KeyEventsBlock.Events(i).EventNumber = Convert.ToInt16(i)
-            ' Every event gets the same lead-in attenuation coefficient, a "LS" loss technique and
-            ' zeroed marker locations.
+            f.KeyEventsBlock.Events(i).EventNumber = Convert.ToInt16(i + 1)
+            ' A new event gets the lead-in attenuation coefficient of the wavelength, a "LS" loss
+            ' technique and zeroed marker locations.
             f.KeyEventsBlock.Events(i).EventPropagationTime = _7000A_GetEventPropagationTime(i)
             f.KeyEventsBlock.Events(i).AttenuationCoefficientLeadInFiber = _7000A_GetEventAttenuationCoefficient()
             f.KeyEventsBlock.Events(i).EventLoss = _7000A_GetEventLoss(i)
@@ -380,6 +382,24 @@ Partial Public Class frmMain
             f.KeyEventsBlock.Events(i).dBPerKm = _7000A_GetEventdBPerKm(i)
             f.KeyEventsBlock.Events(i).DataPointIndex = _7000A_GetEventDataPointIndex(i)
             f.KeyEventsBlock.Events(i).DistanceInKmX1000 = _7000A_GetEventDistanceInKmX1000(i)
+
+            ' A row read from the file keeps what its text does not hold: times, markers,
+            ' technique, reflectance, the code (unless made a launch or receive), and a loss or
+            ' pass mark shown as N/A.
+            Dim Read As frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent = Nothing
+            If i < Me.EventList.Items.Count Then Read = Me.EventList.Items(i).Tag
+            If Read IsNot Nothing Then
+                With f.KeyEventsBlock.Events(i)
+                    .EventPropagationTime = Read.EventPropagationTime
+                    .AttenuationCoefficientLeadInFiber = Read.AttenuationCoefficientLeadInFiber
+                    .EventReflectance = Read.EventReflectance
+                    .LossMeasurementTechnique = Read.LossMeasurementTechnique
+                    .MarkerLocations = Read.MarkerLocations
+                    If Not "LR".Contains(Me.EventList.Items(i).Text) Then .EventCode = Read.EventCode
+                    If Me.EventList.Items(i).SubItems(2).Text = "N/A" Then .EventLoss = Read.EventLoss
+                    If Me.EventList.Items(i).SubItems(6).Text = "N/A" Then .PassFail = Read.PassFail
+                End With
+            End If
 
         Next
 

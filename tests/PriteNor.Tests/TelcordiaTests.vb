@@ -26,24 +26,30 @@ Public Class TelcordiaTests
         Return ms.ToArray
     End Function
 
-    Private Shared Function Ev(ByVal Code As String, ByVal Loss As Short, ByVal Refl As Integer, ByVal Index As Integer) As Byte()
-        Return Bytes(CShort(0), 0, CShort(0), Loss, Refl, Code.ToCharArray, "LS".ToCharArray, 0, 0, 0, 0, 0, "P"c, Loss, CShort(350), CUInt(Index), Index)
+    Private Shared Function Ev(ByVal Code As String, ByVal Loss As Short, ByVal Refl As Integer, ByVal Index As Integer, Optional ByVal Number As Short = 0) As Byte()
+        Return Bytes(Number, 0, CShort(0), Loss, Refl, Code.ToCharArray, "LS".ToCharArray, 0, 0, 0, 0, 0, "P"c, Loss, CShort(350), CUInt(Index), Index)
     End Function
 
     ''' <summary>
     ''' A .sor of 1000 points 1 m apart (1550 nm, 30 ns, IOR 1.468): 1 dB/km of fibre, a 0.5 dB
-    ''' splice at point 300, the end reflection at 700, and the link event.
+    ''' splice at point 300, the end reflection at 700, and the link event. Standard leaves out
+    ''' the link event, as SR-4731 has none (its End event at 699, a 1.2 dB end-to-end loss), and
+    ''' spaces the points a hair under 1 m.
     ''' </summary>
-    Public Shared Function Sor(Optional ByVal Wavelength As Integer = 1550) As Byte()
+    Public Shared Function Sor(Optional ByVal Wavelength As Integer = 1550, Optional ByVal Standard As Boolean = False) As Byte()
         Dim Data(999) As UShort
         For i As Integer = 0 To 999
             Data(i) = CUShort(If(i < 700, 10000 + i + If(i >= 300, 500, 0), If(i < 706, 5000, 38000)))
         Next
         Dim Blocks As New List(Of Tuple(Of String, Byte()))
         Blocks.Add(Tuple.Create("GenParams", Bytes("GenParams", "EN".ToCharArray, "C1", "F1", CShort(652), CShort(Wavelength), "A", "B", "CC", "BC".ToCharArray, 0, 0, "Op", "Note")))
-        Blocks.Add(Tuple.Create("FxdParams", Bytes("FxdParams", CUInt(1714557600), "km".ToCharArray, CUShort(Wavelength * 10), 0, 0, CUShort(1), CUShort(30), CUInt(979345), CUInt(1000), CUInt(146800),
+        Blocks.Add(Tuple.Create("FxdParams", Bytes("FxdParams", CUInt(1714557600), "km".ToCharArray, CUShort(Wavelength * 10), 0, 0, CUShort(1), CUShort(30), CUInt(If(Standard, 979340, 979345)), CUInt(1000), CUInt(146800),
                                                   CUShort(800), CUInt(4096), CUShort(60), CUInt(97934), 0, 0, CUShort(0), CShort(1000), CUShort(40000), CUShort(0), CUShort(0), CUShort(0), "ST".ToCharArray, New Byte(15) {})))
-        Blocks.Add(Tuple.Create("KeyEvents", Bytes("KeyEvents", CShort(3), Ev("0F9999", 500, 0, 300), Ev("1E9999", 0, -14000, 700), Ev("1L9999", 1200, 0, 700), 0, 0, 0, CUShort(0), 0, 0)))
+        If Standard Then
+            Blocks.Add(Tuple.Create("KeyEvents", Bytes("KeyEvents", CShort(2), Ev("0F9999", 500, 0, 300, 1), Ev("1E9999", 0, -42000, 699, 2), 1200, 0, 0, CUShort(32000), 0, 0)))
+        Else
+            Blocks.Add(Tuple.Create("KeyEvents", Bytes("KeyEvents", CShort(3), Ev("0F9999", 500, 0, 300), Ev("1E9999", 0, -14000, 700), Ev("1L9999", 1200, 0, 700), 0, 0, 0, CUShort(0), 0, 0)))
+        End If
         Blocks.Add(Tuple.Create("DataPts", Bytes("DataPts", CUInt(1000), CShort(1), CUInt(1000), CShort(1000), Data)))
         Dim Entries As New List(Of Object)
         For Each b In Blocks
@@ -188,10 +194,11 @@ Public Class TelcordiaTests
     <Fact>
     Public Sub EventEditsOnSorAreSavedIntoKeyEvents()
         Using Dir As New TestFolder
-            Dim File As String = Dir.Write("a.sor", Sor())
+            Dim File As String = Dir.Write("a.sor", Sor(Standard:=True))
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 Open(Main, "a.sor")
+                ' The link row is read from the End event; Set Launch moves it with the events.
                 Main.EventList.Items(0).Selected = True
                 Main.SetLaunch.PerformClick()
                 Assert.True(IO.File.Exists(File & ".orig"))
@@ -199,7 +206,18 @@ Public Class TelcordiaTests
                 Saved.Load()
                 Assert.Equal(300, Saved.GeneralParamsBlock.UserOffsetDistance)
                 Assert.Equal("6A", Saved.KeyEventsBlock.Events(0).EventCode(0) & Saved.KeyEventsBlock.Events(0).EventCode(1))
-                Assert.Equal(400, Saved.KeyEventsBlock.Events(1).DistanceInKmX1000)
+                ' The End, only moved, is written back as read: its number, code, reflectance, point.
+                With Saved.KeyEventsBlock.Events(1)
+                    Assert.Equal("2 1E9999 -42000 699 399", String.Join(" ", .EventNumber, New String(.EventCode), .EventReflectance, .DataPointIndex, .DistanceInKmX1000))
+                End With
+                Dim Shown = Rows(Main.EventList).Concat(Rows(Main.LinkList)).ToArray
+                Assert.Equal("E|Pass|0.399Km|N/A", String.Join("|", Shown.Last.Split("|"c).Take(4)))
+                Open(Main, "a.sor")
+                Open(Main, "a.sor")
+                Assert.Equal(Shown, Rows(Main.EventList).Concat(Rows(Main.LinkList)).ToArray)
+                ' Refresh Splice Loss measures each row at its own point.
+                Main.RefreshAnalysisToolStripMenuItem.PerformClick()
+                Assert.Equal("0.55 dB", Main.EventList.Items(0).SubItems(2).Text)
 
                 Main.EventList.Items(0).Selected = False
                 Main.EventList.Items(1).Selected = True
