@@ -54,13 +54,13 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
             ' TreeView's root nodes.
             If TargetDirNode.Parent Is Nothing Then
                 For Each clsHeader As TreeNode In frmMain.TreeView1.Nodes
-                    If IO.File.Exists(clsHeader.Name) Then
+                    If IO.File.Exists(clsHeader.Name) And Not clsHeader.Name.ToUpper.EndsWith(".SOR") Then
                         SaveHeader(clsHeader.Name)
                     End If
                 Next
             Else
                 For Each clsHeader As TreeNode In TargetDirNode.Parent.Nodes
-                    If IO.File.Exists(clsHeader.Name) Then
+                    If IO.File.Exists(clsHeader.Name) And Not clsHeader.Name.ToUpper.EndsWith(".SOR") Then
                         SaveHeader(clsHeader.Name)
                     End If
                 Next

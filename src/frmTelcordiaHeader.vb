@@ -107,7 +107,7 @@ Public Class frmTelcordiaHeader
             ' the folder's contents.
             If TempNode.Parent Is Nothing Then
                 For Each node As TreeNode In frmMain.TreeView1.Nodes
-                    If File.Exists(node.Name) Then
+                    If File.Exists(node.Name) And node.Name.ToUpper.EndsWith(".SOR") Then
                         SaveHeader(node.Name)
                     End If
 
@@ -117,7 +117,7 @@ Public Class frmTelcordiaHeader
             End If
 
             For Each node As TreeNode In TempNode.Parent.Nodes
-                If File.Exists(node.Name) Then
+                If File.Exists(node.Name) And node.Name.ToUpper.EndsWith(".SOR") Then
                     SaveHeader(node.Name)
                 End If
 

@@ -198,7 +198,8 @@ Public Class OtdrTests
             Dim Head As Byte() = Text.Encoding.ASCII.GetBytes(Trc(1310, Table) & "[scope]" & vbCrLf)
             Dim A As String = Dir.Write("a.TRC", Head.Concat(Scope).Concat(Text.Encoding.ASCII.GetBytes(vbCrLf & "[/scope]" & vbCrLf)).ToArray)
             Dim B As String = Dir.Write("b.TRC", Trc(1550, Table))
-            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC")
+            Dim C As String = Dir.Write("c.sor", TelcordiaTests.Sor())
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.sor")
             Try
                 Open(Main, "a.TRC")
                 Main.OTDR_Header()
@@ -218,6 +219,8 @@ Public Class OtdrTests
                 End Using
                 Assert.Equal("Ann", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
                 Assert.Equal("ACME", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_Customer"))
+                ' The .sor of the folder is left to the Telcordia header form.
+                Assert.Equal(TelcordiaTests.Sor(), IO.File.ReadAllBytes(C))
             Finally
                 Finish(Main)
             End Try

@@ -165,8 +165,11 @@ Public Class TelcordiaTests
     Public Sub HeaderOnSorSavesGenParams()
         Using Dir As New TestFolder
             Dim File As String = Dir.Write("a.sor", Sor())
+            Dim U As String = Dir.Write("u.sor", Sor())
+            Dim T As String = Dir.Write("t.TRC", Trc())
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
+                NodeOf(Main, "t.TRC")
                 Open(Main, "a.sor")
                 Main.OTDR_Header()
                 Dim Header As frmTelcordiaHeader = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
@@ -179,6 +182,18 @@ Public Class TelcordiaTests
                 Assert.Equal("NEW", Saved.GeneralParamsBlock.CableID)
                 Assert.Equal("F1", Saved.GeneralParamsBlock.FiberID)
                 Assert.Equal(3, Saved.KeyEventsBlock.NumberOfEvents)
+                ' Apply to Directory writes the other .sor, listed after the .TRC, and leaves the .TRC
+                ' to the OTDR header form.
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Header.txtCableId.Text = "DIR"
+                Using New Dialogs
+                    Header.btnApplyToDirectory.PerformClick()
+                End Using
+                Saved = New frmTelcordiaHeader.TelcordiaFile(U)
+                Saved.Load()
+                Assert.Equal("DIR", Saved.GeneralParamsBlock.CableID)
+                Assert.Equal(Trc(), IO.File.ReadAllText(T))
             Finally
                 TestApp.Close(Main)
             End Try
