@@ -166,11 +166,40 @@ Partial Public Class frmMain
         TT_C.Save()
     End Sub
 
+    Public Sub Menu_Features_Bidirectional_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Menu_Features_Bidirectional.Click
+
+        If Me.PrimaryTrace Is Nothing Then
+            MessageBox.Show("No traces are loaded. Please load the two traces to compare to the graph before using bi-directional analysis", _
+                            "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        If Me.LoadedTraces.Count = 1 Then
+            MessageBox.Show("Only one trace is loaded. Please load the two traces to compare to the graph before using bi-directional analysis.", _
+                            "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        If Me.LoadedTraces.Count > 2 Then
+            MessageBox.Show("More than two traces are loaded. Please load only the two traces to compare to the graph before using bi-directional analysis.", _
+                            "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        If Not (LoadedTraces.Item(1).Node.Name.ToUpper.EndsWith("SOR") And LoadedTraces.Item(2).Node.Name.ToUpper.EndsWith("SOR")) Then
+            MessageBox.Show("Bi-directional analysis works on Telcordia SOR files only. Please load two SOR traces to compare to the graph before using bi-directional analysis.", _
+                            "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        Bidirectional_Analysis_Telcordia()
+    End Sub
+
     ''' <summary>
     ''' Builds a result .sor file from two traces. Both must have a Link event at about the same
     ''' distance and the same number of points. Losses of events found in both traces are averaged.
     ''' </summary>
-    Public Sub Bidirectional_Analysis_Telcordia() Handles Menu_Features_Bidirectional.Click
+    Public Sub Bidirectional_Analysis_Telcordia()
         Dim KKey_OffsetFiberStart As Integer
         Dim LinkEventA As frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent
         Dim LinkEventB As frmTelcordiaHeader.TelcordiaFile.TelcordiaKeyEventsBlock.TelcordiaKeyEvent

@@ -200,6 +200,33 @@ Public Class TelcordiaTests
         End Using
     End Sub
 
+    ''' <summary>Bi-directional analysis takes two loaded .sor traces; else it says so and stops.</summary>
+    <Fact>
+    Public Sub BidirectionalWithoutTwoLoadedSorTracesShowsAnError()
+        Using Dir As New TestFolder
+            Dir.Write("a.sor", Sor())
+            Dir.Write("t.TRC", Trc())
+            Dir.Write("u.TRC", Trc())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "a.sor")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "t.TRC")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "a.sor")
+                    Open(Main, "u.TRC")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Assert.Equal({"Error", "Error", "Error", "Error"}, Answer.Shown.ToArray)
+                End Using
+                Assert.Equal(2, Main.LoadedTraces.Count)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EventEditsOnSorAreSavedIntoKeyEvents()
         Using Dir As New TestFolder
