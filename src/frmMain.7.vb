@@ -52,6 +52,16 @@ Partial Public Class frmMain
         Dim result As Object = 1
 
         If Me.PrintDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
+            ' Loaded copies of the files to print are unloaded first: each page loads its file by a
+            ' double-click, which would unload a loaded one.
+            For Each Node As Windows.Forms.TreeNode In BatchPrintNodeList.Values
+                For Each LoadedTrace As TraceFile In Me.LoadedTraces
+                    If Node.Name = LoadedTrace.Node.Name Then
+                        UnloadTraceFromGraph(LoadedTrace)
+                    End If
+                Next
+            Next
+
             ' The form stays disabled and the graph, lists and images stay hidden until Print()
             ' returns. They are restored only after that.
             Me.Enabled = False

@@ -74,7 +74,7 @@ Public Class PrintTests
     End Function
 
     ''' <summary>
-    ''' Draws each page on a page-sized bitmap and notes the tree node selected as the page ends.
+    ''' Draws each page on a page-sized bitmap and notes the company of the header printed on it.
     ''' </summary>
     Private Class ImagePages
         Inherits PrintController
@@ -90,7 +90,7 @@ Public Class PrintTests
         End Function
 
         Public Overrides Sub OnEndPage(ByVal document As PrintDocument, ByVal e As PrintPageEventArgs)
-            Names.Add(Main.TreeView1.SelectedNodes(0).Text)
+            Names.Add(Main.Header.CompanyName)
             e.Graphics.Dispose()
         End Sub
     End Class
@@ -155,6 +155,8 @@ Public Class PrintTests
         Using Dir As New TestFolder
             Dim Main As frmMain = StartWith(Dir, "C_1625.TRC", "a_1550.TRC", "B_1310.TRC")
             Try
+                ' A selected trace that is loaded is unloaded first, so each page loads its own.
+                OtdrTests.Open(Main, "B_1310.TRC")
                 Main.TreeView1.SelectedNodes.Clear()
                 For Each Name As String In {"C_1625.TRC", "B_1310.TRC", "a_1550.TRC"}
                     Main.TreeView1.SelectedNodes.Add(OtdrTests.NodeOf(Main, Name))
@@ -163,7 +165,7 @@ Public Class PrintTests
                 OnDialog(PrintToImages(Main, Printed))
                 Main.Menu_File_PrintBatch.PerformClick()
 
-                Assert.Equal({"a_1550.TRC", "B_1310.TRC", "C_1625.TRC"}, Printed.Names.ToArray)
+                Assert.Equal({"Co a_1550.TRC", "Co B_1310.TRC", "Co C_1625.TRC"}, Printed.Names.ToArray)
                 For Each Page As Bitmap In Printed.Pages
                     Assert.True(RedPixels(Page) > 100)
                 Next
