@@ -191,10 +191,11 @@ Partial Public Class frmMain
 
         Dim oResult As DialogResult
 
+        OSA_PrintDialog.Document = OSA_PrintDocument
         oResult = OSA_PrintDialog.ShowDialog()
 
         If oResult = Windows.Forms.DialogResult.OK Then
-            Dim alGridInformation As ArrayList = New ArrayList
+            OSA_PrintDocument.Print()
         End If
 
     End Sub

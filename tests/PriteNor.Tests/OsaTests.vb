@@ -186,7 +186,7 @@ Public Class OsaTests
     End Sub
 
     <Fact>
-    Public Sub PrintPreviewDocumentDrawsThePage()
+    Public Sub PrintPreviewAndPrintDrawThePage()
         Using Dir As New TestFolder
             Dir.Write("a.osa", Osa())
             Dim Main As frmMain = StartOnOsaTab(Dir, 1)
@@ -198,6 +198,15 @@ Public Class OsaTests
                 Main.OSA_PrintPreviewDialog.Document.PrintController = Preview
                 Main.OSA_PrintPreviewDialog.Document.Print()
                 Assert.Single(Preview.GetPreviewPageInfo())
+                ' File > Print: OK on its dialog prints the same document.
+                Dim Printed As New Drawing.Printing.PreviewPrintController
+                Using New Dialogs With {.Other = Sub(Box)
+                                                     Main.OSA_PrintDocument.PrintController = Printed
+                                                     DirectCast(Box.AcceptButton, Button).PerformClick()
+                                                 End Sub}
+                    Main.Menu_File_Print.PerformClick()
+                End Using
+                Assert.Single(Printed.GetPreviewPageInfo())
             Finally
                 TestApp.Close(Main)
             End Try
