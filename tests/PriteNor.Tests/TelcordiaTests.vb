@@ -169,8 +169,11 @@ Public Class TelcordiaTests
     Public Sub HeaderOnSorSavesGenParams()
         Using Dir As New TestFolder
             Dim File As String = Dir.Write("a.sor", Sor())
+            Dim U As String = Dir.Write("u.sor", Sor())
+            Dim T As String = Dir.Write("t.TRC", Trc())
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
+                NodeOf(Main, "t.TRC")
                 Open(Main, "a.sor")
                 Main.OTDR_Header()
                 Dim Header As frmTelcordiaHeader = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
@@ -183,6 +186,45 @@ Public Class TelcordiaTests
                 Assert.Equal("NEW", Saved.GeneralParamsBlock.CableID)
                 Assert.Equal("F1", Saved.GeneralParamsBlock.FiberID)
                 Assert.Equal(3, Saved.KeyEventsBlock.NumberOfEvents)
+                ' Apply to Directory writes the other .sor, listed after the .TRC, and leaves the .TRC
+                ' to the OTDR header form.
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Header.txtCableId.Text = "DIR"
+                Using New Dialogs
+                    Header.btnApplyToDirectory.PerformClick()
+                End Using
+                Saved = New frmTelcordiaHeader.TelcordiaFile(U)
+                Saved.Load()
+                Assert.Equal("DIR", Saved.GeneralParamsBlock.CableID)
+                Assert.Equal(Trc(), IO.File.ReadAllText(T))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Bi-directional analysis takes two loaded .sor traces; else it says so and stops.</summary>
+    <Fact>
+    Public Sub BidirectionalWithoutTwoLoadedSorTracesShowsAnError()
+        Using Dir As New TestFolder
+            Dir.Write("a.sor", Sor())
+            Dir.Write("t.TRC", Trc())
+            Dir.Write("u.TRC", Trc())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "a.sor")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "t.TRC")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Open(Main, "a.sor")
+                    Open(Main, "u.TRC")
+                    Main.Menu_Features_Bidirectional.PerformClick()
+                    Assert.Equal({"Error", "Error", "Error", "Error"}, Answer.Shown.ToArray)
+                End Using
+                Assert.Equal(2, Main.LoadedTraces.Count)
             Finally
                 TestApp.Close(Main)
             End Try
