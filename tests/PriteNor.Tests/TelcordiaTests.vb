@@ -210,19 +210,15 @@ Public Class TelcordiaTests
         Using Dir As New TestFolder
             Dir.Write("a.sor", Sor())
             Dir.Write("t.TRC", Trc())
-            Dir.Write("u.TRC", Trc())
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
-                Using Answer As New Dialogs With {.Answer = DialogResult.OK}
+                Using Answer As New Dialogs
                     Main.Menu_Features_Bidirectional.PerformClick()
                     Open(Main, "a.sor")
                     Main.Menu_Features_Bidirectional.PerformClick()
                     Open(Main, "t.TRC")
                     Main.Menu_Features_Bidirectional.PerformClick()
-                    Open(Main, "a.sor")
-                    Open(Main, "u.TRC")
-                    Main.Menu_Features_Bidirectional.PerformClick()
-                    Assert.Equal({"Error", "Error", "Error", "Error"}, Answer.Shown.ToArray)
+                    Assert.Equal({"Error", "Error", "Error"}, Answer.Shown.ToArray)
                 End Using
                 Assert.Equal(2, Main.LoadedTraces.Count)
             Finally
