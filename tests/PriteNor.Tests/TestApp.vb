@@ -121,6 +121,17 @@ Public Class Dialogs
                 If File IsNot Nothing AndAlso FileName IsNot Nothing Then
                     Dim Typed As String = FileName
                     Act = Sub()
+                              ' The thumbnails of a folder's images are made on a thread that holds their lock
+                              ' while it waits on this window; Open stops that thread under the lock, and would
+                              ' wait for it for good. It is stopped here first, at a tick where it does not hold the lock.
+                              Dim View As Object = Field(File, GetType(FileDialog), "mwfFileView")
+                              Dim Thumbs As Object = Field(View, View.GetType, "thumbCreator")
+                              If Thumbs IsNot Nothing Then
+                                  Dim Lock As Object = Field(Thumbs, Thumbs.GetType, "lockobject")
+                                  If Not Threading.Monitor.TryEnter(Lock) Then Return
+                                  View.GetType.GetMethod("StopThumbnailCreation", Flags).Invoke(View, Nothing)
+                                  Threading.Monitor.Exit(Lock)
+                              End If
                               CType(Field(File, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = Typed
                               CType(Field(File, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
                           End Sub
