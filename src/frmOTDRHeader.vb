@@ -84,9 +84,9 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
                 frmMain.FindMarkedNodes(node, SelectedFiles)
             Next
             ' Only nodes whose Name is an existing file path are saved, so folder nodes in the
-            ' collection are passed over.
+            ' collection are passed over, and .sor files are left to the Telcordia header form.
             For Each node As TreeNode In SelectedFiles
-                If IO.File.Exists(node.Name) Then
+                If IO.File.Exists(node.Name) And Not node.Name.ToUpper.EndsWith(".SOR") Then
                     SaveHeader(node.Name)
                 End If
             Next

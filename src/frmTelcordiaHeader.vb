@@ -147,10 +147,10 @@ Public Class frmTelcordiaHeader
                 frmMain.FindMarkedNodes(checkedNode, xxx)
             Next
 
-            ' Nodes whose names are not existing files are passed over, so folder nodes in the
-            ' collection are harmless.
+            ' Nodes whose names are not existing .sor files are passed over, so folder nodes and
+            ' files of the OTDR header form in the collection are harmless.
             For Each node As TreeNode In xxx
-                If File.Exists(node.Name) Then
+                If File.Exists(node.Name) And node.Name.ToUpper.EndsWith(".SOR") Then
                     SaveHeader(node.Name)
                 End If
             Next

@@ -223,7 +223,17 @@ Public Class OtdrTests
                 End Using
                 Assert.Equal("Ann", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
                 Assert.Equal("ACME", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_Customer"))
-                ' The .sor of the folder is left to the Telcordia header form.
+                Main.OTDR_Header()
+                Form = PriteNor.My.MyProject.Forms.frmOTDRHeader
+                Form.txtOperator.Text = "Bob"
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "c.sor"))
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "b.TRC"))
+                Using New Dialogs
+                    Form.btnApplyToChecked.PerformClick()
+                End Using
+                Assert.Equal("Bob", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
+                ' The .sor, of the folder and selected, is left to the Telcordia header form.
                 Assert.Equal(TelcordiaTests.Sor(), IO.File.ReadAllBytes(C))
             Finally
                 Finish(Main)

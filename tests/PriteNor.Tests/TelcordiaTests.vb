@@ -197,6 +197,18 @@ Public Class TelcordiaTests
                 Saved = New frmTelcordiaHeader.TelcordiaFile(U)
                 Saved.Load()
                 Assert.Equal("DIR", Saved.GeneralParamsBlock.CableID)
+                ' Apply to Selected passes over a .TRC selected before the .sor too.
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Header.txtCableId.Text = "SEL"
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "t.TRC"))
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "u.sor"))
+                Using New Dialogs
+                    Header.btnApplyToChecked.PerformClick()
+                End Using
+                Saved.Load()
+                Assert.Equal("SEL", Saved.GeneralParamsBlock.CableID)
                 Assert.Equal(Trc(), IO.File.ReadAllText(T))
             Finally
                 TestApp.Close(Main)
