@@ -105,7 +105,7 @@ Partial Public Class frmMain
                 Else
                     PassFailORL = "Pass"
                 End If
-                ORLText = FormatNumber(ORL_Unadjusted, 1)
+                ORLText = FormatNumber(ORL_Unadjusted, 1) & "dB"
             End If
             'splice
         ElseIf EventType = 1 Then

@@ -292,6 +292,14 @@ Public Class TelcordiaTests
                 Open(Main, "a.sor")
                 Assert.Equal("L", Main.EventList.Items(0).Text)
                 Assert.Equal(-0.3, Points(Main)(0).X, 4)
+                ' An added reflection is saved with the reflectance its row shows, -56.9 dB here.
+                Main.AddEvent.PerformClick()
+                AddForm = PriteNor.My.MyProject.Forms.frmAddEvent
+                AddForm.Location.Text = "0.390"
+                AddForm.cmbEventType.SelectedIndex = 0
+                AddForm.OK_Button.PerformClick()
+                Saved.Load()
+                Assert.Equal(-56900, Saved.KeyEventsBlock.Events(2).EventReflectance)
             Finally
                 TestApp.Close(Main)
             End Try
