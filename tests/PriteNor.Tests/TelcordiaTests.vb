@@ -197,6 +197,18 @@ Public Class TelcordiaTests
                 Saved = New frmTelcordiaHeader.TelcordiaFile(U)
                 Saved.Load()
                 Assert.Equal("DIR", Saved.GeneralParamsBlock.CableID)
+                ' Apply to Selected passes over a .TRC selected before the .sor too.
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Header.txtCableId.Text = "SEL"
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "t.TRC"))
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "u.sor"))
+                Using New Dialogs
+                    Header.btnApplyToChecked.PerformClick()
+                End Using
+                Saved.Load()
+                Assert.Equal("SEL", Saved.GeneralParamsBlock.CableID)
                 Assert.Equal(Trc(), IO.File.ReadAllText(T))
             Finally
                 TestApp.Close(Main)
@@ -280,6 +292,14 @@ Public Class TelcordiaTests
                 Open(Main, "a.sor")
                 Assert.Equal("L", Main.EventList.Items(0).Text)
                 Assert.Equal(-0.3, Points(Main)(0).X, 4)
+                ' An added reflection is saved with the reflectance its row shows, -56.9 dB here.
+                Main.AddEvent.PerformClick()
+                AddForm = PriteNor.My.MyProject.Forms.frmAddEvent
+                AddForm.Location.Text = "0.390"
+                AddForm.cmbEventType.SelectedIndex = 0
+                AddForm.OK_Button.PerformClick()
+                Saved.Load()
+                Assert.Equal(-56900, Saved.KeyEventsBlock.Events(2).EventReflectance)
             Finally
                 TestApp.Close(Main)
             End Try
