@@ -62,8 +62,10 @@ Public Class clsPrintOTDRBatch
         Dim TreeNode As TreeNode = CType(My.Forms.frmMain.BatchPrintNodeList.GetByIndex(PageNum - 1), TreeNode)
         My.Forms.frmMain.TreeView1.SelectedNodes.Clear()
         My.Forms.frmMain.TreeView1.SelectedNodes.Add(TreeNode)
-        ' Selecting the node and loading it makes CreatePageImage draw this result.
+        ' Loading the node, then selecting it as a click in the tree does, makes CreatePageImage
+        ' draw this result: beside another loaded trace, loading alone leaves that one primary.
         My.Forms.frmMain.OTDR_TreeViewDoubleClick()
+        My.Forms.frmMain.OTDR_TreeView_NodeSelect()
         ' 816 x 1056 keeps an 8.5 : 11 ratio. DrawImage stretches it to the margin box, so another
         ' ratio would distort the page.
         Dim PrintImage As New Bitmap(816, 1056, Imaging.PixelFormat.Format24bppRgb)

@@ -45,12 +45,12 @@ Public Class PrintTests
                End Sub
     End Function
 
-    ''' <summary>Red marks the primary trace's curve and the failed splice row.</summary>
-    Private Shared Function RedPixels(ByVal Image As Bitmap) As Integer
+    ''' <summary>Red marks the first trace's curve and the failed splice row; blue the second trace's curve.</summary>
+    Private Shared Function RedPixels(ByVal Image As Bitmap, Optional ByVal Blue As Boolean = False) As Integer
         For x As Integer = 0 To Image.Width - 1 Step 2
             For y As Integer = 0 To Image.Height - 1 Step 2
                 Dim c As Color = Image.GetPixel(x, y)
-                If c.R > 200 And c.G < 90 And c.B < 90 Then RedPixels += 1
+                If If(Blue, c.B, c.R) > 200 And c.G < 90 And If(Blue, c.R, c.B) < 90 Then RedPixels += 1
             Next
         Next
     End Function
@@ -137,9 +137,12 @@ Public Class PrintTests
     <Fact>
     Public Sub PrintBatchPrintsOnePagePerSelectedTraceInPathOrder()
         Using Dir As New TestFolder
-            Dim Main As frmMain = StartWith(Dir, "C_1625.TRC", "a_1550.TRC", "B_1310.TRC")
+            Dim Main As frmMain = StartWith(Dir, "C_1625.TRC", "a_1550.TRC", "B_1310.TRC", "Z.TRC")
             Try
-                ' A selected trace that is loaded is unloaded first, so each page loads its own.
+                ' A selected trace that is loaded is unloaded first, so each page loads its own; Z,
+                ' loaded first and not selected, stays: each page's curve is the second (blue) one,
+                ' drawn over Z's, and Z is primary again after the batch.
+                OtdrTests.Open(Main, "Z.TRC")
                 OtdrTests.Open(Main, "B_1310.TRC")
                 Main.TreeView1.SelectedNodes.Clear()
                 For Each Name As String In {"C_1625.TRC", "B_1310.TRC", "a_1550.TRC"}
@@ -152,10 +155,11 @@ Public Class PrintTests
 
                 Assert.Equal({"Co a_1550.TRC", "Co B_1310.TRC", "Co C_1625.TRC"}, Printed.Names.ToArray)
                 For Each Page As Bitmap In Printed.Pages
-                    Assert.True(RedPixels(Page) > 100)
+                    Assert.True(RedPixels(Page, Blue:=True) > 100)
                 Next
                 ' Each trace is unloaded again after its page.
-                Assert.Equal(0, Main.LoadedTraces.Count)
+                Assert.Equal(1, Main.LoadedTraces.Count)
+                Assert.Equal("Z.TRC", Main.PrimaryTrace.Node.Text)
             Finally
                 TestApp.Close(Main)
             End Try
