@@ -191,6 +191,10 @@ Partial Public Class frmMain
 
         Dim oResult As DialogResult
 
+        ' Under Mono the print dialog wraps the controller it finds on the document, and a preview
+        ' leaves its own there (the job would go to it): each print starts from the printer's one,
+        ' as a new document has.
+        OSA_PrintDocument.PrintController = New Printing.StandardPrintController
         OSA_PrintDialog.Document = OSA_PrintDocument
         oResult = OSA_PrintDialog.ShowDialog()
 
@@ -204,6 +208,9 @@ Partial Public Class frmMain
 
         Try
 
+            ' Under Mono the preview draws into its own controller only if the document's is not the
+            ' print dialog's wrapper, which it would print to the printer with.
+            OSA_PrintDocument.PrintController = New Printing.StandardPrintController
             OSA_PrintPreviewDialog.ShowDialog()
 
         Catch ex As Exception

@@ -192,21 +192,33 @@ Public Class OsaTests
             Dim Main As frmMain = StartOnOsaTab(Dir, 1)
             Try
                 SelectFile(Main, 1, "a.osa")
-                ' OSA_PrintPreview shows this document in a modal dialog; it is drawn here as that
-                ' dialog draws it.
-                Dim Preview As New Drawing.Printing.PreviewPrintController
-                Main.OSA_PrintPreviewDialog.Document.PrintController = Preview
-                Main.OSA_PrintPreviewDialog.Document.Print()
-                Assert.Single(Preview.GetPreviewPageInfo())
-                ' File > Print: OK on its dialog prints the same document.
-                Dim Printed As New Drawing.Printing.PreviewPrintController
-                Using New Dialogs With {.Other = Sub(Box)
-                                                     Main.OSA_PrintDocument.PrintController = Printed
+                Dim Drawn, Before As Integer
+                AddHandler Main.OSA_PrintDocument.PrintPage, Sub() Drawn += 1
+                ' "Print to file" on the print dialog takes the printer's place: Mono then asks for a
+                ' file and writes the job's PostScript there instead of handing it to CUPS.
+                Dim Job As String = Path.Combine(Dir.Path, "job.ps")
+                Using New Dialogs With {.FileName = Job,
+                                        .Other = Sub(Box)
+                                                     If TypeOf Box Is PrintPreviewDialog Then
+                                                         ' Asked again at each tick until the page is drawn.
+                                                         If Drawn > Before Then Box.Close()
+                                                         Return
+                                                     End If
+                                                     CType(GetType(PrintDialog).GetField("chkbox_print", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Main.OSA_PrintDialog), CheckBox).Checked = True
                                                      DirectCast(Box.AcceptButton, Button).PerformClick()
                                                  End Sub}
-                    Main.Menu_File_Print.PerformClick()
+                    ' The one document in both orders, each twice: the preview draws the page and
+                    ' prints nothing, Print makes one job.
+                    For i As Integer = 1 To 2
+                        Before = Drawn
+                        Main.Menu_File_PrintPreview.PerformClick()
+                        Assert.True(Drawn > Before)
+                        Assert.False(File.Exists(Job))
+                        Main.Menu_File_Print.PerformClick()
+                        Assert.Contains("%%Pages: 1" & vbLf, File.ReadAllText(Job))
+                        File.Delete(Job)
+                    Next
                 End Using
-                Assert.Single(Printed.GetPreviewPageInfo())
             Finally
                 TestApp.Close(Main)
             End Try
