@@ -361,10 +361,10 @@ Partial Public Class frmMain
                         Dim CompassRed As New Bitmap(ImageListRed.Images(0))
                         CompassRed.SetResolution(600, 600)
                         g.DrawImage(CompassRed, LeftMargin + 5, TopMargin + 2)
-                        ' Any other type text is taken as a numeric reflectance with leading or
-                        ' trailing '>' removed. For example, ">-35" gives -35. Text that is not
-                        ' numeric makes CDbl throw.
-                        RefLoss = CDbl(EventList.Items(eventNum).SubItems(5).Text.Trim(">"c))
+                        ' Any other type text is taken as a numeric reflectance with its "dB" unit
+                        ' and leading or trailing '>' removed. For example, "-43.7 dB" gives -43.7,
+                        ' "-45.000dB" -45 and ">-35" -35. Text that is not numeric makes CDbl throw.
+                        RefLoss = CDbl(EventList.Items(eventNum).SubItems(5).Text.Replace("dB", "").Trim(">"c))
 
                     End If
 

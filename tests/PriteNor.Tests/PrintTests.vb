@@ -10,8 +10,9 @@ Imports PriteNor
 Public Class PrintTests
 
     ''' <summary>
-    ''' A TTI .TRC of a fibre falling 8 per point, with a 0.6 dB splice at point 400 and a reflective
-    ''' end at 700, then noise. It has no [EventTable], so loading analyses it.
+    ''' A TTI .TRC of a fibre falling 8 per point, with a reflection at point 200 (its row "-54.5 dB"),
+    ''' a 0.6 dB splice at 400 and a reflective end at 700, then noise. It has no [EventTable], so
+    ''' loading analyses it.
     ''' </summary>
     Private Shared Function Trace(ByVal Name As String) As String
         Dim Text As New System.Text.StringBuilder("[TTI Trace File]" & vbCrLf)
@@ -22,7 +23,7 @@ Public Class PrintTests
         Next
         Text.Append("[TraceData]" & vbCrLf)
         For i As Integer = 0 To 999
-            Text.Append(If(i < 700, 25000 - i * 8 - If(i >= 400, 600, 0) + If(i >= 697, 8000, 0), 1700 + (i * 37) Mod 600) & vbCrLf)
+            Text.Append(If(i < 700, 25000 - i * 8 - If(i >= 400, 600, 0) + If(i >= 697, 8000, 0) + If(i >= 200 And i < 203, 5000, 0), 1700 + (i * 37) Mod 600) & vbCrLf)
         Next
         Text.Append("[/TraceData]" & vbCrLf & "[Header_CompanyName]" & vbCrLf & "Co " & Name & vbCrLf & "[/Header_CompanyName]" & vbCrLf)
         Return Text.ToString
@@ -144,6 +145,8 @@ Public Class PrintTests
                 ' drawn over Z's, and Z is primary again after the batch.
                 OtdrTests.Open(Main, "Z.TRC")
                 OtdrTests.Open(Main, "B_1310.TRC")
+                ' Each page's table has a reflection row that carries its unit, as Z's does.
+                Assert.Equal("-54.5 dB", Main.EventList.Items(0).SubItems(5).Text)
                 Main.TreeView1.SelectedNodes.Clear()
                 For Each Name As String In {"C_1625.TRC", "B_1310.TRC", "a_1550.TRC"}
                     Main.TreeView1.SelectedNodes.Add(OtdrTests.NodeOf(Main, Name))
