@@ -239,6 +239,11 @@ Partial Public Class frmMain
                     End If
                 Next
 
+                ' As when macros are added, the first link-table entry is appended before saving.
+                If Me.PrimaryTrace.LinkTable.Count > 0 Then
+                    NewEventTable.Add(Me.PrimaryTrace.LinkTable.Item(1))
+                End If
+
                 Me.PrimaryTrace.EventTable = NewEventTable
 
                 SaveEventTable()

@@ -246,6 +246,19 @@ Public Class OtdrTests
                 End Using
                 Assert.Contains("+0.6", MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
                 Assert.Contains("Macro", Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text))
+                ' A second run answered Yes removes the macros; the Link row stays in the file and on screen.
+                Using Answer As New Dialogs
+                    Main.Menu_Features_MacroBend.PerformClick()
+                    Assert.Equal({"Warning"}, Answer.Shown.ToArray)
+                End Using
+                Assert.Equal(Table.Replace("0.50 dB", "0.90 dB") & vbCr, MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
+                Assert.Equal({"E"}, Main.LinkList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                ' Reopened alone, the trace shows the End as "E" again, beside its link.
+                Open(Main, "b.TRC")
+                Open(Main, "a.TRC")
+                Open(Main, "a.TRC")
+                Assert.Equal({"1 Splice", "E End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & " " & i.SubItems(5).Text))
+                Assert.Equal({"E"}, Main.LinkList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
             Finally
                 Finish(Main)
             End Try
