@@ -139,18 +139,18 @@ Partial Public Class frmMain
         Dim SelectedNode As TreeNode = Nodes(0)
         Dim RootNode As TreeNode = GetRootNode(SelectedNode)
         If RootNode.Text = "OTDR Files" And Tab_Control.SelectedIndex = 0 Then
-            TreeView1.SelectedNodes.Add(NewNode)
+            TreeView1.SelectedNodes.Add(SelectedNode)
             TreeView1.Nodes(0).Expand()
-            NewNode.EnsureVisible()
+            SelectedNode.EnsureVisible()
         End If
         If RootNode.Text = "OSA Files" And Tab_Control.SelectedIndex = 1 Then
-            TreeView1.SelectedNodes.Add(NewNode)
+            TreeView1.SelectedNodes.Add(SelectedNode)
             TreeView1.Nodes(1).Expand()
-            NewNode.EnsureVisible()
+            SelectedNode.EnsureVisible()
         End If
         If RootNode.Text = "LTS Files" And Tab_Control.SelectedIndex = 3 Then
             TreeView1.Nodes(2).Expand()
-            NewNode.EnsureVisible()
+            SelectedNode.EnsureVisible()
         End If
         SaveTreeView("FileListSave.xml")
     End Sub

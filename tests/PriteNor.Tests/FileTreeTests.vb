@@ -114,19 +114,23 @@ Public Class FileTreeTests
             Dim Main As frmMain = TestApp.Start(Dir.Path)
             Try
                 TestApp.WaitFor(Function() Listing(Main).Length = 5)
-                SelectNodes(Main, Dir.Path & "/a.TRC")
+                SelectNodes(Main, Dir.Path & "/Sub/c1.TRC")
                 Main.NewFolderToolStripMenuItem.PerformClick()
+                ' The tree's new node is the one selected entry, scrolled into view.
+                Dim Made As TreeNode = Node(Main, Dir.Path & "/Sub/New Folder")
+                Assert.Equal({Made}, Main.TreeView1.SelectedNodes.Cast(Of TreeNode))
+                Assert.True(Made.IsVisible)
                 ' Copy a.TRC into the new folder, cut b.TRC into Sub.
                 SelectNodes(Main, Dir.Path & "/a.TRC")
                 Main.CopyToolStripMenuItem.PerformClick()
-                SelectNodes(Main, Dir.Path & "/New Folder")
+                SelectNodes(Main, Dir.Path & "/Sub/New Folder")
                 Main.PasteToolStripMenuItem.PerformClick()
                 SelectNodes(Main, Dir.Path & "/b.TRC")
                 Main.CutToolStripMenuItem.PerformClick()
                 SelectNodes(Main, Dir.Path & "/Sub")
                 Main.PasteToolStripMenuItem.PerformClick()
                 TestApp.WaitFor(Function() Listing(Main).Length = 7)
-                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/c1.TRC", "OTDR/Sub/c2.TRC", "OTDR/a.TRC"}, Listing(Main))
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/New Folder", "OTDR/Sub/New Folder/a.TRC", "OTDR/Sub/b.TRC", "OTDR/Sub/c1.TRC", "OTDR/Sub/c2.TRC", "OTDR/a.TRC"}, Listing(Main))
                 ' Rename: in place for one node, frmMassRename for several.
                 SelectNodes(Main, Dir.Path & "/a.TRC")
                 Main.RenameToolStripMenuItem.PerformClick()
@@ -142,7 +146,7 @@ Public Class FileTreeTests
                 Mass.btnOK.PerformClick()
                 Assert.Equal(Before, Box.Shown.Count)
                 TestApp.WaitFor(Function() Listing(Main).Contains("OTDR/Sub/m2.TRC"))
-                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC", "OTDR/Sub/m1.TRC", "OTDR/Sub/m2.TRC", "OTDR/z.TRC"}, Listing(Main))
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/New Folder", "OTDR/Sub/New Folder/a.TRC", "OTDR/Sub/b.TRC", "OTDR/Sub/m1.TRC", "OTDR/Sub/m2.TRC", "OTDR/z.TRC"}, Listing(Main))
                 ' Locate on Disk starts Explorer (its stand-in, stubs/explorer, on the PATH).
                 SelectNodes(Main, Dir.Path & "/Sub")
                 Main.LocateOnDiskToolStripMenuItem.PerformClick()
@@ -152,7 +156,7 @@ Public Class FileTreeTests
                 SelectNodes(Main, Dir.Path & "/z.TRC")
                 Main.DeleteToolStripMenuItem1.PerformClick()
                 TestApp.WaitFor(Function() Listing(Main).Length = 4)
-                Assert.Equal({"OTDR/New Folder", "OTDR/New Folder/a.TRC", "OTDR/Sub", "OTDR/Sub/b.TRC"}, Listing(Main))
+                Assert.Equal({"OTDR/Sub", "OTDR/Sub/New Folder", "OTDR/Sub/New Folder/a.TRC", "OTDR/Sub/b.TRC"}, Listing(Main))
                 Assert.Equal(3, Directory.GetFiles(Dir.Path, "*.TRC", SearchOption.AllDirectories).Length + 1)
             Finally
                 TestApp.Close(Main)
