@@ -248,6 +248,7 @@ Partial Public Class frmMain
 
                 SaveEventTable()
                 GetEventsFromFile()
+                UpdateSchematicImage()
 
                 DeletingEvents = False
 

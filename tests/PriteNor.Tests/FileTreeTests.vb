@@ -187,7 +187,7 @@ Public Class FileTreeTests
                 ' One click on a loaded trace makes it primary.
                 Click(Main, Node(Main, B))
                 Assert.Equal(B, Main.PrimaryTrace.FilePath)
-                ' New Folder selects its node besides b; a click on b selects b alone.
+                ' New Folder selects its new node; a click on b selects b alone.
                 Main.NewFolderToolStripMenuItem.PerformClick()
                 Click(Main, Node(Main, B))
                 Assert.Equal({Node(Main, B)}, Main.TreeView1.SelectedNodes.Cast(Of TreeNode))

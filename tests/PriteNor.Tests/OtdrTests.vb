@@ -255,18 +255,13 @@ Public Class OtdrTests
                     Assert.Equal({"Results"}, Answer.Shown.ToArray)
                 End Using
                 Assert.Contains("+0.6", MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
-                Assert.Contains("Macro", Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text))
-                ' A second run answered Yes removes the macros; the Link row stays in the file and on screen.
+                Assert.Equal({"1 Macro", "2 Splice", "E End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & " " & i.SubItems(5).Text))
+                ' A second run answered Yes removes the macros; the Link row stays in the file and on screen, and the End is "E".
                 Using Answer As New Dialogs
                     Main.Menu_Features_MacroBend.PerformClick()
                     Assert.Equal({"Warning"}, Answer.Shown.ToArray)
                 End Using
                 Assert.Equal(Table.Replace("0.50 dB", "0.90 dB") & vbCr, MyGetParamOf(Main, IO.File.ReadAllText(Long1550), "EventTable"))
-                Assert.Equal({"E"}, Main.LinkList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-                ' Reopened alone, the trace shows the End as "E" again, beside its link.
-                Open(Main, "b.TRC")
-                Open(Main, "a.TRC")
-                Open(Main, "a.TRC")
                 Assert.Equal({"1 Splice", "E End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & " " & i.SubItems(5).Text))
                 Assert.Equal({"E"}, Main.LinkList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
             Finally
