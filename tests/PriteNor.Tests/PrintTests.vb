@@ -46,12 +46,12 @@ Public Class PrintTests
                End Sub
     End Function
 
-    ''' <summary>Red marks the first trace's curve and the failed splice row; blue the second trace's curve.</summary>
-    Private Shared Function RedPixels(ByVal Image As Bitmap, Optional ByVal Blue As Boolean = False) As Integer
+    ''' <summary>Counts red pixels (the first trace's curve and the failed splice row), or with Blue the blue ones (the second trace's curve).</summary>
+    Private Shared Function ColouredPixels(ByVal Image As Bitmap, Optional ByVal Blue As Boolean = False) As Integer
         For x As Integer = 0 To Image.Width - 1 Step 2
             For y As Integer = 0 To Image.Height - 1 Step 2
                 Dim c As Color = Image.GetPixel(x, y)
-                If If(Blue, c.B, c.R) > 200 And c.G < 90 And If(Blue, c.R, c.B) < 90 Then RedPixels += 1
+                If If(Blue, c.B, c.R) > 200 And c.G < 90 And If(Blue, c.R, c.B) < 90 Then ColouredPixels += 1
             Next
         Next
     End Function
@@ -96,8 +96,8 @@ Public Class PrintTests
                 Assert.Equal(2, Printed.Pages.Count)
                 ' The first trace loaded stays the primary one.
                 Assert.Equal("Co a_1550.TRC", Main.Header.CompanyName)
-                Assert.True(RedPixels(Printed.Pages(0)) > 10)
-                Assert.True(RedPixels(Printed.Pages(1)) > 100)
+                Assert.True(ColouredPixels(Printed.Pages(0)) > 10)
+                Assert.True(ColouredPixels(Printed.Pages(1)) > 100)
             Finally
                 TestApp.Close(Main)
             End Try
@@ -128,7 +128,7 @@ Public Class PrintTests
 
                 Assert.Equal(4, Shown)
                 Assert.Equal(2, Printed.Pages.Count)
-                Assert.True(RedPixels(Printed.Pages(1)) > 100)
+                Assert.True(ColouredPixels(Printed.Pages(1)) > 100)
             Finally
                 TestApp.Close(Main)
             End Try
@@ -158,7 +158,7 @@ Public Class PrintTests
 
                 Assert.Equal({"Co a_1550.TRC", "Co B_1310.TRC", "Co C_1625.TRC"}, Printed.Names.ToArray)
                 For Each Page As Bitmap In Printed.Pages
-                    Assert.True(RedPixels(Page, Blue:=True) > 100)
+                    Assert.True(ColouredPixels(Page, Blue:=True) > 100)
                 Next
                 ' Each trace is unloaded again after its page.
                 Assert.Equal(1, Main.LoadedTraces.Count)
