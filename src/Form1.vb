@@ -178,6 +178,7 @@ Public Class HeaderClass
         Me.Description = ""
         Me.Company = ""
         Me.TestDate = ""
+        Me.Customer = ""
         Me.Serial = ""
         Me.Model = ""
         Me.OperatorName = ""
