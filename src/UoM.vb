@@ -47,7 +47,7 @@ Public Class UoM
                 Next
             End If
         Next
-        frmMain.EventList.Columns(4).Text = "dB/" & "Kf" & " Loss"
+        frmMain.EventList.Columns(4).Text = "dB/" & If(CInt(NewUoM) = KILOMETERS, "Km", If(CInt(NewUoM) = MILES, "Mi", "Kf")) & " Loss"
         ' All three are cleared first so only the new unit stays checked.
         frmMain.TSB_Unit_Km.Checked = False
         frmMain.TSB_Unit_Kf.Checked = False
