@@ -46,6 +46,7 @@ Public Class UploadResourcesUI
         ' On failure ExtractResourceArchive has already removed its temp folder, so nothing is
         ' left to delete here.
         If ExtractResourceArchive(ZipFilePath) = False Then
+            Button_Go.Enabled = True
             Exit Sub
         End If
 
@@ -86,7 +87,13 @@ Public Class UploadResourcesUI
 
             ' 75 is the only reply accepted after a file.
             If designatorByte <> 75 Then
+                Try
+                    Directory.Delete(TempDirectoryPath, True)
+                Catch ex As Exception
+                    MessageBox.Show("Could not delete temporary directory:" & Chr(13) & Chr(10) & TempDirectoryPath & Chr(13) & Chr(10) & "Please delete it manually.", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                End Try
                 Me.Close()
+                Exit Sub
             End If
 
         Next
@@ -198,6 +205,10 @@ Public Class UploadResourcesUI
         Array.Resize(FilesToUpload, NumberOfFilesToUpload)
         For i = 0 To NumberOfFilesToUpload - 1
             fileStringArray2 = fileStringArray(i).Split(Chr(124))
+            If fileStringArray2.Length < 3 Then
+                MessageBox.Show("One or more lines of the command file are not in the expected format.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return False
+            End If
             FilesToUpload(i) = New FileToUploadClass
 
             Try
@@ -206,6 +217,11 @@ Public Class UploadResourcesUI
                 MessageBox.Show("Could not determine the command code for one or more of the commands listed in the command file. Failed to convert command ID String to Integer.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End Try
+
+            If intValue < 0 OrElse intValue > 255 Then
+                MessageBox.Show("One or more command codes listed in the command file are outside the range 0 to 255.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return False
+            End If
 
             FilesToUpload(i).command = intValue
             FilesToUpload(i).path = folderPath & "\" & fileStringArray2(1)
