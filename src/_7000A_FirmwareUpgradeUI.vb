@@ -213,6 +213,10 @@ Public Class _7000A_FirmwareUpgradeUI
 
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             data = System.IO.File.ReadAllBytes(OpenFileDialog1.FileName)
+            If data.Length < 262144 Then
+                MessageBox.Show("Invalid file selected: File size must be at least 262144 bytes.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
 
             'To start the upgrade cmd.write(5) to unit then should answer with cmd.read() returning 75
             System.Threading.Thread.Sleep(100)
@@ -281,7 +285,7 @@ Public Class _7000A_FirmwareUpgradeUI
                 Me.ProgressBar1.Refresh()
 
 
-                ' No file-size check is made, so reads assume at least 262144 bytes: 248 blocks of
+                ' The file size was checked above, so reads assume at least 262144 bytes: 248 blocks of
                 ' 1056, then one of 256.
                 index = index + bufferSize
 
