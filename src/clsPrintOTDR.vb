@@ -87,6 +87,7 @@ Public Class clsPrintOTDR
         TraceData = sr.ReadToEnd
         sr.Close()
 
+        HasLTSData = False
         If TraceData.IndexOf("[LTS]") > 0 Then
             HasLTSData = True
         End If
@@ -324,6 +325,8 @@ Public Class clsPrintOTDR
                     xCoordinateOfSchematicImage = xCoordinateOfSchematicImage + SnipWidth
                     'Shift down by height of previous image +10 to give the image a 10 pixel buffer
                     TopMargin = TopMargin + tempBitmap.Height + 10
+                    tempGraphics.Dispose()
+                    tempBitmap.Dispose()
 
                 End If
 
@@ -458,7 +461,7 @@ Public Class clsPrintOTDR
         ' Starts one box above TopMargin.
         Dim StartY As Integer = TopMargin - BoxHeight
 
-        If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing And Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
+        If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing AndAlso Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
 
             Dim MyImage As Image = Bitmap.FromStream(frmMain.PrimaryTrace.ScopeImageStream)
             Dim MyImageW, MyImageH As Int32
@@ -476,20 +479,24 @@ Public Class clsPrintOTDR
                 Dim srcImage As Bitmap = New Bitmap(240, 220)
                 Dim tempg As Graphics = Graphics.FromImage(srcImage)
                 tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
+                tempg.Dispose()
                 Dim MyImage2 As Image
-                MyImage2 = Bitmap.FromHbitmap(srcImage.GetHbitmap())
+                MyImage2 = srcImage
 
                 e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 274, StartY)
+                MyImage2.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
             Else
                 Dim srcImage As Bitmap = New Bitmap(296, 220)
                 Dim tempg As Graphics = Graphics.FromImage(srcImage)
                 tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
+                tempg.Dispose()
                 Dim MyImage2 As Image
-                MyImage2 = Bitmap.FromHbitmap(srcImage.GetHbitmap())
+                MyImage2 = srcImage
 
                 e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 300, StartY)
+                MyImage2.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
             End If
@@ -589,7 +596,7 @@ Public Class clsPrintOTDR
             e.Graphics.DrawString("Job: " + frmMain.Header.JobNumber, New Font(PrintFont, FontStyle.Bold), Brushes.Black, LeftMargin, StartY)
             StartY = StartY + (BoxHeight * 2)
 
-            If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing And Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
+            If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing AndAlso Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
 
                 Dim MyImage As Image = Bitmap.FromStream(frmMain.PrimaryTrace.ScopeImageStream)
                 Dim MyImageW, MyImageH As Int32
@@ -604,20 +611,24 @@ Public Class clsPrintOTDR
                     Dim srcImage As Bitmap = New Bitmap(240, 220)
                     Dim tempg As Graphics = Graphics.FromImage(srcImage)
                     tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
+                    tempg.Dispose()
                     Dim MyImage2 As Image
-                    MyImage2 = Bitmap.FromHbitmap(srcImage.GetHbitmap())
+                    MyImage2 = srcImage
 
                     e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 274, StartY)
+                    MyImage2.Dispose()
                     e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                     e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
                 Else
                     Dim srcImage As Bitmap = New Bitmap(296, 220)
                     Dim tempg As Graphics = Graphics.FromImage(srcImage)
                     tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
+                    tempg.Dispose()
                     Dim MyImage2 As Image
-                    MyImage2 = Bitmap.FromHbitmap(srcImage.GetHbitmap())
+                    MyImage2 = srcImage
 
                     e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 300, StartY)
+                    MyImage2.Dispose()
                     e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                     e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
                 End If
@@ -832,41 +843,41 @@ Public Class clsPrintOTDR
         Try
             If Rel850.Length > 0 Then dblRel850 = CDbl(Rel850.Substring(0, Rel850.Length - 3))
         Catch
-            dblAbs850 = 9999
+            dblRel850 = 9999
         End Try
         Try
             If Rel1300.Length > 0 Then dblRel1300 = CDbl(Rel1300.Substring(0, Rel1300.Length - 3))
         Catch
-            dblAbs1300 = 9999
+            dblRel1300 = 9999
         End Try
         Try
             If Rel1310.Length > 0 Then dblRel1310 = CDbl(Rel1310.Substring(0, Rel1310.Length - 3))
         Catch
-            dblAbs1310 = 9999
+            dblRel1310 = 9999
         End Try
         Try
             If Rel1490.Length > 0 Then dblRel1490 = CDbl(Rel1490.Substring(0, Rel1490.Length - 3))
         Catch
-            dblAbs1490 = 9999
+            dblRel1490 = 9999
         End Try
         Try
             If Rel1550.Length > 0 Then dblRel1550 = CDbl(Rel1550.Substring(0, Rel1550.Length - 3))
         Catch
-            dblAbs1550 = 9999
+            dblRel1550 = 9999
         End Try
         Try
             If Rel1625.Length > 0 Then dblRel1625 = CDbl(Rel1625.Substring(0, Rel1625.Length - 3))
         Catch
-            dblAbs1625 = 9999
+            dblRel1625 = 9999
         End Try
-        ' Ref is Rel minus Abs, written only when Abs parsed. For example, Rel -2.0 and Abs -5.5
-        ' give "3.5 dBm".
-        If dblAbs850 <> 9999 Then Ref850 = (dblRel850 - dblAbs850).ToString + " dBm"
-        If dblAbs1300 <> 9999 Then Ref1300 = (dblRel1300 - dblAbs1300).ToString + " dBm"
-        If dblAbs1310 <> 9999 Then Ref1310 = (dblRel1310 - dblAbs1310).ToString + " dBm"
-        If dblAbs1490 <> 9999 Then Ref1490 = (dblRel1490 - dblAbs1490).ToString + " dBm"
-        If dblAbs1550 <> 9999 Then Ref1550 = (dblRel1550 - dblAbs1550).ToString + " dBm"
-        If dblAbs1625 <> 9999 Then Ref1625 = (dblRel1625 - dblAbs1625).ToString + " dBm"
+        ' Ref is Rel minus Abs, written only when both Abs and Rel parsed. For example, Rel -2.0
+        ' and Abs -5.5 give "3.5 dBm".
+        If dblAbs850 <> 9999 And dblRel850 <> 9999 Then Ref850 = (dblRel850 - dblAbs850).ToString + " dBm"
+        If dblAbs1300 <> 9999 And dblRel1300 <> 9999 Then Ref1300 = (dblRel1300 - dblAbs1300).ToString + " dBm"
+        If dblAbs1310 <> 9999 And dblRel1310 <> 9999 Then Ref1310 = (dblRel1310 - dblAbs1310).ToString + " dBm"
+        If dblAbs1490 <> 9999 And dblRel1490 <> 9999 Then Ref1490 = (dblRel1490 - dblAbs1490).ToString + " dBm"
+        If dblAbs1550 <> 9999 And dblRel1550 <> 9999 Then Ref1550 = (dblRel1550 - dblAbs1550).ToString + " dBm"
+        If dblAbs1625 <> 9999 And dblRel1625 <> 9999 Then Ref1625 = (dblRel1625 - dblAbs1625).ToString + " dBm"
     End Sub
 
     ''' <summary>
