@@ -80,7 +80,7 @@ Public Class clsPrintOTDRBatch
         ''Reset the screen to the selected tree node
         My.Forms.frmMain.OTDR_TreeViewDoubleClick()
 
-        Dim TmpImage As Image = Image.FromHbitmap(PrintImage.GetHbitmap())
+        Dim TmpImage As Image = PrintImage
 
         ''Set these options for the best quality
         e.Graphics.InterpolationMode = _
