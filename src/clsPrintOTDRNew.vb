@@ -78,6 +78,7 @@ Public Class clsPrintOTDRNew
         xCoordinateOfSchematicImage = 10
         LinkEventAlreadyDrawn = False
         GraphAlreadyPrinted = False
+        HasLTSData = False
 
         ' Only non-.SOR traces have their header read here. The extension test ignores case
         ' through ToUpper.
@@ -231,12 +232,14 @@ Public Class clsPrintOTDRNew
                 Dim result As Object = New Bitmap(rectS.Width, rectS.Height)
                 Dim gR As Graphics = Graphics.FromImage(result)
                 gR.DrawImage(myImage, New Rectangle(0, 0, rectS.Width, rectS.Height), rectS, GraphicsUnit.Pixel)
+                gR.Dispose()
 
                 e.Graphics.DrawImage(result, e.MarginBounds.Left, TopMargin)
                 xCoordinateOfSchematicImage += WidthOfPartialImage
 
                 ' Each strip is 70 high, so the cursor moves 80 per strip.
                 TopMargin += result.Height + 10
+                result.Dispose()
             End While
             TopMargin += 10
         End If
@@ -585,9 +588,9 @@ Public Class clsPrintOTDRNew
         'Check if any pass/fails occured on link event
 
         Try
-            ' With an empty LinkList, Items(0) throws and the Catch skips the stamp, so neither
-            ' Pass nor Fail is drawn.
-            If frmMain.LinkList.Items(0).SubItems(1).Text = "Fail" Then
+            ' A failed event draws Fail at once. Otherwise, with an empty LinkList, Items(0)
+            ' throws and the Catch skips the stamp, so neither Pass nor Fail is drawn.
+            If bPassed AndAlso frmMain.LinkList.Items(0).SubItems(1).Text = "Fail" Then
                 bPassed = False
             End If
 
@@ -637,25 +640,30 @@ Public Class clsPrintOTDRNew
                 tmpBit = New Bitmap(240, 220)
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
-                imageVal = Image.FromHbitmap(tmpBit.GetHbitmap())
+                tmpG.Dispose()
+                imageVal = tmpBit
                 e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 274, CurrentHeight)
+                imageVal.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             Else
                 tmpBit = New Bitmap(296, 220)
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
-                imageVal = Image.FromHbitmap(tmpBit.GetHbitmap())
+                tmpG.Dispose()
+                imageVal = tmpBit
                 e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 300, CurrentHeight)
+                imageVal.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             End If
+            tmpImage.Dispose()
 
             'For top portion of the header with the scope image
 
             For j As Short = 0 To 3
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight)
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight))
                 CurrentHeight += BoxHeight
             Next
 
@@ -783,19 +791,24 @@ Public Class clsPrintOTDRNew
                 tmpBit = New Bitmap(240, 220)
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
-                imageVal = Image.FromHbitmap(tmpBit.GetHbitmap())
+                tmpG.Dispose()
+                imageVal = tmpBit
                 e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 274, CurrentHeight)
+                imageVal.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             Else
                 tmpBit = New Bitmap(296, 220)
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
-                imageVal = Image.FromHbitmap(tmpBit.GetHbitmap())
+                tmpG.Dispose()
+                imageVal = tmpBit
                 e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 300, CurrentHeight)
+                imageVal.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             End If
+            tmpImage.Dispose()
 
             'For top portion of the header with the scope image
 
@@ -1074,29 +1087,29 @@ Public Class clsPrintOTDRNew
             tmpAbs1625 = 9999
         End Try
 
-        ' Ref is set only when the Abs value converted. Example: Rel -3.5 and Abs -20.5 give '17
+        ' Ref is set only when the Abs and Rel values converted. Example: Rel -3.5 and Abs -20.5 give '17
         ' dBm'.
-        If tmpAbs850 <> 9999 Then
+        If tmpAbs850 <> 9999 And tmpRel850 <> 9999 Then
             Ref850 = (tmpRel850 - tmpAbs850).ToString & " dBm"
         End If
 
-        If tmpAbs1300 <> 9999 Then
+        If tmpAbs1300 <> 9999 And tmpRel1300 <> 9999 Then
             Ref1300 = (tmpRel1300 - tmpAbs1300).ToString & " dBm"
         End If
 
-        If tmpAbs1310 <> 9999 Then
+        If tmpAbs1310 <> 9999 And tmpRel1310 <> 9999 Then
             Ref1310 = (tmpRel1310 - tmpAbs1310).ToString & " dBm"
         End If
 
-        If tmpAbs1490 <> 9999 Then
+        If tmpAbs1490 <> 9999 And tmpRel1490 <> 9999 Then
             Ref1490 = (tmpRel1490 - tmpAbs1490).ToString & " dBm"
         End If
 
-        If tmpAbs1550 <> 9999 Then
+        If tmpAbs1550 <> 9999 And tmpRel1550 <> 9999 Then
             Ref1550 = (tmpRel1550 - tmpAbs1550).ToString & " dBm"
         End If
 
-        If tmpAbs1625 <> 9999 Then
+        If tmpAbs1625 <> 9999 And tmpRel1625 <> 9999 Then
             Ref1625 = (tmpRel1625 - tmpAbs1625).ToString & " dBm"
         End If
     End Sub
