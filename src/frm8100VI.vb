@@ -199,6 +199,7 @@ Public Class frm8100VI
 
             If (frmMain.SerialPort1.BytesToRead > 100000) Then
                 frmMain.SerialPort1.ReadExisting()
+                Exit Sub
             End If
 
 
@@ -439,7 +440,9 @@ Public Class frm8100VI
 
 
         Try
+            Dim OldImage As Image = PictureBox1.Image
             PictureBox1.Image = Image.FromStream(BitmapStream)
+            If OldImage IsNot Nothing Then OldImage.Dispose()
         Catch ex As ArgumentException
             MessageBox.Show("Image Format Exception", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -594,6 +597,8 @@ Public Class frm8100VI
             DisconnectBtn.Text = "Connect"
         Else
             SendByte(3)
+            'Consume the acknowledge byte so it is not taken as a frame header
+            If (WaitForBytesWithTimeout(1, 1000)) Then frmMain.SerialPort1.ReadByte()
             DisconnectBtn.Text = "Disconnect"
             SendByte(200)
 
@@ -668,6 +673,7 @@ Public Class frm8100VI
             G = frmMain.SerialPort1.ReadByte()
             B = frmMain.SerialPort1.ReadByte()
 
+            If (ActivePalette = 0) Then Palette(X) = Color.FromArgb(255, R, G, B)
             If (num = 1) Then Palette1(X) = Color.FromArgb(255, R, G, B)
             If (num = 2) Then Palette2(X) = Color.FromArgb(255, R, G, B)
             If (num = 3) Then Palette3(X) = Color.FromArgb(255, R, G, B)
