@@ -10,9 +10,9 @@ Public Class frmAddEvent
         Dim tmpIndex As Integer
 
         Try
-            ' Text is in kilometres, so 1245 m is entered as 1.245. Empty or non-numeric text
-            ' throws here.
-            tmpLoc = Convert.ToDouble(Location.Text)
+            ' Text is in kilometres, so 1245 m is entered as 1.245, a dotted decimal in any culture;
+            ' other text is read in the current culture. Empty or non-numeric text throws here.
+            If Not Double.TryParse(Location.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, tmpLoc) Then tmpLoc = Convert.ToDouble(Location.Text)
         Catch ex As Exception
             MessageBox.Show("Location is invalid. Please enter a location in kilometers." & vbCrLf & vbCrLf & _
                             "Example:" & vbCrLf & _
@@ -21,6 +21,11 @@ Public Class frmAddEvent
             ' Leaves the dialog open so the entry can be corrected.
             Exit Sub
         End Try
+
+        If cmbEventType.SelectedIndex < 0 Then
+            MessageBox.Show("Please select an event type.", "Input Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
 
         ' CShort throws on values above 32767.
         tmpIndex = frmMain.GetEventIndexFromDistance_Faster(tmpLoc)
