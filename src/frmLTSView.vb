@@ -65,7 +65,7 @@ Public Class frmLTSView
         'dBm values
         Dim dBm850 As Double = 9999
         ' 9999 marks a value that is absent or did not parse. The Reference column is filled only
-        ' when the absolute value is not 9999.
+        ' when neither the absolute nor the relative value is 9999.
         Dim dBm1300 As Double = 9999
         Dim dBm1310 As Double = 9999
         Dim dBm1490 As Double = 9999
@@ -170,33 +170,33 @@ Public Class frmLTSView
         ' absolute, e.g. -3.0 - (-20.5) = 17.5 dBm.
         DataGridView1.Rows.Item(0).Cells.Item(0).Value = Absolute850
         DataGridView1.Rows.Item(0).Cells.Item(1).Value = Relative850
-        If dBm850 <> 9999 Then
+        If dBm850 <> 9999 AndAlso dBrel850 <> 9999 Then
             DataGridView1.Rows.Item(0).Cells.Item(2).Value = (dBrel850 - dBm850).ToString() & " dBm"
         End If
         DataGridView1.Rows.Item(1).Cells.Item(0).Value = Absolute1300
         DataGridView1.Rows.Item(1).Cells.Item(1).Value = Relative1300
-        If dBm1300 <> 9999 Then
+        If dBm1300 <> 9999 AndAlso dBrel1300 <> 9999 Then
             DataGridView1.Rows.Item(1).Cells.Item(2).Value = (dBrel1300 - dBm1300).ToString() & " dBm"
         End If
 
         DataGridView1.Rows.Item(2).Cells.Item(0).Value = Absolute1310
         DataGridView1.Rows.Item(2).Cells.Item(1).Value = Relative1310
-        If dBm1310 <> 9999 Then
+        If dBm1310 <> 9999 AndAlso dBrel1310 <> 9999 Then
             DataGridView1.Rows.Item(2).Cells.Item(2).Value = (dBrel1310 - dBm1310).ToString() & " dBm"
         End If
         DataGridView1.Rows.Item(3).Cells.Item(0).Value = Absolute1490
         DataGridView1.Rows.Item(3).Cells.Item(1).Value = Relative1490
-        If dBm1490 <> 9999 Then
+        If dBm1490 <> 9999 AndAlso dBrel1490 <> 9999 Then
             DataGridView1.Rows.Item(3).Cells.Item(2).Value = (dBrel1490 - dBm1490).ToString() & " dBm"
         End If
         DataGridView1.Rows.Item(4).Cells.Item(0).Value = Absolute1550
         DataGridView1.Rows.Item(4).Cells.Item(1).Value = Relative1550
-        If dBm1550 <> 9999 Then
+        If dBm1550 <> 9999 AndAlso dBrel1550 <> 9999 Then
             DataGridView1.Rows.Item(4).Cells.Item(2).Value = (dBrel1550 - dBm1550).ToString() & " dBm"
         End If
         DataGridView1.Rows.Item(5).Cells.Item(0).Value = Absolute1625
         DataGridView1.Rows.Item(5).Cells.Item(1).Value = Relative1625
-        If dBm1625 <> 9999 Then
+        If dBm1625 <> 9999 AndAlso dBrel1625 <> 9999 Then
             DataGridView1.Rows.Item(5).Cells.Item(2).Value = (dBrel1625 - dBm1625).ToString() & " dBm"
         End If
 
@@ -210,7 +210,11 @@ Public Class frmLTSView
         Dim StartLocation As Integer
         Dim EndLocation As Integer
 
-        StartLocation = text.IndexOf(StartKey) + StartKey.Length
+        StartLocation = text.IndexOf(StartKey)
+        If StartLocation = -1 Then
+            Return ""
+        End If
+        StartLocation += StartKey.Length
         EndLocation = text.IndexOf(EndKey)
 
         If EndLocation = -1 Then
