@@ -29,6 +29,8 @@ Partial Public Class frmMain
         Dim hMargin As Integer = 20
         Dim ScopeImagePresent As Boolean = False
         Dim ScopeImage As Bitmap
+        Dim ScopeWidth As Integer
+        Dim ScopeHeight As Integer
         Dim ScopeImage2 As Bitmap
         Dim g2 As Graphics
         Dim ScopeImageScaled As Image
@@ -73,6 +75,8 @@ Partial Public Class frmMain
             ' As with the icons, 600 dpi controls how large DrawImage prints the 296×220 image
             ' when no size is given.
             ScopeImage.SetResolution(600, 600)
+            ScopeWidth = ScopeImage.Width
+            ScopeHeight = ScopeImage.Height
 
             ' A 296×220 image is drawn at its own size and aligned to the right edge. Other sizes
             ' are first redrawn into a fixed-size bitmap.
@@ -85,27 +89,35 @@ Partial Public Class frmMain
                 ScopeImage2 = New Bitmap(240, 220)
                 g2 = Graphics.FromImage(ScopeImage2)
                 g2.DrawImage(ScopeImage, 0, 0, ScopeImage2.Width, ScopeImage2.Height)
-                ScopeImageScaled = Bitmap.FromHbitmap(ScopeImage2.GetHbitmap())
+                ScopeImageScaled = ScopeImage2
                 g.DrawImage(ScopeImageScaled, LeftMargin + 516, TopMargin)
                 g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 516, TopMargin, CInt(300), CInt(228)))
+                g2.Dispose()
+                ScopeImage2.Dispose()
+                ScopeWidth = Width - 516
             Else
                 ' Any other size is stretched to 296×220 and placed at a fixed offset of 490.
                 ScopeImage2 = New Bitmap(296, 220)
                 g2 = Graphics.FromImage(ScopeImage2)
                 g2.DrawImage(ScopeImage, 0, 0, ScopeImage2.Width, ScopeImage2.Height)
-                ScopeImageScaled = Bitmap.FromHbitmap(ScopeImage2.GetHbitmap())
+                ScopeImageScaled = ScopeImage2
                 g.DrawImage(ScopeImageScaled, LeftMargin + 490, TopMargin)
                 g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 490, TopMargin, CInt(296), CInt(220)))
+                g2.Dispose()
+                ScopeImage2.Dispose()
+                ScopeWidth = Width - 490
+                ScopeHeight = 220
             End If
+            ScopeImage.Dispose()
 
             'Adjust the halfwidth for the print table
-            cHalfWidth = CInt(cHalfWidth - (ScopeImage.Width / 2))
+            cHalfWidth = CInt(cHalfWidth - (ScopeWidth / 2))
             ' i is used to track how many row has been printed
             For i = 0 To 3
                 'Draw the left cell to contain places for writing
-                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin, TopMargin, CInt(Width - ScopeImage.Width), RowHeight))
+                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin, TopMargin, CInt(Width - ScopeWidth), RowHeight))
                 'Draw the test string
-                g.DrawString(TextString(i), TitleText, Brushes.Black, New RectangleF(LeftMargin, TopMargin + 3, CInt(Width - ScopeImage.Width), RowHeight))
+                g.DrawString(TextString(i), TitleText, Brushes.Black, New RectangleF(LeftMargin, TopMargin + 3, CInt(Width - ScopeWidth), RowHeight))
                 'Increment the starting y location
                 TopMargin += RowHeight
             Next
@@ -126,13 +138,13 @@ Partial Public Class frmMain
             Next
 
             'Draw the notes on this page here too
-            rectangle = New Rectangle(LeftMargin, TopMargin, CInt(Width - ScopeImage.Width), CInt(ScopeImage.Height + cTitle - TopMargin))
+            rectangle = New Rectangle(LeftMargin, TopMargin, CInt(Width - ScopeWidth), CInt(ScopeHeight + cTitle - TopMargin))
             g.DrawRectangle(Pens.Black, rectangle)
             g.DrawString(Header.Notes, TitleText, Brushes.Black, rectangle)
 
             ' Content below continues under the scope image rather than under the text rows, with
             ' a gap of hMargin.
-            TopMargin = CInt(cTitle + ScopeImage.Height + hMargin)
+            TopMargin = CInt(cTitle + ScopeHeight + hMargin)
         End If
 
         ' Without a scope image only two rows use the full width, and the other ten fields are
@@ -163,16 +175,17 @@ Partial Public Class frmMain
             '' Draw the Trace Graph
             OTDR_Graph.GraphPane.Legend.IsVisible = True
             Dim ratio As Single
-            ratio = CSng(OTDR_Graph.Width / Width)
+            ratio = CSng(Width / OTDR_Graph.Width)
             Dim Height As Integer = CInt(ratio * OTDR_Graph.Height)
 
             Dim BitmapGraph As New Bitmap(OTDR_Graph.Width, OTDR_Graph.Height, Imaging.PixelFormat.Format24bppRgb)
             Dim GraphRectangle As Rectangle = New Rectangle(0, 0, BitmapGraph.Width, BitmapGraph.Height)
             OTDR_Graph.DrawToBitmap(BitmapGraph, GraphRectangle)
             Dim RepaintedGraph As Image
-            RepaintedGraph = Bitmap.FromHbitmap(BitmapGraph.GetHbitmap())
+            RepaintedGraph = BitmapGraph
             g.DrawImage(RepaintedGraph, LeftMargin, TopMargin, Width, Height)
             g.DrawRectangle(Pens.Black, LeftMargin, TopMargin, Width, Height)
+            BitmapGraph.Dispose()
             OTDR_Graph.GraphPane.Legend.IsVisible = False
 
             TopMargin = CInt(TopMargin + (Height + hMargin))

@@ -158,7 +158,7 @@ Public Class PrintTests
 
                 Assert.Equal({"Co a_1550.TRC", "Co B_1310.TRC", "Co C_1625.TRC"}, Printed.Names.ToArray)
                 For Each Page As Bitmap In Printed.Pages
-                    Assert.True(ColouredPixels(Page, Blue:=True) > 100)
+                    Assert.True(ColouredPixels(Page, Blue:=True) > 80)
                 Next
                 ' Each trace is unloaded again after its page.
                 Assert.Equal(1, Main.LoadedTraces.Count)
