@@ -489,7 +489,7 @@ Partial Public Class frmMain
             e.CancelEdit = True
             Exit Sub
         End If
-        If e.Label = e.Node.Name Then
+        If e.Label = e.Node.Text Then
             e.CancelEdit = True
             Exit Sub
         End If
@@ -590,9 +590,9 @@ Partial Public Class frmMain
         End If
         tempStr = New String(FileName)
         tempStr = tempStr.Trim
-        ' Cuts the path at the first occurrence of the file name, leaving the folder and its
+        ' Cuts the path at the last occurrence of the file name, leaving the folder and its
         ' trailing separator.
-        Destination = FullPath.Remove(FullPath.IndexOf(My.Computer.FileSystem.GetName(FullPath)))
+        Destination = FullPath.Remove(FullPath.LastIndexOf(My.Computer.FileSystem.GetName(FullPath)))
         Destination = Destination & tempStr & ".trc"
         SaveOTDRFileFromOVXAInstrumentFile(Destination, tempBytes, FileLen)
         ' The raw file is deleted only after the save call returns. If the save throws, the raw
