@@ -291,6 +291,7 @@ Partial Public Class frmMain
                     Continue For
                 End Try
 
+                Try
                 'Write some information to the file to comply with bmp file format
                 bw.Write(Convert.ToByte(&H42))
                 ' The bytes after "BM" are a standard BMP header: pixel data at offset &H36 = 54,
@@ -358,7 +359,9 @@ Partial Public Class frmMain
                     bw.Write(headval)
                     bw.Write(headval)
                 Next
+                Finally
                 bw.Close()
+                End Try
             End If
         Next
     End Sub
@@ -366,7 +369,7 @@ Partial Public Class frmMain
     Public Function ScopeToRGBConvert(ByVal val As Byte) As Byte
         ' Example: 200 becomes (200 - 176) * 4 = 96, so the 176 to 239 range spreads over 0 to
         ' 252, and 240 and above clip to white.
-        If val >= 160 And val <= 175 Then 'this eliminates the grid on the screen
+        If val <= 175 Then 'this eliminates the grid on the screen
             Return 0
         ElseIf val >= 240 Then
             Return 255
