@@ -37,7 +37,7 @@ Partial Public Class frmMain
 
         ' The loop returns before any decoding if the link drops or live scan is switched off,
         ' leaving the plot and the stored traces unchanged.
-        While SerialPortData.GetWriteIndex < 4064 * 2 + 9
+        While SerialPortData.GetWriteIndex < 4064 * 2 + 18
             GetNewBytes(False)
             If Connection.Connected = False Then
                 Exit Sub
@@ -284,31 +284,6 @@ Partial Public Class frmMain
 
         CurrentCurve = OTDR_Graph.GraphPane.CurveList("Live")
 
-        ' Example: Zoom 4 with ZoomFactor 4 shows x ± 0.5 and y ± 3 around the active point.
-        Select Case Zoom
-            Case 1
-                ' If every sample was skipped, the list is empty and this index becomes -1.
-                OTDR_Graph.GraphPane.XAxis.Scale.Max = CurrentCurve.Points(CurrentCurve.Points.Count - 1).X
-
-                OTDR_Graph.GraphPane.YAxis.Scale.Format = "f0"
-            Case Else
-                ' Activeindex and ZoomFactor still hold the values from the previous call here,
-                ' because both are only recalculated further down.
-                Dim x As Single = CurrentCurve(Activeindex).X
-                Dim y As Single = CurrentCurve(Activeindex).Y
-                Dim i1 As Double
-                i1 = ZoomFactor / (Zoom * 2) 'TargetPointsOnscreen = number of points on screen at default zoom/2... 
-                'that means, 1km (if pulse width is 1km) is considered to be about 8 points wide at default zoom.
-                OTDR_Graph.GraphPane.XAxis.Scale.Min = x - i1
-                OTDR_Graph.GraphPane.XAxis.Scale.Max = x + i1
-
-                i1 = 24 / (Zoom * 2) 'TargetDBOnScreen = amount of DB viewable on screen at any time
-                OTDR_Graph.GraphPane.YAxis.Scale.Min = y - i1
-                OTDR_Graph.GraphPane.YAxis.Scale.Max = y + i1
-
-                OTDR_Graph.GraphPane.YAxis.Scale.Format = "f2"
-        End Select
-
         'the below code is to fix the zoom factor bug. This affects live mode only.
         Select Case PulseWidthIndex
             Case 0
@@ -328,6 +303,32 @@ Partial Public Class frmMain
         ElseIf My.Settings.Units = "Km" Then
             ZoomFactor *= 0.6213712
         End If
+
+        ' Example: Zoom 4 with ZoomFactor 4 shows x ± 0.5 and y ± 3 around the active point.
+        Select Case Zoom
+            Case 1
+                ' If every sample was skipped, the list is empty and this index becomes -1.
+                OTDR_Graph.GraphPane.XAxis.Scale.Max = CurrentCurve.Points(CurrentCurve.Points.Count - 1).X
+
+                OTDR_Graph.GraphPane.YAxis.Scale.Format = "f0"
+            Case Else
+                ' Activeindex still holds the value from the previous call here,
+                ' because it is only recalculated further down.
+                Dim x As Single = CurrentCurve(Activeindex).X
+                Dim y As Single = CurrentCurve(Activeindex).Y
+                Dim i1 As Double
+                i1 = ZoomFactor / (Zoom * 2) 'TargetPointsOnscreen = number of points on screen at default zoom/2... 
+                'that means, 1km (if pulse width is 1km) is considered to be about 8 points wide at default zoom.
+                OTDR_Graph.GraphPane.XAxis.Scale.Min = x - i1
+                OTDR_Graph.GraphPane.XAxis.Scale.Max = x + i1
+
+                i1 = 24 / (Zoom * 2) 'TargetDBOnScreen = amount of DB viewable on screen at any time
+                OTDR_Graph.GraphPane.YAxis.Scale.Min = y - i1
+                OTDR_Graph.GraphPane.YAxis.Scale.Max = y + i1
+
+                OTDR_Graph.GraphPane.YAxis.Scale.Format = "f2"
+        End Select
+
         ' The box's Location starts at the top-left corner, so Y takes the Y-axis maximum.
         ViewWindow.Location.X = OTDR_Graph.GraphPane.XAxis.Scale.Min
         ViewWindow.Location.Y = OTDR_Graph.GraphPane.YAxis.Scale.Max
