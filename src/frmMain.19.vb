@@ -415,7 +415,7 @@ Partial Public Class frmMain
         ParentNode = node.Parent
 
         'user can hover over a file and drop the file in same folder
-        If IO.Directory.Exists(node.Name) = False And IO.Directory.Exists(ParentNode.Name) = False Then
+        If IO.Directory.Exists(node.Name) = False AndAlso (ParentNode Is Nothing OrElse IO.Directory.Exists(ParentNode.Name) = False) Then
             e.Effect = DragDropEffects.None
             Exit Sub
         End If
@@ -493,7 +493,7 @@ Partial Public Class frmMain
 
         Try
             'declare the XML writer
-            Dim XMLWrt As New XmlTextWriter(FileName, Encoding.ASCII)
+            Dim XMLWrt As New XmlTextWriter(FileName, Encoding.UTF8)
 
             XMLWrt.WriteStartDocument()
             ' The save time is written as an XML comment, which LoadTreeView ignores.
