@@ -57,6 +57,8 @@ Partial Public Class frmMain
 
         End Try
 
+        If xvCurve Is Nothing Then Exit Sub
+
         Dim ws As Object
         Dim xvMiddleX As Single
         Dim xvMiddleY As Single
@@ -111,8 +113,8 @@ Partial Public Class frmMain
         ScaleCursors()
         ' Marker sizing reads the pane's current scale-to-pixel transform, so this call depends on
         ' the axis state at the time it is made.
-        ScaleLSAPointMarkers()
         OTDR_Graph.GraphPane.AxisChange()
+        ScaleLSAPointMarkers()
 
     End Sub
 
