@@ -118,10 +118,12 @@ Partial Public Class frmMain
                     TraceVal.Add(c * KmPerPoint * (1.499 / CDbl(LoadTrace.IOR)), (CDbl(DataPoint)) / 1000)
 
                 Catch ex As Exception
-                    ' A line that will not convert repeats the previous point, so the curve keeps
-                    ' one point per kept line. c still advances, so the next good sample lands at
-                    ' its own distance.
-                    TraceVal.Add(TraceVal(TraceVal.Count - 1).X, TraceVal(TraceVal.Count - 1).Y) 'if error in adding a point, just add the last point again
+                    ' A line that will not convert repeats the previous point, if there is one, so
+                    ' the curve keeps one point per kept line after the first good sample. c still
+                    ' advances, so the next good sample lands at its own distance.
+                    If TraceVal.Count > 0 Then
+                        TraceVal.Add(TraceVal(TraceVal.Count - 1).X, TraceVal(TraceVal.Count - 1).Y) 'if error in adding a point, just add the last point again
+                    End If
 
                 End Try
 
@@ -387,7 +389,9 @@ Partial Public Class frmMain
 
                 Catch ex As Exception
 
-                    TraceVal.Add(TraceVal(TraceVal.Count - 1).X, TraceVal(TraceVal.Count - 1).Y) 'if error in adding a point, just add the last point again
+                    If TraceVal.Count > 0 Then
+                        TraceVal.Add(TraceVal(TraceVal.Count - 1).X, TraceVal(TraceVal.Count - 1).Y) 'if error in adding a point, just add the last point again
+                    End If
 
                 End Try
 
@@ -405,12 +409,14 @@ Partial Public Class frmMain
 
                 pd = StringLine.Split(" ")
 
-                ' Unlike the main trace, reference lines are parsed without a Try. One malformed
-                ' or blank line throws before any curve is added. The points are also plotted as
-                ' stored, with no zero offset, unit scaling or division by 1000.
-                Dim x As Double = Double.Parse(pd(0))
-                Dim y As Double = Double.Parse(pd(1))
-                TraceVal2.Add(x, y)
+                ' Reference lines that are blank or lack two numeric values are skipped. The
+                ' points are also plotted as stored, with no zero offset, unit scaling or
+                ' division by 1000.
+                Dim x As Double
+                Dim y As Double
+                If pd.Length >= 2 AndAlso Double.TryParse(pd(0), x) AndAlso Double.TryParse(pd(1), y) Then
+                    TraceVal2.Add(x, y)
+                End If
             Next
 
         End If
