@@ -45,7 +45,7 @@ Partial Public Class frmMain
             ElseIf CType(Wavelength, Double) = 1551 Then
                 MyGetBSL = "69"
             ElseIf CType(Wavelength, Double) = 1571 Then
-                MyGetBSL = "79"
+                MyGetBSL = "69"
             ElseIf CType(Wavelength, Double) = 1591 Then
                 MyGetBSL = "70"
             ElseIf CType(Wavelength, Double) = 1611 Then
@@ -257,11 +257,12 @@ Partial Public Class frmMain
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
         ' The values &H100 to &H103 are the Win32 key-down, key-up, char and dead-char messages.
         ' While the trace graph has focus, these go to its key handler and are reported as
-        ' handled, so the form does not act on them. Other messages return False.
+        ' handled, so the form does not act on them. Other messages go to the base handler.
         If (msg.Msg = &H100 Or msg.Msg = &H101 Or msg.Msg = &H102 Or msg.Msg = &H103) AndAlso OTDR_Graph.Focused Then
             OTDR_Graph_KeyDown(New KeyEventArgs(keyData))
             Return True
         End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
 #End Region
@@ -452,7 +453,10 @@ Partial Public Class frmMain
                     onTimer = onOffTime
                     offTimer = onOffTimer
                     satReflectFlag = 1
-                    eventDetect = CType(onEventTimer = backupOn = backupOff = 0, UInt16)
+                    eventDetect = 0
+                    onEventTimer = 0
+                    backupOn = 0
+                    backupOff = 0
                 End If
             Else
                 eventDetect = 0
@@ -510,7 +514,10 @@ Partial Public Class frmMain
                                 onTimer = onOffTime
                                 offTimer = onOffTimer
 
-                                onEventTimer = CType(backupOn = backupOff = eventMag = 0, UInt16)
+                                onEventTimer = 0
+                                backupOn = 0
+                                backupOff = 0
+                                eventMag = 0
 
                             End If
                             GoTo nextP
@@ -518,7 +525,8 @@ Partial Public Class frmMain
                     End If
 
                     'BEGIN : Fix for Splice Loss No Event getting marked with Reflectance 090306
-                    eventMag = CType(onEventTimer = 0, UInt16)
+                    onEventTimer = 0
+                    eventMag = 0
                     'END : Fix for Splice Loss No Event getting marked with Reflectance 090306
 
                     If offTimer = 0 Then
@@ -564,7 +572,10 @@ Partial Public Class frmMain
                                         MarkEvent_OLD(ptr, 0, MarkerVal, 0, 1)
                                         eventCount += 1
                                         offTimer = onOffTimer
-                                        onEventTimer = CType(backupOn = backupOff = eventMag = 0, UInt16)
+                                        onEventTimer = 0
+                                        backupOn = 0
+                                        backupOff = 0
+                                        eventMag = 0
                                     Else
                                         backupOff = 7
                                     End If
