@@ -220,7 +220,7 @@ Partial Public Class frmMain
               ElseIf (NextSlopeDifferential > MeanDev) And (NextSlopeDifferential > 0.037F) Then
                 'If it's not dropping at any point within an eight hour window, then reset
                 NextSlopeUpFlag = 0
-                If (EightHourV = 8) Then
+                If (EightHourV + 1 = 8) Then
                   'If it's rising, then fusion splice or reflection
                   If NextPointDev > MeanDev And NextPointDev >= 0.15 Then
                     MarkedEventIndex = TracePosition + 7
