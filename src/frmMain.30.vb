@@ -43,7 +43,7 @@ Partial Public Class frmMain
         Dim SatCount, i As Short
         Dim ORL, Reflectance As Single
         Dim j As Short
-        Dim SpliceThresh, GainThresh As Single
+        Dim SpliceThresh, GainThresh, EndThresh As Single
 
         If SpliceLossText <> "N/A" Then
             Try
@@ -212,9 +212,9 @@ Partial Public Class frmMain
                         CancelEvent = True
                         Exit Sub
                     End If
-                    ' The end box must hold an integer, or Integer.Parse throws. A loss above it
+                    ' The end box must hold a number, or this check is skipped. A loss above it
                     ' turns this splice into the end event and clears its splice failure.
-                    If CSng(Strings.Left(SpliceLossText, InStr(SpliceLossText, ".") + 2)) > Integer.Parse(TSB_PassFail_End_Box.Text) Then
+                    If Single.TryParse(TSB_PassFail_End_Box.Text, EndThresh) AndAlso CSng(Strings.Left(SpliceLossText, InStr(SpliceLossText, ".") + 2)) > EndThresh Then
                         PassEvent = True
                         FailSplice = False
                         EndEvent = EventNumber
