@@ -77,9 +77,10 @@ Partial Public Class frmMain
         If EventType = 0 Then
             'reflection pass fail
             Dim ReflectionHigh As Single = 0
-            ' The scan covers LocationIndex through LocationIndex plus the dead zone, inclusive.
+            ' The scan covers LocationIndex through LocationIndex plus the dead zone, inclusive,
+            ' and stops at the last curve point.
             ' ReflectionHigh starts at 0, so negative points never raise it.
-            For Index As Short = 0 To _7000A_GetEventDeadzone()
+            For Index As Short = 0 To Math.Min(_7000A_GetEventDeadzone(), NewEventCurve.NPts - 1 - LocationIndex)
                 If NewEventCurve.Points(LocationIndex + Index).Y > ReflectionHigh Then
                     ReflectionHigh = NewEventCurve.Points(LocationIndex + Index).Y
                 End If
@@ -201,7 +202,7 @@ Partial Public Class frmMain
                 PassFailLink = "Pass"
             End If
             NewLinkSection.SubItems.Add(PassFailLink)
-            NewLinkSection.SubItems.Add(FormatNumber(NewEventXValue, 3, TriState.True, TriState.False, TriState.False) & "Km")
+            NewLinkSection.SubItems.Add(FormatNumber(NewEventXValue, 3, TriState.True, TriState.False, TriState.False) & My.Settings.Units)
             NewLinkSection.SubItems.Add("N/A")
             NewLinkSection.SubItems.Add(FormatNumber(NewEventCurve.Points(InitialIndex).Y - NewEventCurve.Points(LocationIndex).Y, 3, TriState.True, TriState.False, TriState.False) & "dB")
             NewLinkSection.SubItems.Add(dBperKmLoss(InitialIndex, LocationIndex))
@@ -382,6 +383,7 @@ Partial Public Class frmMain
             Dim CheckKm = StartLocation.IndexOf("Km")
             Dim CheckKf = StartLocation.IndexOf("Kf")
             Dim CheckMi = StartLocation.IndexOf("Mi")
+            Dim CheckFt = StartLocation.IndexOf("Ft")
             ' IndexOf must be above 0, so a number has to come before the unit.
             If CheckKm > 0 Then
                 StartLocation = StartLocation.Substring(0, CheckKm)
@@ -392,6 +394,9 @@ Partial Public Class frmMain
             ElseIf CheckMi > 0 Then
                 StartLocation = StartLocation.Substring(0, CheckMi)
                 frmAddEvent.lblUnit.Text = "Mi"
+            ElseIf CheckFt > 0 Then
+                StartLocation = StartLocation.Substring(0, CheckFt)
+                frmAddEvent.lblUnit.Text = "Ft"
             End If
             frmAddEvent.Location.Text = StartLocation
             frmAddEvent.Show()
@@ -403,6 +408,7 @@ Partial Public Class frmMain
             Dim CheckKm = StartLocation.IndexOf("Km")
             Dim CheckKf = StartLocation.IndexOf("Kf")
             Dim CheckMi = StartLocation.IndexOf("Mi")
+            Dim CheckFt = StartLocation.IndexOf("Ft")
             If CheckKm > 0 Then
                 StartLocation = StartLocation.Substring(0, CheckKm)
                 frmAddEvent.lblUnit.Text = "Km"
@@ -412,6 +418,9 @@ Partial Public Class frmMain
             ElseIf CheckMi > 0 Then
                 StartLocation = StartLocation.Substring(0, CheckMi)
                 frmAddEvent.lblUnit.Text = "Mi"
+            ElseIf CheckFt > 0 Then
+                StartLocation = StartLocation.Substring(0, CheckFt)
+                frmAddEvent.lblUnit.Text = "Ft"
             End If
             frmAddEvent.Location.Text = StartLocation
             frmAddEvent.Show()
