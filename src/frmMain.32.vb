@@ -387,8 +387,8 @@ Partial Public Class frmMain
   ''' </summary>
   Sub DeleteEvent(ByVal Index As Integer)
     Try
-      ' The marker curve is chosen by the selected row's image index.
-      Dim EventType As String = "EventMarkerType" + EventList.SelectedItems(0).ImageIndex.ToString
+      ' The marker curve is chosen by the event's row image index.
+      Dim EventType As String = "EventMarkerType" + EventList.Items(Index - 1).ImageIndex.ToString
       For X As Integer = 0 To OTDR_Graph.GraphPane.CurveList(EventType).Points.Count - 1
         If OTDR_Graph.GraphPane.CurveList(EventType).Points(X).X = OTDR_Graph.GraphPane.CurveList(PrimaryTrace.Node.Name).Points(EventIndex.Item(EventList.Items(Index - 1).Index)).X Then
           OTDR_Graph.GraphPane.CurveList(EventType).RemovePoint(X)
