@@ -337,10 +337,10 @@ Partial Public Class frmMain
         If Me.PrimaryTrace.Node.Name Is Nothing Then Exit Sub
         If Not IO.File.Exists(Me.PrimaryTrace.Node.Name) Then Exit Sub
 
-        ' One key event per event-table row plus one per link-table row. An index equal to
+        ' One key event per event-table row plus one for LinkList row 0 when it exists. An index equal to
         ' EventList.Items.Count reads LinkList row 0 in the _7000A_ getters. Convert.ToInt16
         ' throws above 32767 rows.
-        f.KeyEventsBlock.NumberOfEvents = Convert.ToInt16(Me.EventList.Items.Count + Me.LinkList.Items.Count)
+        f.KeyEventsBlock.NumberOfEvents = Convert.ToInt16(Me.EventList.Items.Count + Math.Min(Me.LinkList.Items.Count, 1))
         Array.Resize(f.KeyEventsBlock.Events, f.KeyEventsBlock.NumberOfEvents)
         Array.Clear(f.KeyEventsBlock.Events, 0, f.KeyEventsBlock.Events.Length)
         Array.Resize(f.KeyEventsBlock.Events, f.KeyEventsBlock.NumberOfEvents)
