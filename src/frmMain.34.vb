@@ -78,6 +78,7 @@ Partial Public Class frmMain
                 event0.Label_DbPerKm = event1.Label_DbPerKm
                 event0.Label_TwoPoint = event1.Label_TwoPoint
                 event0.Label_Type = event1.Label_Type
+                event0.Distance = event1.Distance
             Else
                 Trace.EventTable.Add(event1)
                 ' Stops reading once 100 non-link events are stored.
@@ -115,6 +116,7 @@ Partial Public Class frmMain
                 eventtmp.Label_TwoPoint = Trace.EventTable.Item(i).Label_TwoPoint
                 eventtmp.Label_Type = Trace.EventTable.Item(i).Label_Type
                 eventtmp.Index = Trace.EventTable.Item(i).Index
+                eventtmp.Distance = Trace.EventTable.Item(i).Distance
 
                 Trace.EventTable.Item(i).Label_Distance = Trace.EventTable.Item(loMin).Label_Distance
                 Trace.EventTable.Item(i).Label_Splice = Trace.EventTable.Item(loMin).Label_Splice
@@ -122,6 +124,7 @@ Partial Public Class frmMain
                 Trace.EventTable.Item(i).Label_TwoPoint = Trace.EventTable.Item(loMin).Label_TwoPoint
                 Trace.EventTable.Item(i).Label_Type = Trace.EventTable.Item(loMin).Label_Type
                 Trace.EventTable.Item(i).Index = Trace.EventTable.Item(loMin).Index
+                Trace.EventTable.Item(i).Distance = Trace.EventTable.Item(loMin).Distance
 
                 Trace.EventTable.Item(loMin).Label_Distance = eventtmp.Label_Distance
                 Trace.EventTable.Item(loMin).Label_Splice = eventtmp.Label_Splice
@@ -129,6 +132,7 @@ Partial Public Class frmMain
                 Trace.EventTable.Item(loMin).Label_TwoPoint = eventtmp.Label_TwoPoint
                 Trace.EventTable.Item(loMin).Label_Type = eventtmp.Label_Type
                 Trace.EventTable.Item(loMin).Index = eventtmp.Index
+                Trace.EventTable.Item(loMin).Distance = eventtmp.Distance
 
             End If
 
