@@ -87,7 +87,7 @@ Partial Public Class frmMain
             End Try
             Try
                 If PrimaryTrace.ORLThreshValid = True Then
-                    TempLoss = LI.SubItems(3).Text.Substring(4, LI.SubItems(4).Text.Length - 5)
+                    TempLoss = LI.SubItems(3).Text.Substring(4, LI.SubItems(3).Text.Length - 5)
                     ' Scaled by 10 and failed when below the threshold, the opposite direction to
                     ' the loss checks. Example: 2.5 is compared as 25.
                     If (TempLoss * 10) < PassFailThreshSystemORL Then
@@ -448,7 +448,7 @@ Partial Public Class frmMain
                 Dim Place As Integer
                 For Cindex = 0 To SpliceZone - 1
                     Place = Activeindex - Cindex
-                    If Place >= 0 Then TempList.Add(ThisCurve.Points(Place + 1).X, ThisCurve.Points(Place).Y)
+                    If Place >= 0 Then TempList.Add(ThisCurve.Points(Place).X, ThisCurve.Points(Place).Y)
                 Next
 
                 LinearFit = TempList.LinearRegression(TempList, TempList.Count)
