@@ -15,7 +15,7 @@ Partial Class frmMain
         If TreeView1.SelectedNodes.Count = 0 Then
             ScopeDialog.InitialDirectory = My.Settings.FileDirectory
         Else
-            ScopeDialog.InitialDirectory = PrimaryTrace.Node.Name
+            ScopeDialog.InitialDirectory = IO.Path.GetDirectoryName(PrimaryTrace.Node.Name)
         End If
         ScopeDialog.Filter = "Scope Probe Image (*.bmp)|*.bmp"
         ScopeDialog.FilterIndex = 1
@@ -39,7 +39,11 @@ Partial Class frmMain
                 For Each SI In FileData
                     PrimaryTrace.ScopeImageStream.WriteByte(SI)
                 Next
-                ScopeImage.Image = Image.FromFile(ScopeDialog.FileName)
+                Dim OldScopeImage As Image = ScopeImage.Image
+                Using FileImage As Image = Image.FromFile(ScopeDialog.FileName)
+                    ScopeImage.Image = New Bitmap(FileImage)
+                End Using
+                If OldScopeImage IsNot Nothing Then OldScopeImage.Dispose()
             Else
                 AppendScopeImageToTrace(PrimaryTrace.FilePath, ScopeDialog.FileName)
                 UpdateScopeImage()
@@ -203,6 +207,8 @@ Partial Class frmMain
         Dim TraceID As String
         ' With no events, the box is cleared and sized to fill the panel.
         If EventList.Items.Count = 0 Then
+            splicefont.Dispose()
+            If PictureBox_Schematic.Image IsNot Nothing Then PictureBox_Schematic.Image.Dispose()
             PictureBox_Schematic.Image = Nothing
             PictureBox_Schematic.Width = SplitContainer11.Panel2.Width
             PictureBox_Schematic.Height = SplitContainer11.Panel2.Height
@@ -238,9 +244,9 @@ Partial Class frmMain
                 numevents += 1
             ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "E" Then
                 numevents += 1
-            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" And Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "A" Then
+            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" AndAlso Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "A" Then
                 numevents += 1
-            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" And Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "H" Then
+            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" AndAlso Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "H" Then
                 numevents += 1
             End If
         Next
@@ -252,7 +258,7 @@ Partial Class frmMain
         g.Clear(Color.White)
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixelGridFit
         'Add start icon to schematic
-        g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Start.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+        DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Start, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
         'Add start label
         width = g.MeasureString("Start", splicefont)
         ' x + 25 is the centre of the 50 px icon, so the label is centred on it.
@@ -265,7 +271,7 @@ Partial Class frmMain
                 If Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "M" Then
                     Continue For
                 End If
-                g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_End.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_End, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 'Add end label
                 width = g.MeasureString("End", splicefont)
                 g.DrawString("End", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
@@ -277,21 +283,23 @@ Partial Class frmMain
                 EventList.Items(a).SubItems(6).Text = "N/A"
                 EventList.Items(a).SubItems(6).ForeColor = Color.Black
             ElseIf EventList.Items(a).SubItems(0).Text = "L" Then
-                g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Ghost.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Ghost, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 'Add label
                 width = g.MeasureString("Launch", splicefont)
                 g.DrawString("Launch", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
             ElseIf EventList.Items(a).SubItems(0).Text = "R" Then
-                g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Ghost.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Ghost, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 'Add label
                 width = g.MeasureString("Receive", splicefont)
                 g.DrawString("Receive", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
+            ElseIf EventList.Items(a).SubItems(5).Text.Length = 0 Then
+                Continue For
             ElseIf EventList.Items(a).SubItems(5).Text(0) = "-" Or EventList.Items(a).SubItems(5).Text(0) = ">" Then
                 'Add reflection icon or fail icon to schematic
                 If EventList.Items(a).SubItems(6).Text = "Pass" Then
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Reflection_Pass.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Reflection_Pass, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 Else
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Reflection_Fail.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Reflection_Fail, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 End If
                 'Add label
                 width = g.MeasureString("Refl.", splicefont)
@@ -299,31 +307,31 @@ Partial Class frmMain
             ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "S" Then
                 'Add splice icon or fail icon to schematic
                 If EventList.Items(a).SubItems(6).Text = "Pass" Then
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Splice_Pass.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Splice_Pass, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 Else
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Splice_Fail.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Splice_Fail, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 End If
                 'Add label
                 width = g.MeasureString("Splice", splicefont)
                 g.DrawString("Splice", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
             ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "E" Then
-                g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_End.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_End, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 'Add label
                 width = g.MeasureString("End", splicefont)
                 g.DrawString("End", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
-            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" And Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "A" Then
+            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" AndAlso Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "A" Then
                 'Add gain icon or fail icon to schematic
                 If EventList.Items(a).SubItems(6).Text = "Pass" Then
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Gain_Pass.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Gain_Pass, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 Else
-                    g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Gain_Fail.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                    DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Gain_Fail, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 End If
                 'Add label
                 width = g.MeasureString("Gain", splicefont)
                 g.DrawString("Gain", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
-            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" And Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "H" Then
+            ElseIf Char.ToUpper(EventList.Items(a).SubItems(5).Text(0)) = "G" AndAlso Char.ToUpper(EventList.Items(a).SubItems(5).Text(1)) = "H" Then
                 'Add ghost icon
-                g.DrawImage(System.Drawing.Image.FromHbitmap(My.Resources.Schematic_Symbol_Ghost.GetHbitmap), PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor, 50, 50)
+                DrawSchematicSymbol(g, My.Resources.Schematic_Symbol_Ghost, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor)
                 'Add label
                 width = g.MeasureString("Ghost", splicefont)
                 g.DrawString("Ghost", splicefont, Brushes.Black, (PictureBox_Schematic_X_Cursor + 25) - (width.Width / 2), PictureBox_Schematic_Y_Cursor + 3)
@@ -343,12 +351,21 @@ Partial Class frmMain
             g.DrawLine(Pens.Black, PictureBox_Schematic_X_Cursor - 15, PictureBox_Schematic_Y_Cursor + 25, PictureBox_Schematic_X_Cursor, PictureBox_Schematic_Y_Cursor + 25)
             PictureBox_Schematic_X_Cursor += 65 'Move to next element
         Next
+        g.Dispose()
+        splicefont.Dispose()
         ' Changing the width raises SizeChanged, which redraws. The second pass sets the same
         ' size, so the event does not fire again.
         PictureBox_Schematic.Width = newwidth
         PictureBox_Schematic.Height = SplitContainer11.Panel2.Height
+        Dim OldSchematic As Image = PictureBox_Schematic.Image
         PictureBox_Schematic.Image = bmp
+        If OldSchematic IsNot Nothing AndAlso OldSchematic IsNot bmp Then OldSchematic.Dispose()
         PictureBox_Schematic.Refresh()
+    End Sub
+
+    Private Sub DrawSchematicSymbol(ByVal g As Graphics, ByVal symbol As Bitmap, ByVal x As Integer, ByVal y As Integer)
+        g.DrawImage(symbol, x, y, 50, 50)
+        symbol.Dispose()
     End Sub
 
     Private Sub PictureBox_Schematic_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox_Schematic.SizeChanged
