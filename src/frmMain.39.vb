@@ -200,6 +200,7 @@ Partial Public Class frmMain
                     StatsExpanded.Rows.Remove(StatsExpanded.Rows(82))
                     StatsExpanded.Rows.Remove(StatsExpanded.Rows(82))
                     StatsExpanded.Rows.Remove(StatsExpanded.Rows(82))
+                    If datalength <= 81 Then StatsExpanded.Rows.Remove(StatsExpanded.Rows(81))
                 Case Is <= 83
                     StatsExpanded.Rows.Remove(StatsExpanded.Rows(83))
                     StatsExpanded.Rows.Remove(StatsExpanded.Rows(83))
@@ -255,6 +256,7 @@ Partial Public Class frmMain
             End If
         Next
 
+        If pplnear.Count < 2 Then Exit Sub
         Dim pplrList As New PointPairList
         ' The regression result is read at points 0 and 1, then one more point is added a further
         ' step of the same dx and dy past its last point.
@@ -321,6 +323,7 @@ Partial Public Class frmMain
         Next
 
         ' set X span
+        If minX = 0 Then maxX = 1 : minX = 88
         OSA_Graph.GraphPane.XAxis.Scale.Min = maxX - 1
         OSA_Graph.GraphPane.XAxis.Scale.Max = minX + 1
 
@@ -363,8 +366,8 @@ Partial Public Class frmMain
         Dim cell As DataGridViewCell
 
         ' Fill in the mouse point structure with the current mouse position
-        clickPoint.X = Cursor.Position.X - Location.X - Tab_Control.Location.X - 3
-        clickPoint.Y = Cursor.Position.Y - Location.Y - Tab_Control.Location.Y - 50
+        clickPoint.X = e.X
+        clickPoint.Y = e.Y
 
         ' Find the nearest point.
         If OSA_Graph.GraphPane.FindNearestPoint(clickPoint, curve, index) Then

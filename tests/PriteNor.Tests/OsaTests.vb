@@ -129,10 +129,9 @@ Public Class OsaTests
                 Main.AutoSizeButton.PerformClick()
                 Assert.Equal({0.0, 41.0, -10.0}, {Main.OSA_Graph.GraphPane.XAxis.Scale.Min, Main.OSA_Graph.GraphPane.XAxis.Scale.Max, Main.OSA_Graph.GraphPane.YAxis.Scale.Max})
 
-                ' Graph_Click takes the point from Cursor.Position less the window and tab offsets.
+                ' Graph_Click takes the point the click gives, in the graph's own coordinates.
                 Dim Bar As Drawing.PointF = Main.OSA_Graph.GraphPane.GeneralTransform(23, -30, ZedGraph.CoordType.AxisXYScale)
-                Cursor.Position = New Drawing.Point(CInt(Bar.X) + Main.Location.X + Main.Tab_Control.Location.X + 3, CInt(Bar.Y) + Main.Location.Y + Main.Tab_Control.Location.Y + 50)
-                Main.Graph_Click(Main.OSA_Graph, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                Main.Graph_Click(Main.OSA_Graph, New MouseEventArgs(MouseButtons.Left, 1, CInt(Bar.X), CInt(Bar.Y), 0))
                 Assert.True(Main.Table.Rows(2).Cells(5).Selected)
 
                 Main.PowerTilt.PerformClick()
