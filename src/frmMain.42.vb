@@ -800,7 +800,7 @@ Partial Public Class frmMain
     Public Sub ViewLinkedLTSDataMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewLinkedLTSDataMenuItem.Click
         ' This acts only on a node whose text is exactly "[LTS Data]" and whose parent's Name is
         ' the path of an existing file.
-        If TreeView1.SelectedNodes(0).Text = "[LTS Data]" And System.IO.File.Exists(TreeView1.SelectedNodes(0).Parent.Name) Then
+        If TreeView1.SelectedNodes(0).Text = "[LTS Data]" AndAlso System.IO.File.Exists(TreeView1.SelectedNodes(0).Parent.Name) Then
             'View linked LTS file
             frmLTSView.Show()
         End If
