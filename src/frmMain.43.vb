@@ -53,9 +53,9 @@ Partial Public Class frmMain
         Dim LTS850ABS As String = DataGridView1.Rows(Row).Cells(0).Value
         Dim LTS850REL As String = DataGridView1.Rows(Row).Cells(0).Tag
         If Not LTS850REL Is Nothing Then
-            ' A "dBm" tag means the grid is in loss view with the power reading held in the tag.
+            ' A power-unit tag (dBm or watts) means the grid is in loss view with the power reading held in the tag.
             ' The pair is swapped so ABS stays power and REL stays loss in either view.
-            If LTS850REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS850REL) Then
                 Dim Temp As String = LTS850ABS
                 LTS850ABS = LTS850REL
                 LTS850REL = Temp
@@ -65,7 +65,7 @@ Partial Public Class frmMain
         Dim LTS1300ABS As String = DataGridView1.Rows(Row).Cells(1).Value
         Dim LTS1300REL As String = DataGridView1.Rows(Row).Cells(1).Tag
         If Not LTS1300REL Is Nothing Then
-            If LTS1300REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS1300REL) Then
                 Dim Temp As String = LTS1300ABS
                 LTS1300ABS = LTS1300REL
                 LTS1300REL = Temp
@@ -75,7 +75,7 @@ Partial Public Class frmMain
         Dim LTS1310ABS As String = DataGridView1.Rows(Row).Cells(2).Value
         Dim LTS1310REL As String = DataGridView1.Rows(Row).Cells(2).Tag
         If Not LTS1310REL Is Nothing Then
-            If LTS1310REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS1310REL) Then
                 Dim Temp As String = LTS1310ABS
                 LTS1310ABS = LTS1310REL
                 LTS1310REL = Temp
@@ -85,7 +85,7 @@ Partial Public Class frmMain
         Dim LTS1490ABS As String = DataGridView1.Rows(Row).Cells(3).Value
         Dim LTS1490REL As String = DataGridView1.Rows(Row).Cells(3).Tag
         If Not LTS1490REL Is Nothing Then
-            If LTS1490REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS1490REL) Then
                 Dim Temp As String = LTS1490ABS
                 LTS1490ABS = LTS1490REL
                 LTS1490REL = Temp
@@ -95,7 +95,7 @@ Partial Public Class frmMain
         Dim LTS1550ABS As String = DataGridView1.Rows(Row).Cells(4).Value
         Dim LTS1550REL As String = DataGridView1.Rows(Row).Cells(4).Tag
         If Not LTS1550REL Is Nothing Then
-            If LTS1550REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS1550REL) Then
                 Dim Temp As String = LTS1550ABS
                 LTS1550ABS = LTS1550REL
                 LTS1550REL = Temp
@@ -105,7 +105,7 @@ Partial Public Class frmMain
         Dim LTS1625ABS As String = DataGridView1.Rows(Row).Cells(5).Value
         Dim LTS1625REL As String = DataGridView1.Rows(Row).Cells(5).Tag
         If Not LTS1625REL Is Nothing Then
-            If LTS1625REL.Contains("dBm") Then
+            If LTS_IsPowerText(LTS1625REL) Then
                 Dim Temp As String = LTS1625ABS
                 LTS1625ABS = LTS1625REL
                 LTS1625REL = Temp
@@ -157,11 +157,15 @@ Partial Public Class frmMain
             SW.Close()
         End If
 
-        ' A new child node is added on every call, with no check for one already present.
+        ' A child node is added only when none is present yet.
         Dim lts As New TreeNode("[LTS Data]")
         lts.ImageIndex = 14
         lts.SelectedImageIndex = 14
-        PrimaryTrace.Node.Nodes.Add(lts)
+        Dim HasLTS As Boolean = False
+        For Each n As TreeNode In PrimaryTrace.Node.Nodes
+            If n.Text = "[LTS Data]" Then HasLTS = True
+        Next
+        If Not HasLTS Then PrimaryTrace.Node.Nodes.Add(lts)
 
     End Sub
 
@@ -209,25 +213,31 @@ Partial Public Class frmMain
         End If
         Dim Row As Integer = DataGridView1.SelectedCells(0).RowIndex
 
-        ' The displayed value is taken as ABS and the tag as REL with no view check, so the result
-        ' depends on which view the grid shows.
+        ' The value and tag are put in power-first order, so ABS stays power and REL stays loss
+        ' whichever view the grid shows.
         Dim LTS850ABS As String = DataGridView1.Rows(Row).Cells(0).Value
         Dim LTS850REL As String = DataGridView1.Rows(Row).Cells(0).Tag
+        LTS_PowerFirst(LTS850ABS, LTS850REL)
 
         Dim LTS1300ABS As String = DataGridView1.Rows(Row).Cells(1).Value
         Dim LTS1300REL As String = DataGridView1.Rows(Row).Cells(1).Tag
+        LTS_PowerFirst(LTS1300ABS, LTS1300REL)
 
         Dim LTS1310ABS As String = DataGridView1.Rows(Row).Cells(2).Value
         Dim LTS1310REL As String = DataGridView1.Rows(Row).Cells(2).Tag
+        LTS_PowerFirst(LTS1310ABS, LTS1310REL)
 
         Dim LTS1490ABS As String = DataGridView1.Rows(Row).Cells(3).Value
         Dim LTS1490REL As String = DataGridView1.Rows(Row).Cells(3).Tag
+        LTS_PowerFirst(LTS1490ABS, LTS1490REL)
 
         Dim LTS1550ABS As String = DataGridView1.Rows(Row).Cells(4).Value
         Dim LTS1550REL As String = DataGridView1.Rows(Row).Cells(4).Tag
+        LTS_PowerFirst(LTS1550ABS, LTS1550REL)
 
         Dim LTS1625ABS As String = DataGridView1.Rows(Row).Cells(5).Value
         Dim LTS1625REL As String = DataGridView1.Rows(Row).Cells(5).Tag
+        LTS_PowerFirst(LTS1625ABS, LTS1625REL)
 
         Dim s As String
 
@@ -362,15 +372,28 @@ Partial Public Class frmMain
                 If cell.RowIndex >= 0 And cell.ColumnIndex >= 0 Then
                     If cell.Value Is Nothing Then Continue For
                     Dim s As String = cell.Value
-                    ' Cells already showing dBm or "N/A" are left alone, and every other cell
+                    ' Cells already showing a power or ORL unit, or "N/A", are left alone, and every other cell
                     ' trades its value and tag.
-                    If s.IndexOf("dBm") > 0 Or s.IndexOf("N/A") > 0 Then Continue For
+                    If s.IndexOf("dBm") > 0 Or s.IndexOf("nW") > 0 Or s.IndexOf("uW") > 0 Or s.IndexOf("mW") > 0 Or s.IndexOf("ORL") > 0 Or s.IndexOf("N/A") > 0 Then Continue For
                     Dim Temp As String = DataGridView1.Rows(cell.RowIndex).Cells(cell.ColumnIndex).Value
                     DataGridView1.Rows(cell.RowIndex).Cells(cell.ColumnIndex).Value = DataGridView1.Rows(cell.RowIndex).Cells(cell.ColumnIndex).Tag
                     DataGridView1.Rows(cell.RowIndex).Cells(cell.ColumnIndex).Tag = Temp
                 End If
             Next
         Next
+    End Sub
+
+    Private Function LTS_IsPowerText(ByVal s As String) As Boolean
+        Return s.Contains("dBm") Or s.Contains("nW") Or s.Contains("uW") Or s.Contains("mW")
+    End Function
+
+    Private Sub LTS_PowerFirst(ByRef abs As String, ByRef rel As String)
+        If rel Is Nothing Then Exit Sub
+        If LTS_IsPowerText(rel) Then
+            Dim Temp As String = abs
+            abs = rel
+            rel = Temp
+        End If
     End Sub
 
 #End Region
@@ -433,6 +456,7 @@ Partial Public Class frmMain
         Dim LTS_ReadUnits As String, LTS_WriteUnits As String
         Dim LTS_use As Boolean
         Dim br As New BinaryReader(File.Open(node.Name, FileMode.Open))
+        Try
         ' The header fields start at offset 0x0B, after these 11 characters.
         Dim filetype() As Char = br.ReadChars(11) 'this reads the first 11 items from the binary file.
 
@@ -553,6 +577,7 @@ Partial Public Class frmMain
 
             ' The unit is picked from the dBm value before conversion, so the label and
             ' dBmToWatt's scaling use the same thresholds.
+            Dim LTS_AbsDBm As Double = LTS_Abs
             If LTS_ADBI Then
                 If LTS_Abs < -40 Then
                     LTS_WriteUnits = "nW"
@@ -593,7 +618,7 @@ Partial Public Class frmMain
 
             ' A raw -32768 in hundredths divides to -327.68. Readings at either limit are shown as
             ' dashes in both the value and the tag.
-            If LTS_Abs = -327.68 Or LTS_Abs = 327.68 Then
+            If LTS_AbsDBm = -327.68 Or LTS_AbsDBm = 327.68 Then
                 LTS_AbsText = "-----------------"
                 LTS_RelText = "-----------------"
             Else
@@ -610,10 +635,10 @@ Partial Public Class frmMain
                 Else
                     ' Loss is Abs minus Rel, so -10.00 and -3.50 give -6.50 dB. The "00.00" format
                     ' pads to two integer digits, so 5.3 shows as "+05.30 dB".
-                    If (LTS_Abs - LTS_Rel) >= 0 Then
-                        LTS_RelText = "+" & Format(LTS_Abs - LTS_Rel, "00.00").ToString & " dB"
+                    If (LTS_AbsDBm - LTS_Rel) >= 0 Then
+                        LTS_RelText = "+" & Format(LTS_AbsDBm - LTS_Rel, "00.00").ToString & " dB"
                     Else
-                        LTS_RelText = Format(LTS_Abs - LTS_Rel, "00.00").ToString & " dB"
+                        LTS_RelText = Format(LTS_AbsDBm - LTS_Rel, "00.00").ToString & " dB"
                     End If
                 End If
             End If
@@ -653,7 +678,9 @@ Partial Public Class frmMain
             TSB_LTS_chk1625.CheckState = CheckState.Unchecked
         End If
         DataGridView1.ResumeLayout()
+        Finally
         br.Close()
+        End Try
     End Sub
 
 End Class
