@@ -32,9 +32,9 @@ Partial Public Class frmMain
         ' 4 × 7).
         If FileSize = 56 Then LTS_Load5000AFile(node) : Exit Sub
 
-        ' File.Open with only a mode opens for read and write with no sharing, so the file must be
-        ' writable and not held open elsewhere while it loads.
-        Dim bw As New BinaryReader(File.Open(node.Name, FileMode.Open))
+        ' The file is opened read-only and shared, so it may be read-only or held open elsewhere
+        ' while it loads.
+        Dim bw As New BinaryReader(File.Open(node.Name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 
         ' ReadChars counts characters in the reader's default UTF-8 encoding, so this consumes 11
         ' bytes only while those characters are plain ASCII.
@@ -210,6 +210,8 @@ Partial Public Class frmMain
             fileData = objReader.ReadToEnd
             objReader.Close()
         Catch Ex As Exception
+            DataGridView1.Rows.Clear()
+            MessageBox.Show(Ex.Message, "Error", MessageBoxButtons.OK)
             Exit Sub
         End Try
 
@@ -253,15 +255,19 @@ Partial Public Class frmMain
                     SourceValue = Convert.ToDouble(str(i + 3))
                 Catch Ex As Exception
                     ' A section whose three lines after the tag are not all numbers is taken as
-                    ' original LTS text. Its first line goes into column 6 of the row whose index
-                    ' equals the position number, so grid rows must line up with positions for it
-                    ' to land on the right row.
+                    ' original LTS text. Its first line goes into column 6 of the row whose header
+                    ' equals the position number.
                     Dim OriginalLTS As String = str(i + 1)
                     ' Substring(3) skips the leading vbLf left by the split plus "<F".
                     Dim indexSTR As String = str(i).Substring(3)
                     indexSTR = indexSTR.Split(".")(0)
                     OriginalLTS = OriginalLTS.TrimStart(vbLf)
-                    DataGridView1.Rows(indexSTR).Cells(6).Value = OriginalLTS
+                    For Each row As DataGridViewRow In DataGridView1.Rows
+                        If row.HeaderCell.Value IsNot Nothing AndAlso row.HeaderCell.Value.ToString = FilePosition.ToString Then
+                            row.Cells(6).Value = OriginalLTS
+                            Exit For
+                        End If
+                    Next
                     Continue For
                 End Try
 
@@ -523,13 +529,20 @@ Partial Public Class frmMain
         sw.Close() 'Close the file
 
         'Set the selected file to this file
-        Dim SelectedNodesTemp = TreeView1.SelectedNodes
+        Me.Invoke(New MethodInvoker(AddressOf LTS_ReselectNodes))
+
+        Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), "LTS file download complete!", TSB_ConnectionStatus.Bounds.X - 110, TSB_ConnectionStatus.Bounds.Y + 30)
+    End Sub
+
+    Private Sub LTS_ReselectNodes()
+        Dim SelectedNodesTemp As New List(Of TreeNode)
+        For Each node As TreeNode In TreeView1.SelectedNodes
+            SelectedNodesTemp.Add(node)
+        Next
         TreeView1.SelectedNodes.Clear()
         For Each node As TreeNode In SelectedNodesTemp
             TreeView1.SelectedNodes.Add(node)
         Next
-
-        Me.Invoke(New UpdateConnectionToolTip_Delegate(AddressOf UpdateConnectionToolTip), "LTS file download complete!", TSB_ConnectionStatus.Bounds.X - 110, TSB_ConnectionStatus.Bounds.Y + 30)
     End Sub
 
     Public Sub LTS_JumpTo(ByVal sedner As Object, ByVal e As System.EventArgs) Handles TSB_LTS_JumpToTextBox.TextChanged
