@@ -70,7 +70,7 @@ Partial Public Class frmMain
                 ' ".001" counts as an OTDR file, and why four-letter extensions are skipped.
                 If ext.Length = 4 Then
 
-                    If String.Compare(ext, ".sor") = 0 Or (Char.IsDigit(ext(1)) And Char.IsDigit(ext(2)) And Char.IsDigit(ext(3))) Then
+                    If String.Compare(ext, ".trc") = 0 Or String.Compare(ext, ".sor") = 0 Or (Char.IsDigit(ext(1)) And Char.IsDigit(ext(2)) And Char.IsDigit(ext(3))) Then
                         TreeView1.Invoke(New TreeViewNodesAddIndirect_Delegate(AddressOf TreeViewNodesAddIndirect), OTDRParentNode, Path.GetFullPath(fileEntry), Path.GetFileName(fileEntry), 12)
                         OTDRFileCount += 1
                     ElseIf String.Compare(ext, ".osa") = 0 Then
@@ -121,7 +121,8 @@ Partial Public Class frmMain
 
         'List folders that have been removed
         TempTreeNodeCollection = FolderNode.Nodes
-        For Each TempNode In TempTreeNodeCollection
+        For NodeIndex As Integer = TempTreeNodeCollection.Count - 1 To 0 Step -1
+            TempNode = TempTreeNodeCollection(NodeIndex)
             If Directory.Exists(TempNode.Name) Then
             ElseIf File.Exists(TempNode.Name) Then
             Else
@@ -259,6 +260,7 @@ Partial Public Class frmMain
                     dummy(i) = ChrW(RandomGen.Next(97, 122))
                 Next
                 index = FileName.IndexOf(".")
+                If index < 0 Then index = FileName.Length
                 FileName = FileName.Insert(index, "_")
                 FileName = FileName.Insert(index + 1, New String(dummy))
                 filepath = TargetDirectory & "\" & FileName
@@ -269,9 +271,9 @@ Partial Public Class frmMain
             FileNum = 1
 
             Try
-                Dim FileData As New BinaryWriter(File.Open(filepath, FileMode.Create))
-                FileData.Write(Data2)
-                FileData.Close()
+                Using FileData As New BinaryWriter(File.Open(filepath, FileMode.Create))
+                    FileData.Write(Data2)
+                End Using
                 ' The new file goes under the selected folder, or under the folder of a selected
                 ' file, or else under the first root node.
                 If File.Exists(TreeView1.SelectedNode.Name) Then
@@ -324,6 +326,7 @@ Partial Public Class frmMain
                         dummy(i) = ChrW(RandomGen.Next(97, 122))
                     Next
                     index = FileName.IndexOf(".")
+                    If index < 0 Then index = FileName.Length
                     FileName = FileName.Insert(index, "_")
                     FileName = FileName.Insert(index + 1, New String(dummy))
                     filepath = TargetDirectory & "\" & FileName
@@ -334,9 +337,9 @@ Partial Public Class frmMain
                 FileNum = 1
 
                 Try
-                    Dim FileData As New BinaryWriter(File.Open(filepath, FileMode.Create))
-                    FileData.Write(Data2)
-                    FileData.Close()
+                    Using FileData As New BinaryWriter(File.Open(filepath, FileMode.Create))
+                        FileData.Write(Data2)
+                    End Using
 
                     If File.Exists(TreeView1.SelectedNode.Name) Then
                         Node = TreeView1.SelectedNode.Parent
@@ -424,7 +427,7 @@ Partial Public Class frmMain
                 If SerialPort1.IsOpen = True Then
                     'Close stream before disposing of it...
                     SerialPort1.Close()
-                Else
+                ElseIf SafeBaseStream IsNot Nothing Then
                     GC.SuppressFinalize(SafeBaseStream)
                 End If
 
