@@ -35,12 +35,14 @@ Partial Public Class frmMain
                 SerialPort1.Open()
                 SafeBaseStream = SerialPort1.BaseStream
             End If
-            position = SerialPort1.BaseStream.Position
-            value = SerialPort1.BaseStream.ReadByte
-            SerialPort1.BaseStream.Position = position
-            value = SerialPort1.BaseStream.ReadByte
-            SerialPort1.BaseStream.Position = position
-            value = SerialPort1.BaseStream.ReadByte()
+            If SerialPort1.BaseStream.CanSeek Then
+                position = SerialPort1.BaseStream.Position
+                value = SerialPort1.BaseStream.ReadByte
+                SerialPort1.BaseStream.Position = position
+                value = SerialPort1.BaseStream.ReadByte
+                SerialPort1.BaseStream.Position = position
+                value = SerialPort1.BaseStream.ReadByte()
+            End If
 
             SerialPortBytesAvailable = SerialPort1.BytesToRead
             ' Batches of 1000 bytes or fewer are left in the port buffer for a later call.
@@ -110,7 +112,7 @@ Partial Public Class frmMain
         Dim Buffer(0 To 8447) As Byte
         Dim RemainingBytesSize As Integer = Data.Length - StartIndex
         Dim node As New TreeNode
-        Dim TheChars(0 To 15) As Char
+        Dim TheChars(0 To 14) As Char
         Dim TechnicianFolder As String
         Dim StringChars(0 To 255) As Char
         Dim MaxAttempts As Object = 1
@@ -176,6 +178,7 @@ Partial Public Class frmMain
                 Next i
 
                 DotIndex = FileName.IndexOf(".")
+                If DotIndex < 0 Then DotIndex = FileName.Length
                 FileName = FileName.Insert(DotIndex, "_")
                 FileName = FileName.Insert(DotIndex + 1, New String(StringChars))
                 FileFullPath = TechnicianFolder & "\" & FileName & ".TRC"
@@ -212,8 +215,20 @@ Partial Public Class frmMain
             Else
                 For i As Integer = 1 To NumFiles - 1
                     Array.Resize(Buffer, 8448)
-                    ' Busy-waits until a full 8448-byte record is buffered.
+                    ' Busy-waits until a full 8448-byte record is buffered, giving up after 3
+                    ' seconds without new bytes.
+                    Dim RecordTimeout As Date = Now.AddSeconds(3)
+                    Dim LastCount As Integer = SerialPort1.BytesToRead
                     Do
+                        If SerialPort1.BytesToRead <> LastCount Then
+                            LastCount = SerialPort1.BytesToRead
+                            RecordTimeout = Now.AddSeconds(3)
+                        ElseIf Now > RecordTimeout Then
+                            MessageBox.Show("File transfer failed. Please restart the instrument and try again.", "Warning", MessageBoxButtons.OK)
+
+                            SerialPort1.BaseStream.Flush()
+                            Exit Sub
+                        End If
                     Loop While SerialPort1.BytesToRead < 8448              ' Read all 8448 bytes
                     SerialPort1.Read(Buffer, 0, 8448)
 
@@ -241,6 +256,7 @@ Partial Public Class frmMain
                         Next k
 
                         DotIndex = FileName.IndexOf(".")
+                        If DotIndex < 0 Then DotIndex = FileName.Length
                         FileName = FileName.Insert(DotIndex, "_")
                         FileName = FileName.Insert(DotIndex + 1, New String(StringChars))
                         FileFullPath = TechnicianFolder & "\" & FileName & ".TRC"
@@ -461,6 +477,7 @@ Partial Public Class frmMain
                 End While
 
                 LTSData(i).Measurement(j) = DecodeStupidOldLTSFormatBytes.Measurement(0)
+                Try
                 If LTSData(i).Measurement(j).Valid Then
                     ' A valid reading is four ASCII digits read as tens, units, tenths and
                     ' hundredths. For example, "1234" gives 10 + 2 + 0.3 + 0.04 = 12.34.
@@ -477,6 +494,11 @@ Partial Public Class frmMain
                     ' An invalid reading carries only its terminator byte.
                     Temp = SerialPort1.ReadByte 'Should be a CR
                 End If
+                Catch ex As TimeoutException
+                    MessageBox.Show("Please make sure the COM port is set correctly, the USB cable is connected to the LTS-1500, and that it is turned on.", "Transfer Failed", MessageBoxButtons.OK)
+                    ConnectionManagerThread.Resume()
+                    Exit Sub
+                End Try
             Next j
         Next i
 
