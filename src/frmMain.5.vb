@@ -564,7 +564,7 @@ skip:
         Me.PrimaryTrace.dBOffset = CStr(NewOffsetValue)
         Me.TSB_DBOffset_Box.Text = CStr(NewOffsetValue)
 
-        Dim pointIndex As Int16
+        Dim pointIndex As Integer
 
         ' Every point of the primary trace's curve is shifted by the difference from the old
         ' offset, not by the new value, so repeated entries do not stack. Example: offset 1.5,
