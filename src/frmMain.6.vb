@@ -45,13 +45,13 @@ Public Sub OTDR_ToolBarClick_UnitKM(ByVal sender As Object, ByVal e As EventArgs
     My.Settings.Save()
 
     Dim LoadedTrace As TraceFile
-    Dim i As Short
+    Dim i As Integer
     For Each LoadedTrace In LoadedTraces
         If LoadedTrace.FilePath Is Nothing Then Continue For
         ' Each trace's curve is found by using its file path as the curve label. X values are
         ' scaled in place, so running the conversion twice would apply the factor twice.
         With OTDR_Graph.GraphPane.CurveList(LoadedTrace.FilePath).Points
-            Dim EndOfTrace As Short = .Count - 1
+            Dim EndOfTrace As Integer = .Count - 1
             For i = 0 To EndOfTrace
                 ' Conversion factors to km are 1 kf = 0.3048 km, 1 ft = 0.0003048 km and 1 mi =
                 ' 1.609344 km. For example, 10 kf becomes 3.048 km.
@@ -139,8 +139,8 @@ Public Sub OTDR_ToolBarClick_UnitKM(ByVal sender As Object, ByVal e As EventArgs
             'Update Schematic
             Try
 
-                ' Only the first link row's distance column is converted. Any Exit Sub in this
-                ' block returns before UpdateSchematicImage runs.
+                ' Only the first link row's distance column is converted. If it cannot be read,
+                ' this block is left and UpdateSchematicImage still runs.
                 EventPositionText = LinkList.Items(0).SubItems(2).Text.ToUpper
                 If EventPositionText.EndsWith(" KF") Or
                   EventPositionText.EndsWith(" FT") Or
@@ -151,12 +151,12 @@ Public Sub OTDR_ToolBarClick_UnitKM(ByVal sender As Object, ByVal e As EventArgs
                     EventPositionText.EndsWith("MI") Then
                     EventPositionText = EventPositionText.Substring(0, EventPositionText.Length - 2)
                 Else
-                    Exit Sub
+                    Exit Try
                 End If
                 Try
                     EventPosition = Convert.ToDouble(EventPositionText)
                 Catch ex As Exception
-                    Exit Sub
+                    Throw
                 End Try
                 If FromUnit = 1 Then
                     EventPosition = EventPosition * 0.3048
@@ -185,9 +185,10 @@ Public Sub OTDR_ToolBarClick_UnitKF(ByVal sender As Object, ByVal e As EventArgs
 
     Dim FromUnit As Integer
     FromUnit = 0
-    ' There is no "Ft" case here: FromUnit is 1 when coming from km and 0 otherwise, which is
-    ' treated as miles.
+    ' FromUnit is 1 when coming from km, 2 when the stored setting is "Ft", and 0 otherwise, which
+    ' is treated as miles.
     If TSB_Unit_Km.Checked = True Then FromUnit = 1
+    If My.Settings.Units = "Ft" Then FromUnit = 2
 
     TSB_Unit_Km.Checked = False
     TSB_Unit_Kf.Checked = True
@@ -208,6 +209,8 @@ Public Sub OTDR_ToolBarClick_UnitKF(ByVal sender As Object, ByVal e As EventArgs
                 ' 1 km = 3.2808399 kf and 1 mi = 5.28 kf. For example, 2 mi becomes 10.56 kf.
                 If FromUnit = 1 Then
                     .Item(i).X = .Item(i).X * 3.2808399
+                ElseIf FromUnit = 2 Then
+                    .Item(i).X = .Item(i).X * 0.001
                 Else
                     .Item(i).X = .Item(i).X * 5.28
                 End If
@@ -222,6 +225,8 @@ Public Sub OTDR_ToolBarClick_UnitKF(ByVal sender As Object, ByVal e As EventArgs
             For k = 0 To ThisCurve.NPts - 1
                 If FromUnit = 1 Then
                     ThisCurve.Points(k).X = ThisCurve.Points(k).X * 3.2808399
+                ElseIf FromUnit = 2 Then
+                    ThisCurve.Points(k).X = ThisCurve.Points(k).X * 0.001
                 Else
                     ThisCurve.Points(k).X = ThisCurve.Points(k).X * 5.28
                 End If
