@@ -73,6 +73,8 @@ Partial Public Class frmMain
             Me.ScopeImage.Visible = False
             Me.LinkList.Visible = False
 
+            Try
+
             ' A fresh document does the actual printing. It takes the controller and settings the
             ' user picked on the first document.
             Dim Firstthreadprint As New clsPrintOTDRBatch
@@ -83,6 +85,7 @@ Partial Public Class frmMain
 
             Me.PrintDialog1.Document.Print()
 
+            Finally
             Me.LinkList.Visible = True
             Me.ScopeImage.Visible = True
             Me.PreviewImage.Visible = True
@@ -91,6 +94,7 @@ Partial Public Class frmMain
             Me.OTDR_Graph.Visible = True
 
             Me.Enabled = True
+            End Try
         End If
     End Sub
 
