@@ -21,12 +21,12 @@ Partial Public Class frmMain
         OTDR = New System.IO.BinaryReader(System.IO.File.Open(LoadTrace.FilePath, IO.FileMode.Open))
         ' The file must hold at least the 4064 UInt16 samples read next (4064 × 2 = 8128 bytes). A
         ' shorter file adds no curve and no entry to LoadedTraces.
-        If OTDR.BaseStream.Length < 8128 Then Exit Sub
+        If OTDR.BaseStream.Length < 8128 Then OTDR.Close() : Exit Sub
         ' Each sample word goes through SwitchEndian, as do the two-byte header fields below.
         ' Single bytes are used as read.
         For i = 0 To 4063 : Trace.Data(i) = SwitchEndian(OTDR.ReadUInt16) : Next
         ' If this read fails, the trace is not added to either graph or to LoadedTraces.
-        Try : Trace.InternalName = OTDR.ReadChars(15) : Catch : Exit Sub : End Try
+        Try : Trace.InternalName = OTDR.ReadChars(15) : Catch : OTDR.Close() : Exit Sub : End Try
         ' Header fields are read strictly in file order, so adding or skipping one read shifts
         ' every field after it.
         OTDR.ReadByte() 'Upper case A (discard)
@@ -190,9 +190,9 @@ Partial Public Class frmMain
         LoadTrace.CurrentAverage = Trace.CurrentAverage
         LoadTrace.AverageMode = Trace.Averages
         Try
-            ' The stamp is built month/day/year and parsed with the current culture. Text that
+            ' The stamp is built month/day/year and parsed with the invariant culture. Text that
             ' culture cannot parse falls back to the load time.
-            timestamp = DateTime.Parse(Trace.Month.ToString & "/" & Trace.Day.ToString & "/" & Trace.Year.ToString & " " & Trace.Hour.ToString & ":" & Trace.Minute.ToString)
+            timestamp = DateTime.Parse(Trace.Month.ToString & "/" & Trace.Day.ToString & "/" & Trace.Year.ToString & " " & Trace.Hour.ToString & ":" & Trace.Minute.ToString, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             timestamp = Now
         End Try
@@ -303,6 +303,7 @@ Partial Public Class frmMain
             Activeindex = Aindex
         Else : Activeindex = Bindex
         End If
+        HScrollBar1.Value = Activeindex
         DoZoom()
         OTDR_Graph.Refresh()
     End Sub
