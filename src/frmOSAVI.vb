@@ -116,7 +116,7 @@ Public Class frmOSAVI
         DataFromSerial = frmMain.SerialPort1.ReadByte
         If DataFromSerial = Asc("F") Then
             'SLOW start frame
-            Do While frmMain.SerialPort1.BytesToRead = 0 : Loop 'Poll/wait for the next
+            If WaitForBytesWithTimeout(1, 1000) = False Then Exit Sub 'Poll/wait for the next
             DataFromSerial = frmMain.SerialPort1.ReadByte
             If DataFromSerial = Asc("R") Then
                 UsingErrorCheck = False
@@ -298,8 +298,10 @@ Public Class frmOSAVI
                 If PixelCount < 0 And Ena Then Exit For
             Next
         Loop
+        Dim OldImage As System.Drawing.Image = VirtualScreen.Image
         VirtualScreen.Image = System.Drawing.Image.FromStream(BitmapStream)
         VirtualScreen.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot Me.image Then OldImage.Dispose()
     End Sub
 
     Private Sub ScreenClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles VirtualScreen.MouseClick, PictureBox1.MouseClick
