@@ -37,7 +37,9 @@ Public Class frmOTDRHeader
     End Sub
 
     Private Sub btnSaveChanges_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveChanges.Click
-        SaveHeader(frmMain.PrimaryTrace.Node.Name)
+        If frmMain.PrimaryTrace IsNot Nothing AndAlso frmMain.PrimaryTrace.Node IsNot Nothing Then
+            SaveHeader(frmMain.PrimaryTrace.Node.Name)
+        End If
         Me.Close()
     End Sub
 
@@ -66,6 +68,7 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
                 Next
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK)
         End Try
         Me.Close()
     End Sub
@@ -165,12 +168,11 @@ Private Sub btnApplyToDirectory_Click(ByVal sender As System.Object, ByVal e As 
             Dim biScope As IO.BinaryReader
             tmppos = memoString.IndexOf("[scope]")
             ' The 9 skips the 7 characters of "[scope]" plus the CR LF that WriteLine puts after
-            ' it, so with the tag at character 1000 the binary read starts at byte 1009. This byte
-            ' offset matches the character index only while every character before the tag is
-            ' stored as one byte.
+            ' it, so with the tag at byte 1000 the binary read starts at byte 1009. The byte
+            ' offset of the tag is the UTF-8 byte length of the text before it.
             tmppos += 9
             biScope = New System.IO.BinaryReader(System.IO.File.Open(FilePath, IO.FileMode.Open, IO.FileAccess.Read))
-            biScope.BaseStream.Position = tmppos
+            biScope.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(memoString.Substring(0, tmppos - 9)) + 9
             ' The scope block is taken as a fixed 195414 bytes after the tag. ReadBytes returns a
             ' shorter array if the file ends first.
             sfData = biScope.ReadBytes(195414)
