@@ -166,6 +166,7 @@ Public Class frmOTDRVI
             ' resumes with the next frame.
             If frmMain.SerialPort1.BytesToRead > 100000 Then
                 frmMain.SerialPort1.ReadExisting()
+                Exit Sub
             End If
         Catch ex As Exception
             COMErrorFlag = True
@@ -439,7 +440,7 @@ Public Class frmOTDRVI
                     BitmapStream.WriteByte(Palette2(PairCount).ToArgb And &HFF)
                 End If
                 BitmapPosition -= 3
-                If BitmapPosition < 0 Then Exit For
+                If BitmapPosition < 56 Then Exit Do
 
             Next
 
@@ -448,8 +449,11 @@ Public Class frmOTDRVI
         ' Because the pixels were written back to front, the loaded picture comes out mirrored
         ' left to right, and the flip below undoes that. BitmapStream stays open as a field, which
         ' Image.FromStream needs for as long as the image is in use.
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
 
 
     End Sub
@@ -1070,6 +1074,7 @@ Public Class frmOTDRVI
         Else
             Scale += 1
         End If
+        If Scale > 255 Then Scale = 255
         ' The handshake goes like this: send &H3B, wait for a reply, send the new Scale, wait for
         ' a reply, then switch the local rate. SendByte takes a Byte, so Scale has to stay within
         ' 0 to 255.
@@ -1168,6 +1173,8 @@ Public Class frmOTDRVI
         Else
             Scale += 5
             frmMain.SerialPort1.BaudRate = 100000000 / ((Scale + 1) * 8)
+            AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
+            ToolStrip1.Refresh()
             Exit Sub
         End If
 
