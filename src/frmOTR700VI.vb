@@ -265,7 +265,9 @@ Public Class frmOTR700VI
 
         ReDim Buffer(Max3)
         Label1.Text = Math.Floor(Now.Subtract(MasterTimer).TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
-        frmMain.SerialPort1.Read(Buffer, 0, Max3)
+        While Max3SoFar < Max3
+            Max3SoFar += frmMain.SerialPort1.Read(Buffer, Max3SoFar, Max3 - Max3SoFar)
+        End While
 
         'Scan down the frame
         If UsingErrorCheck = True Then
@@ -336,7 +338,9 @@ Public Class frmOTR700VI
             Next
         End While
 
+        Dim OldImage As Drawing.Image = PictureBox1.Image
         PictureBox1.Image = Drawing.Image.FromStream(BitmapStream)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
     End Sub
 
@@ -365,6 +369,7 @@ Public Class frmOTR700VI
                 num = frmMain.SerialPort1.BytesToRead
                 Timeout = Now.AddMilliseconds(500)
             ElseIf Now > Timeout Then  'We're going to assume an error
+                Stream.Close()
                 Exit Sub
             End If
         End While
@@ -378,9 +383,9 @@ Public Class frmOTR700VI
         Next
         CheckSum = CheckSum Mod 65536
 
-        If CheckSum <> Check Then Exit Sub
+        If CheckSum <> Check Then Stream.Close() : Exit Sub
 
-        Stream.Write(Buffer, 0, 8128)
+        Stream.Write(Buffer, 0, Max3)
         Stream.Close()
     End Sub
 
