@@ -391,7 +391,7 @@ Partial Public Class frmOVPVI
         ' the first pixel received lands at bytes 230451–230453. With bottom-up rows that is the
         ' right end of the top row, which is why the image is mirrored after decoding.
         ImageCount = 230453
-        While DataCount < FrameSize
+        While DataCount < FrameSize AndAlso ImageCount >= 54
             ' Data is pairs of run length and colour index: 03 07 gives three pixels of colour 7.
             ' A run is one byte, so a full 76800-pixel screen needs at least 302 pairs, 604 bytes.
             Run = Data(DataCount)
@@ -429,11 +429,13 @@ Partial Public Class frmOVPVI
                 ' Each pixel moves three bytes back; 76800 pixels span 230400 bytes, ending at
                 ' offset 54 where the header stops.
                 ImageCount = ImageCount - 3
-                If ImageCount < 0 Then Exit For
+                If ImageCount < 54 Then Exit For
             Next
         End While
 
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
         PictureBox1.Image = Image.FromStream(BitmapStream)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
         ' FlipX turns the right-to-left rows written above into left-to-right order.
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
     End Sub
@@ -451,6 +453,7 @@ Partial Public Class frmOVPVI
         ' FileMode.Create creates or empties the file before any data arrives, so a timeout or bad
         ' checksum leaves it empty.
         Dim FSblock As New FileStream("C:\test.001", FileMode.Create)
+        Try
 
         Dim FrameSize As Integer = frmMain.SerialPort1.ReadByte()
         FrameSize = FrameSize << 8
@@ -486,9 +489,12 @@ Partial Public Class frmOVPVI
             Exit Sub
         End If
 
-        ' Data holds FrameSize + 1 bytes, so this needs a FrameSize of at least 8127.
-        FSblock.Write(Data, 0, 8128)
+        ' Data holds FrameSize + 1 bytes; only the FrameSize bytes received are written.
+        FSblock.Write(Data, 0, FrameSize)
         FSblock.Close()
+        Finally
+            FSblock.Close()
+        End Try
     End Sub
 
 
