@@ -331,8 +331,11 @@ Public Class frmTLSVI
         End While
 
         'Show the virtual screen
+        Dim previousImage As Image = VirtualScreen.Image
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
         VirtualScreen.Image = Image.FromStream(BitmapStream)
         VirtualScreen.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If previousImage IsNot Nothing AndAlso previousImage IsNot ScreenImage Then previousImage.Dispose()
 
     End Sub
 
@@ -567,6 +570,7 @@ Public Class frmTLSVI
 
         throttle = CInt((12500000 / frmMain.SerialPort1.BaudRate) - 1)
         If throttle > 115 Then Exit Sub
+        Dim originalBaudRate As Integer = frmMain.SerialPort1.BaudRate
         If throttle > 75 Then
             throttle += 40
         ElseIf throttle > 50 Then
@@ -590,9 +594,9 @@ Public Class frmTLSVI
                 'There is nothing we can do and thus revert back to the original speed
                 throttle += 5
                 ' 100000000 / ((throttle + 1) * 8) equals 12500000 / (throttle + 1), the inverse
-                ' of the throttle computed from BaudRate above. On this path the port is set from
-                ' throttle + 5.
-                frmMain.SerialPort1.BaudRate = CInt(100000000 / ((throttle + 1) * 8))
+                ' of the throttle computed from BaudRate above. On this path the port keeps the
+                ' rate it had on entry.
+                frmMain.SerialPort1.BaudRate = originalBaudRate
                 SpeedLabel.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString + "kb/s"
                 ToolStrip.Refresh()
                 Exit Sub
@@ -652,6 +656,7 @@ Public Class frmTLSVI
 
         throttle = CInt((12500000 / frmMain.SerialPort1.BaudRate) - 1)
         If throttle < 10 Then Exit Sub
+        Dim originalBaudRate As Integer = frmMain.SerialPort1.BaudRate
         If throttle > 75 Then
             throttle -= 30
         ElseIf throttle > 50 Then
@@ -669,7 +674,7 @@ Public Class frmTLSVI
                 'The throttle command was not accepted by the servers, 
                 'There is nothing we can do and thus revert back to the original speed
                 throttle += 5
-                frmMain.SerialPort1.BaudRate = CInt(100000000 / ((throttle + 1) * 8))
+                frmMain.SerialPort1.BaudRate = originalBaudRate
                 SpeedLabel.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString + "kb/s"
                 ToolStrip.Refresh()
                 Exit Sub
