@@ -271,7 +271,7 @@ Public Class frmTutorialWindow
                 Exit Sub
             End If
             Dim statcolpos As Point = frmMain.StatsCollapseButton.PointToClient(cursorpos)
-            If statcolpos.X > 0 And statcolpos.Y > 0 And statcolpos.X < frmMain.StatsCollapseButton.Width And statcolpos.Y < frmMain.StatsCollapseButton.Height Then
+            If frmMain.StatsCollapseButton.Visible = True And statcolpos.X > 0 And statcolpos.Y > 0 And statcolpos.X < frmMain.StatsCollapseButton.Width And statcolpos.Y < frmMain.StatsCollapseButton.Height Then
                 Me.TutorialText.Text = "This button closes the extended stats table, allowing you to view the graph, the single channel stats table, and the channel power overview table."
                 Exit Sub
             End If
