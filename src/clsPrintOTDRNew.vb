@@ -612,7 +612,7 @@ Public Class clsPrintOTDRNew
         ' BoxHeight is measured here and in DrawHeader only. The event table, the link row and the
         ' LTS grid all size their rows from it, so a header routine must run on page one before
         ' any of them. A row is one measured line of 8-point text plus 7 points of padding.
-        BoxHeight = (e.Graphics.MeasureString(HeaderText(0), New Font(PrintFont, FontStyle.Regular), e.MarginBounds.Width).Height + 7)
+        BoxHeight = (e.Graphics.MeasureString(HeaderText(0), PrintFont, e.MarginBounds.Width).Height + 7)
 
         ' With a scope image, the image takes a 300-point column on the right beside the header
         ' fields. Without one, the fields use the full margin width.
@@ -676,9 +676,9 @@ Public Class clsPrintOTDRNew
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, PageWidth - 150, BoxHeight)
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left + PageWidth - 150, CurrentHeight, PageWidth - 150, BoxHeight)
 
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, PageWidth - 150, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, PageWidth - 150, BoxHeight))
                 LeftMargin = LeftMargin + PageWidth - 150
-                e.Graphics.DrawString(HeaderText(j + 1), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth - 150 + 2, CurrentHeight + 3, PageWidth - 150, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j + 1), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth - 150 + 2, CurrentHeight + 3, PageWidth - 150, BoxHeight))
 
                 LeftMargin = e.MarginBounds.Left
                 CurrentHeight += BoxHeight
@@ -689,7 +689,7 @@ Public Class clsPrintOTDRNew
             ' rectangle and anything past it is cut off.
             e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3)
 
-            e.Graphics.DrawString(frmMain.Header.Notes, New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3))
+            e.Graphics.DrawString(frmMain.Header.Notes, PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3))
 
             CurrentHeight += BoxHeight * 3 - 5
 
@@ -698,7 +698,7 @@ Public Class clsPrintOTDRNew
         Else 'No trace lock
             For j As Short = 0 To 1
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight)
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight))
                 CurrentHeight += BoxHeight
             Next
             For j As Short = 2 To 10
@@ -706,16 +706,16 @@ Public Class clsPrintOTDRNew
                 ' rows of two half-width cells. Fields 0 and 1 take full-width rows above.
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, PageWidth, BoxHeight)
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left + PageWidth, CurrentHeight, PageWidth, BoxHeight)
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, PageWidth, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, CurrentHeight + 3, PageWidth, BoxHeight))
                 LeftMargin += PageWidth
-                e.Graphics.DrawString(HeaderText(j + 1), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth + 2, CurrentHeight + 3, PageWidth, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j + 1), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth + 2, CurrentHeight + 3, PageWidth, BoxHeight))
                 LeftMargin = e.MarginBounds.Left
                 CurrentHeight += BoxHeight
                 j += 1
             Next
 
             e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3)
-            e.Graphics.DrawString(frmMain.Header.Notes, New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3))
+            e.Graphics.DrawString(frmMain.Header.Notes, PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3))
             CurrentHeight += BoxHeight * 3 - 5
 
 
@@ -758,14 +758,14 @@ Public Class clsPrintOTDRNew
         'Calculate the width of the printable area
         PageWidth = (e.MarginBounds.Right - e.MarginBounds.Left) / 2
 
-        BoxHeight = (e.Graphics.MeasureString(HeaderText(0), New Font(PrintFont, FontStyle.Regular), e.MarginBounds.Width).Height + 7)
+        BoxHeight = (e.Graphics.MeasureString(HeaderText(0), PrintFont, e.MarginBounds.Width).Height + 7)
 
         ' The job number starts one BoxHeight above the cursor, and the fields begin two rows
         ' below it.
         CurrentHeight = TopMargin - BoxHeight
 
         '#### Draw the Job Number - Begin ####
-        e.Graphics.DrawString("Job: " & frmMain.Header.JobNumber, New Font(PrintFont, FontStyle.Bold), Brushes.Black, LeftMargin, CurrentHeight)
+        e.Graphics.DrawString("Job: " & frmMain.Header.JobNumber, BoldFont, Brushes.Black, LeftMargin, CurrentHeight)
         CurrentHeight += (BoxHeight * 2)
         '#### Draw the Job Number -end ####
 
@@ -814,7 +814,7 @@ Public Class clsPrintOTDRNew
 
             For j As Short = 0 To 3
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight)
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight))
                 CurrentHeight += BoxHeight
             Next
 
@@ -824,9 +824,9 @@ Public Class clsPrintOTDRNew
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, PageWidth - 150, BoxHeight)
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left + PageWidth - 150, CurrentHeight, PageWidth - 150, BoxHeight)
 
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, PageWidth - 150, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, PageWidth - 150, BoxHeight))
                 LeftMargin = LeftMargin + PageWidth - 150
-                e.Graphics.DrawString(HeaderText(j + 1), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth - 150, CurrentHeight + 3, PageWidth - 150, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j + 1), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth - 150, CurrentHeight + 3, PageWidth - 150, BoxHeight))
 
                 LeftMargin = e.MarginBounds.Left
                 CurrentHeight += BoxHeight
@@ -835,7 +835,7 @@ Public Class clsPrintOTDRNew
 
             e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3)
 
-            e.Graphics.DrawString(frmMain.Header.Notes, New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3))
+            e.Graphics.DrawString(frmMain.Header.Notes, PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, BoxHeight * 3 - 3))
 
             CurrentHeight += BoxHeight * 3 - 5
 
@@ -844,7 +844,7 @@ Public Class clsPrintOTDRNew
         Else 'No trace lock
             For j As Short = 0 To 1
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight)
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight))
                 CurrentHeight += BoxHeight
             Next
 
@@ -852,9 +852,9 @@ Public Class clsPrintOTDRNew
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, PageWidth, BoxHeight)
                 e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left + PageWidth, CurrentHeight, PageWidth, BoxHeight)
 
-                e.Graphics.DrawString(HeaderText(j), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, PageWidth, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, PageWidth, BoxHeight))
                 LeftMargin += PageWidth
-                e.Graphics.DrawString(HeaderText(j + 1), New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth, CurrentHeight + 3, PageWidth, BoxHeight))
+                e.Graphics.DrawString(HeaderText(j + 1), PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + PageWidth, CurrentHeight + 3, PageWidth, BoxHeight))
 
                 LeftMargin = e.MarginBounds.Left
                 CurrentHeight += BoxHeight
@@ -863,7 +863,7 @@ Public Class clsPrintOTDRNew
 
             e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, CurrentHeight, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3)
 
-            e.Graphics.DrawString(frmMain.Header.Notes, New Font(PrintFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3))
+            e.Graphics.DrawString(frmMain.Header.Notes, PrintFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, CurrentHeight + 3, e.MarginBounds.Right - e.MarginBounds.Left, BoxHeight * 3))
 
             CurrentHeight += BoxHeight * 3 - 5
 
