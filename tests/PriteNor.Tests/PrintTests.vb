@@ -190,6 +190,18 @@ Public Class PrintTests
         End Using
     End Sub
 
+    ''' <summary>The LTS grid of Print and of Print Batch: a wavelength without its relative value gets no reference.</summary>
+    <Fact>
+    Public Sub LtsReferenceIsLeftEmptyWithoutARelativeValue()
+        Dim Lts As String = vbCrLf & "[LTS]" & vbCrLf & "[LTS:850:ABS]-20.50 dBm[/LTS:850:ABS]" & vbCrLf & "[LTS:850:REL][/LTS:850:REL]" & vbCrLf & _
+                            "[LTS:1310:ABS]-10.00 dBm[/LTS:1310:ABS]" & vbCrLf & "[LTS:1310:REL]-07.50 dB[/LTS:1310:REL]" & vbCrLf & "[/LTS]"
+        Dim Batch As New clsPrintOTDR With {.TraceData = Lts}
+        Dim Print As New clsPrintOTDRNew With {.TraceData = Lts}
+        Batch.GetLTSData()
+        Print.GetLTSData()
+        Assert.Equal({Nothing, "2.5 dBm", Nothing, "2.5 dBm"}, {Batch.Ref850, Batch.Ref1310, Print.Ref850, Print.Ref1310})
+    End Sub
+
     <Theory>
     <InlineData("/d/a.TRC", "/d/B.TRC", -1)>
     <InlineData("/d/A.TRC", "/d/a.TRC", -1)>
