@@ -179,7 +179,7 @@ Partial Public Class frmMain
         Day = FileData(FilePtr + 36)
         ' If the bytes do not form a parsable date, the current local time is written instead.
         Try
-            CurrentDateTime = DateTime.Parse(Month.ToString & "/" & Day.ToString & "/" & Year.ToString & " " & Hour.ToString & ":" & Minute.ToString)
+            CurrentDateTime = DateTime.Parse(Month.ToString & "/" & Day.ToString & "/" & Year.ToString & " " & Hour.ToString & ":" & Minute.ToString, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             CurrentDateTime = Now
         End Try
@@ -278,7 +278,7 @@ Partial Public Class frmMain
         NXGNTrace.Month = FileData(&H1FDE)
         NXGNTrace.Day = FileData(&H1FDF)
         NXGNTrace.Year = FileData(&H1FE0)
-        CurrentDateTime = DateTime.Parse(NXGNTrace.Month.ToString & "/" & NXGNTrace.Day.ToString & "/" & NXGNTrace.Year.ToString & " " & NXGNTrace.Hour.ToString & ":" & NXGNTrace.Minute.ToString)
+        CurrentDateTime = DateTime.Parse(NXGNTrace.Month.ToString & "/" & NXGNTrace.Day.ToString & "/" & NXGNTrace.Year.ToString & " " & NXGNTrace.Hour.ToString & ":" & NXGNTrace.Minute.ToString, System.Globalization.CultureInfo.InvariantCulture)
 
         If NXGNTrace.PulseWidth = 0 And NXGNTrace.Range = 0 Then
             ' The trace tail is zeroed according to the pulse width and range pair. &HFC0 to &HFDF
