@@ -373,4 +373,19 @@ Public Class InstrumentTests
         End Using
     End Sub
 
+    ''' <summary>A downloaded record's stamp (month 6, day 15 of 2024) is month first in a day-first culture too.</summary>
+    <Fact>
+    Public Sub DownloadedStampIsMonthFirstInADayFirstCulture()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Using Dir As New TestFolder, Main As New frmMain
+                Main.SaveOTDRFileFromOVXInstrumentFile(Path.Combine(Dir.Path, "A.TRC"), Record("A"))
+                Assert.Contains("[TimeStamp]" & vbCrLf & "15/06/2024 10:30:00" & vbCrLf, File.ReadAllText(Path.Combine(Dir.Path, "A.TRC")))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+
 End Class
