@@ -379,4 +379,22 @@ Public Class OtdrTests
         GetType(frmMain).GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, e})
     End Sub
 
+    ''' <summary>A raw trace's stamp (month 6, day 15 of 2024) is month first in a day-first culture too.</summary>
+    <Fact>
+    Public Sub RawTraceStampIsMonthFirstInADayFirstCulture()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Using Dir As New TestFolder, Main As New frmMain
+                Dim Trace As New TraceFile
+                Trace.FilePath = Dir.Write("t.001", InstrumentTests.Record("T"))
+                Trace.Node = New TreeNode With {.Name = Trace.FilePath}
+                Main.LoadRawTrace(Trace)
+                Assert.Equal("15/06/2024 10:30:00", Trace.DateTime)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+
 End Class
