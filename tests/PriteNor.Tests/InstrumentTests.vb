@@ -388,4 +388,12 @@ Public Class InstrumentTests
         End Try
     End Sub
 
+    ''' <summary>Scope pixel codes below the grid's are black; the rest keep their grey.</summary>
+    <Fact>
+    Public Sub ScopePixelCodesBelowTheGridAreBlack()
+        Using Main As New frmMain
+            Assert.Equal(New Byte() {0, 0, 96, 255}, {Main.ScopeToRGBConvert(0), Main.ScopeToRGBConvert(159), Main.ScopeToRGBConvert(200), Main.ScopeToRGBConvert(250)})
+        End Using
+    End Sub
+
 End Class
