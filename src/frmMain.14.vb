@@ -323,7 +323,7 @@ SkipBaudRate:
             If Not SerialPort1 Is Nothing Then
                 If SerialPort1.IsOpen Then
                     SerialPort1.Close()
-                Else
+                ElseIf SafeBaseStream IsNot Nothing Then
                     GC.SuppressFinalize(SafeBaseStream)
                 End If
                 SerialPort1 = Nothing
