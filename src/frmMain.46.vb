@@ -75,7 +75,7 @@ Partial Public Class frmMain
             If SerialPort1 IsNot Nothing Then
                 If SerialPort1.IsOpen Then
                     SerialPort1.Close()
-                Else
+                ElseIf SafeBaseStream IsNot Nothing Then
                     GC.SuppressFinalize(SafeBaseStream)
                 End If
 
