@@ -369,6 +369,21 @@ Public Class OtdrTests
         End Using
     End Sub
 
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub TraceReadersSkipALeadingBlankLineAndBadReferenceLines(ByVal Ovxa As Boolean)
+        Using Main As New frmMain
+            Dim Trace As New TraceFile
+            Trace.FilePath = "t.TRC"
+            Trace.Node = New TreeNode With {.Name = Trace.FilePath}
+            Trace.FileString = Trc(1310, Table, Ovxa).Replace("[TraceData]" & vbCrLf, "[TraceData]" & vbCrLf & vbCrLf) & "[TraceData2]" & vbCrLf & "(0,1)" & vbCrLf & vbCrLf & "(1,2)" & vbCrLf & "[/TraceData2]"
+            If Ovxa Then Main.LoadOVXATraceFile(Trace) Else Main.LoadTraceFile(Trace)
+            Dim Curves = Main.OTDR_Graph.GraphPane.CurveList.Where(Function(c) c.Label.Text = Trace.FilePath).Select(Function(c) c.Points.Count)
+            Assert.Equal(If(Ovxa, {1000}, {1000, 2}), Curves.ToArray)
+        End Using
+    End Sub
+
     ''' <summary>Closes the program and puts back the settings the test changed.</summary>
     Public Shared Sub Finish(ByVal Main As frmMain)
         TestApp.Close(Main)
