@@ -198,13 +198,13 @@ Public Sub OTDR_ToolBarClick_UnitKF(ByVal sender As Object, ByVal e As EventArgs
     My.Settings.Save()
 
     Dim LoadedTrace As TraceFile
-    Dim i As Short
+    Dim i As Integer
     For Each LoadedTrace In LoadedTraces
         ' "= Nothing" on a String is also true for an empty path, whereas the km handler tests
         ' only Is Nothing.
         If LoadedTrace.FilePath = Nothing Then Continue For
         With OTDR_Graph.GraphPane.CurveList(LoadedTrace.FilePath).Points
-            Dim EndOfTrace As Short = .Count - 1
+            Dim EndOfTrace As Integer = .Count - 1
             For i = 0 To EndOfTrace
                 ' 1 km = 3.2808399 kf and 1 mi = 5.28 kf. For example, 2 mi becomes 10.56 kf.
                 If FromUnit = 1 Then
@@ -284,12 +284,12 @@ Public Sub OTDR_ToolBarClick_UnitKF(ByVal sender As Object, ByVal e As EventArgs
                     EventPositionText.EndsWith("MI") Then
                     EventPositionText = EventPositionText.Substring(0, EventPositionText.Length - 2)
                 Else
-                    Exit Sub
+                    Exit Try
                 End If
                 Try
                     EventPosition = Convert.ToDouble(EventPositionText)
                 Catch ex As Exception
-                    Exit Sub
+                    Throw
                 End Try
                 If FromUnit = 1 Then
                     EventPosition = EventPosition * 3.2808399
@@ -328,11 +328,11 @@ Public Sub OTDR_ToolBarClick_UnitMI(ByVal sender As Object, ByVal e As EventArgs
     My.Settings.Save()
 
     Dim LoadedTrace As TraceFile
-    Dim i As Short
+    Dim i As Integer
     For Each LoadedTrace In LoadedTraces
         If LoadedTrace.FilePath = Nothing Then Continue For
         With OTDR_Graph.GraphPane.CurveList(LoadedTrace.FilePath).Points
-            Dim EndOfTrace As Short = .Count - 1
+            Dim EndOfTrace As Integer = .Count - 1
             For i = 0 To EndOfTrace
                 ' 1 km = 0.621371192 mi, 1 ft = 1/5280 mi and 1 kf = 1/5.28 mi. For example, 10 kf
                 ' becomes about 1.894 mi.
@@ -418,12 +418,12 @@ Public Sub OTDR_ToolBarClick_UnitMI(ByVal sender As Object, ByVal e As EventArgs
                     EventPositionText.EndsWith("FT") Then
                     EventPositionText = EventPositionText.Substring(0, EventPositionText.Length - 2)
                 Else
-                    Exit Sub
+                    Exit Try
                 End If
                 Try
                     EventPosition = Convert.ToDouble(EventPositionText)
                 Catch ex As Exception
-                    Exit Sub
+                    Throw
                 End Try
                 If FromUnit = 1 Then
                     EventPosition = EventPosition * 0.621371192
