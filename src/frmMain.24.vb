@@ -397,14 +397,14 @@ Partial Public Class frmMain
     temp = temptextstream.ReadToEnd()
     temptextstream.Close()
 
-    ' The character index from the text read is used as the byte position for the binary read.
+    ' The byte position of the binary read is the UTF-8 byte length of the text before the tag.
     index = temp.IndexOf("[scope]")
     index = index + 9   ''go past the\x00\x00 @\x00 terminators + 3 \x00
 
     ''point streamreader to correct start point
     stream = New BinaryReader(File.Open(trace.FilePath, FileMode.Open, FileAccess.Read))
     ReDim buffer(195414)
-    stream.BaseStream.Position = index
+    stream.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(temp.Substring(0, index - 9)) + 9
     ' ReadBytes returns fewer bytes if the file ends first.
     buffer = stream.ReadBytes(195414)  ''resize the buffer
     stream.Close()
