@@ -455,11 +455,11 @@ Partial Public Class frmMain
         If ScopeString.Length > 0 Then
             ScopeIndex = FileString.IndexOf("[scope]")
             ' The 9 skips the 7 characters of "[scope]" plus a two-character line break, so
-            ' reading starts on the line after the tag. The character index is used as a byte
-            ' position, which only matches when the text before the tag is one byte per character.
+            ' reading starts on the line after the tag. The byte position of the tag is the UTF-8
+            ' byte length of the text before it.
             ScopeIndex += 9
             threadReader = New BinaryReader(File.Open(PrimaryTrace.Node.Name, FileMode.Open, FileAccess.Read))
-            threadReader.BaseStream.Position = ScopeIndex
+            threadReader.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileString.Substring(0, ScopeIndex - 9)) + 9
             ' ReadBytes returns fewer than 195414 bytes when the file ends sooner, and only the
             ' bytes actually read are written back.
             FileBytes = threadReader.ReadBytes(195414)
