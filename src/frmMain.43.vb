@@ -30,14 +30,13 @@ Partial Public Class frmMain
             Dim BR As BinaryReader
             Dim TempInt As Integer = FileText.IndexOf("[scope]")
             ' "[scope]" is seven characters and WriteLine adds a two-character CRLF after it, so
-            ' the binary block starts nine bytes past the tag. The character index is used as a
-            ' byte position, which holds only while every character before the tag takes one byte
-            ' in the file.
+            ' the binary block starts nine bytes past the tag. The byte position of the tag is the
+            ' UTF-8 byte length of the text before it.
             TempInt += 9
 
             BR = New BinaryReader(File.Open(PrimaryTrace.Node.Name, FileMode.Open, FileAccess.Read))
 
-            BR.BaseStream.Position = TempInt
+            BR.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileText.Substring(0, TempInt - 9)) + 9
             ' This reads a fixed 195414 bytes. A shorter file gives a shorter array, and that
             ' shorter array is what gets written back.
             DataBlock = BR.ReadBytes(195414)
@@ -206,7 +205,7 @@ Partial Public Class frmMain
 
             BR = New BinaryReader(File.Open(FileName, FileMode.Open, FileAccess.Read))
 
-            BR.BaseStream.Position = TempInt
+            BR.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileText.Substring(0, TempInt - 9)) + 9
             DataBlock = BR.ReadBytes(195414)
             BR.Close()
             FileText = FileText.Substring(0, TempInt - 9)
@@ -305,7 +304,7 @@ Partial Public Class frmMain
 
             BR = New BinaryReader(File.Open(filepath, FileMode.Open, FileAccess.Read))
 
-            BR.BaseStream.Position = TempInt
+            BR.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileText.Substring(0, TempInt - 9)) + 9
             DataBlock = BR.ReadBytes(195414)
             BR.Close()
             FileText = FileText.Substring(0, TempInt - 9)
