@@ -437,7 +437,7 @@ Partial Public Class frmMain
             TSB_IOR_Box.Text = PrimaryTrace.IOR
             Exit Sub
         End If
-        Dim i As Int16
+        Dim i As Integer
 
         Try
             ' FormatNumber rounds to three decimals. Non-numeric text makes it throw, which jumps
