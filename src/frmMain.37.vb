@@ -397,12 +397,11 @@ Partial Class frmMain
         OTDR_Graph.Invalidate()
     End Sub
 
-    Public Function SnapIndex(ByVal cursor As String, ByVal position As Single) As Short
-        ' With no traces, or on any error in the loop (including a point count too large for a
-        ' Short index), the result is 0.
+    Public Function SnapIndex(ByVal cursor As String, ByVal position As Single) As Integer
+        ' With no traces, or on any error in the loop, the result is 0.
         If LoadedTraces.Count = 0 Then Exit Function
         Try
-            For a As Short = 0 To OTDR_Graph.GraphPane.CurveList(PrimaryTrace.FilePath).Points.Count - 1
+            For a As Integer = 0 To OTDR_Graph.GraphPane.CurveList(PrimaryTrace.FilePath).Points.Count - 1
                 ' This returns the first point whose X exceeds position, or the last index if none
                 ' does. For X = 0, 1, 2 and position 1.5, it returns 2.
                 If DirectCast(OTDR_Graph.GraphPane.CurveList(PrimaryTrace.FilePath).Points(a), ZedGraph.PointPairBase).X <= position Then
