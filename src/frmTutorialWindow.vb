@@ -266,7 +266,7 @@ Public Class frmTutorialWindow
             ' Comes before Stats, so where the button lies within the table's area, the button's
             ' text is shown instead of the table's.
             Dim statexpandpos As Point = frmMain.StatsExpandButton.PointToClient(cursorpos)
-            If statexpandpos.X > 0 And statexpandpos.Y > 0 And statexpandpos.X < frmMain.StatsExpandButton.Width And statexpandpos.Y < frmMain.StatsExpandButton.Height Then
+            If frmMain.StatsExpandButton.Visible = True And statexpandpos.X > 0 And statexpandpos.Y > 0 And statexpandpos.X < frmMain.StatsExpandButton.Width And statexpandpos.Y < frmMain.StatsExpandButton.Height Then
                 Me.TutorialText.Text = "This button is used to expand the channel stats table to fill the entire view area and display the detailed statistics for all channels in the file. After showing this table a windows close button (X button) will be displayed to the upper right which can be used to return to the contracted single channel view."
                 Exit Sub
             End If
