@@ -210,6 +210,8 @@ Public Class OtdrTests
                 Dim Form As frmOTDRHeader = PriteNor.My.MyProject.Forms.frmOTDRHeader
                 Assert.Equal("F1", Form.txtFiberID.Text)
                 Form.txtCustomer.Text = "ACME"
+                ' A non-ASCII header character takes two bytes in the file, before the scope block.
+                Form.txtCableId.Text = "Kåbel"
                 Form.btnSaveChanges.PerformClick()
                 Dim Saved As Byte() = IO.File.ReadAllBytes(A)
                 Dim At As Integer = Text.Encoding.ASCII.GetString(Saved).IndexOf("[scope]") + 9
@@ -222,6 +224,8 @@ Public Class OtdrTests
                     Form.btnApplyToDirectory.PerformClick()
                 End Using
                 Assert.Equal("Ann", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_OperatorName"))
+                Saved = IO.File.ReadAllBytes(A)
+                Assert.Equal(Scope, Saved.Skip(Text.Encoding.ASCII.GetString(Saved).IndexOf("[scope]") + 9).Take(Scope.Length).ToArray)
                 Assert.Equal("ACME", MyGetParamOf(Main, IO.File.ReadAllText(B), "Header_Customer"))
                 Main.OTDR_Header()
                 Form = PriteNor.My.MyProject.Forms.frmOTDRHeader
