@@ -156,6 +156,26 @@ Public Class OtdrTests
     End Sub
 
     <Fact>
+    Public Sub OffsetAndUnitsShiftEveryPointOfATraceOver32767Points()
+        Using Dir As New TestFolder
+            Dim A As String = Dir.Write("a.TRC", Trc(1310, Table).Replace(vbCrLf & "[/TraceData]", String.Concat(Enumerable.Repeat(vbCrLf & "2000", 32000)) & vbCrLf & "[/TraceData]"))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC")
+            Try
+                Open(Main, "a.TRC")
+                Dim Curve = Main.OTDR_Graph.GraphPane.CurveList(A)
+                Dim X As Double = Curve.Points(Curve.Points.Count - 1).X, Y As Double = Curve.Points(Curve.Points.Count - 1).Y
+                Main.TSB_DBOffset_Box.Text = "2"
+                Main.OTDR_ToolBarClick_DBOffset(Main.TSB_DBOffset_Box, New KeyEventArgs(Keys.Enter))
+                Assert.Equal(Y + 2, Curve.Points(Curve.Points.Count - 1).Y, 3)
+                Main.TSB_Unit_Kf.PerformClick()
+                Assert.Equal(X * 3.2808399, Curve.Points(Curve.Points.Count - 1).X, 3)
+            Finally
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EventsAddRemoveDeleteKeyAndRefreshAreSavedInTheFile()
         Using Dir As New TestFolder
             Dim A As String = Dir.Write("a.TRC", Trc(1310, Table))
