@@ -34,7 +34,7 @@ Partial Public Class frmMain
 
         ' The file is opened read-only and shared, so it may be read-only or held open elsewhere
         ' while it loads.
-        Dim bw As New BinaryReader(File.Open(node.Name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+        Using bw As New BinaryReader(File.Open(node.Name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 
         ' ReadChars counts characters in the reader's default UTF-8 encoding, so this consumes 11
         ' bytes only while those characters are plain ASCII.
@@ -186,7 +186,7 @@ Partial Public Class frmMain
             TSB_LTS_chk1625.CheckState = CheckState.Unchecked
         End If
         DataGridView1.ResumeLayout()
-        bw.Close()
+        End Using
     End Sub
     ''' <summary>
     ''' Loads the file of the selected tree node. Files that start with a model marker go to the
