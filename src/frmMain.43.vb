@@ -454,7 +454,7 @@ Partial Public Class frmMain
         Dim LTS_Abs As Double, LTS_Rel As Double
         Dim LTS_ReadUnits As String, LTS_WriteUnits As String
         Dim LTS_use As Boolean
-        Dim br As New BinaryReader(File.Open(node.Name, FileMode.Open))
+        Dim br As New BinaryReader(File.Open(node.Name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
         Try
         ' The header fields start at offset 0x0B, after these 11 characters.
         Dim filetype() As Char = br.ReadChars(11) 'this reads the first 11 items from the binary file.
