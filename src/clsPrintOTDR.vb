@@ -891,6 +891,7 @@ Public Class clsPrintOTDR
         Dim iStartIndex As Int32 = 0
         Dim iEndIndex As Int32 = 0
 
+        If text.IndexOf(StartKey) = -1 Then Return ""
         iStartIndex = text.IndexOf(StartKey) + StartKey.Length
         iEndIndex = text.IndexOf(EndKey)
 
