@@ -1126,6 +1126,7 @@ Public Class clsPrintOTDRNew
         Dim Start As Integer
         Dim Ending As Integer
 
+        If text.IndexOf(StartKey) = -1 Then Return ""
         Start = text.IndexOf(StartKey) + StartKey.Length()
         Ending = text.IndexOf(EndKey)
 
