@@ -112,7 +112,8 @@ Public Class OsaTests
     Public Sub ScaleBoxesAutoScalePowerTiltGraphClickAndExpandedStats()
         Using Dir As New TestFolder
             Dir.Write("a.osa", Osa())
-            Dim Main As frmMain = StartOnOsaTab(Dir, 1)
+            Dir.Write("b.osa", Osa(Count:=0))
+            Dim Main As frmMain = StartOnOsaTab(Dir, 2)
             Try
                 SelectFile(Main, 1, "a.osa")
                 Main.ScaleMinTextBox.Text = "-18"
@@ -144,6 +145,12 @@ Public Class OsaTests
                 Assert.Equal({"3", "-17.00", "-18.00", "-16.00"}, {Main.StatsExpanded.Rows(2).Cells(0).Value.ToString, Main.StatsExpanded.Rows(2).Cells(4).Value, Main.StatsExpanded.Rows(2).Cells(3).Value, Main.StatsExpanded.Rows(2).Cells(5).Value})
                 Main.StatsCollapseButton_Click(Main.StatsCollapseButton, EventArgs.Empty)
                 Assert.True(Main.OSA_Graph.Visible)
+
+                ' No channel above the axis minimum: auto scale keeps the whole span, power tilt draws nothing.
+                SelectFile(Main, 1, "b.osa")
+                Assert.Equal({0.0, 89.0}, {Main.OSA_Graph.GraphPane.XAxis.Scale.Min, Main.OSA_Graph.GraphPane.XAxis.Scale.Max})
+                Main.PowerTilt.PerformClick()
+                Assert.Null(Main.OSA_Graph.GraphPane.CurveList("Power Tilt"))
             Finally
                 TestApp.Close(Main)
             End Try
