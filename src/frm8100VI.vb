@@ -367,7 +367,10 @@ Public Class frm8100VI
 
         Dim Code(Length) As Byte
 
-        frmMain.SerialPort1.Read(Code, 0, Length)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < Length
+            ReadSoFar += frmMain.SerialPort1.Read(Code, ReadSoFar, Length - ReadSoFar)
+        End While
 
         If (UsingErrorCheck) Then
             For X = 0 To Length - 1
@@ -433,7 +436,7 @@ Public Class frm8100VI
 
                 End If
                 Z = Z - 3
-                If (Z < 0) Then Exit For
+                If (Z < 54) Then Exit While
             Next
 
         End While
@@ -441,6 +444,7 @@ Public Class frm8100VI
 
         Try
             Dim OldImage As Image = PictureBox1.Image
+            BitmapStream.Seek(0, IO.SeekOrigin.Begin)
             PictureBox1.Image = Image.FromStream(BitmapStream)
             If OldImage IsNot Nothing Then OldImage.Dispose()
         Catch ex As ArgumentException
