@@ -106,7 +106,7 @@ Public Class frmOSAVI
         'Check for serial events/errors
         Try
             If (frmMain.SerialPort1.BytesToRead = 0) Then Exit Sub
-            If (frmMain.SerialPort1.BytesToRead > 100000) Then frmMain.SerialPort1.ReadExisting()
+            If (frmMain.SerialPort1.BytesToRead > 100000) Then frmMain.SerialPort1.ReadExisting() : Exit Sub
         Catch ex As Exception
             COMErrorFlag = True
             Me.Close()
@@ -268,7 +268,10 @@ Public Class frmOSAVI
 
 
         ReDim FrameBuffer(BytesToRead)
-        frmMain.SerialPort1.Read(FrameBuffer, 0, BytesToRead)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < BytesToRead
+            ReadSoFar += frmMain.SerialPort1.Read(FrameBuffer, ReadSoFar, BytesToRead - ReadSoFar)
+        End While
         If UsingErrorCheck = True Then
             'Determine checksum of FrameBuffer
             For Z = 0 To BytesToRead - 1
@@ -295,10 +298,11 @@ Public Class frmOSAVI
                 BitmapStream.Seek(PixelCount - 2, SeekOrigin.Begin)
                 BitmapStream.WriteByte(CType(Palette(Color).ToArgb And 255, Byte))
                 PixelCount -= 3
-                If PixelCount < 0 And Ena Then Exit For
+                If PixelCount < 54 And Ena Then Exit Do
             Next
         Loop
         Dim OldImage As System.Drawing.Image = VirtualScreen.Image
+        BitmapStream.Seek(0, SeekOrigin.Begin)
         VirtualScreen.Image = System.Drawing.Image.FromStream(BitmapStream)
         VirtualScreen.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
         If OldImage IsNot Nothing AndAlso OldImage IsNot Me.image Then OldImage.Dispose()
@@ -763,8 +767,6 @@ Public Class frmOSAVI
         'Send the speed command
         SendByte(Asc(";")) 'Command
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            SpeedValue += 5
-            frmMain.SerialPort1.BaudRate = CType(100000000 / ((SpeedValue + 1) * 8), Integer)
             AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000R).ToString & "kb/s"
             ToolStrip1.Refresh()
             Exit Sub
@@ -826,8 +828,6 @@ Public Class frmOSAVI
         'Send the speed command
         SendByte(Asc(";")) 'Command
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            SpeedValue += 5
-            frmMain.SerialPort1.BaudRate = CType(100000000 / ((SpeedValue + 1) * 8), Integer)
             AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000R).ToString & "kb/s"
             ToolStrip1.Refresh()
             Exit Sub
