@@ -271,7 +271,10 @@ Public Class frmOTDRVI
                 Exit Sub
             End If
         Loop
-        frmMain.SerialPort1.Read(BitmapData, 0, 8128)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < 8128
+            ReadSoFar += frmMain.SerialPort1.Read(BitmapData, ReadSoFar, 8128 - ReadSoFar)
+        End While
         MessageBox.Show(BitmapData.ToString, "Test", MessageBoxButtons.OK, MessageBoxIcon.None)
 
 
@@ -383,7 +386,10 @@ Public Class frmOTDRVI
         ' current baud rate.
         TotalTime = Now.Subtract(MasterTimer)
         Label1.Text = (Math.Floor(TotalTime.TotalMilliseconds)).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
-        frmMain.SerialPort1.Read(BitmapData, 0, BytesForData)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < BytesForData
+            ReadSoFar += frmMain.SerialPort1.Read(BitmapData, ReadSoFar, BytesForData - ReadSoFar)
+        End While
 
         If UsingErrorCheck Then
             ' The checksum is the plain sum of all data bytes, modulo 65536. For example, bytes
@@ -1080,10 +1086,7 @@ Public Class frmOTDRVI
         ' 0 to 255.
         SendByte(&H3B)
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            Scale += 5
-            ' If the instrument does not reply, the port is set five Scale steps slower than the
-            ' rate that was tried.
-            frmMain.SerialPort1.BaudRate = 100000000 / ((Scale + 1) * 8)
+            ' If the instrument does not reply, it has not changed its rate, so the port keeps it.
             Exit Sub
         Else
             frmMain.SerialPort1.ReadExisting()
@@ -1143,8 +1146,6 @@ Public Class frmOTDRVI
         End If
         SendByte(&H3B)
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            Scale += 5
-            frmMain.SerialPort1.BaudRate = 100000000 / ((Scale + 1) * 8)
             Exit Sub
         Else
             frmMain.SerialPort1.ReadExisting()
