@@ -111,7 +111,7 @@ Public Class frmOTR700VI
         Dim buffer As Integer
         Try
             If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub 'Nothing to do
-            If frmMain.SerialPort1.BytesToRead > 100000 Then frmMain.SerialPort1.ReadExisting() 'Something's amiss - Let's dump our buffer
+            If frmMain.SerialPort1.BytesToRead > 100000 Then frmMain.SerialPort1.ReadExisting() : Exit Sub 'Something's amiss - Let's dump our buffer
         Catch ex As Exception
             COMErrorFlag = True 'We've lost the COM Port (Disconnected?)
             Me.Close()
@@ -333,12 +333,13 @@ Public Class frmOTR700VI
 
                 temp -= 3
 
-                If temp < 0 Then Exit For
+                If temp < 54 Then Exit While
 
             Next
         End While
 
         Dim OldImage As Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, SeekOrigin.Begin)
         PictureBox1.Image = Drawing.Image.FromStream(BitmapStream)
         If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
@@ -375,7 +376,10 @@ Public Class frmOTR700VI
         End While
 
         'Read in the entire Byte Buffer
-        frmMain.SerialPort1.Read(Buffer, 0, Max3)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < Max3
+            ReadSoFar += frmMain.SerialPort1.Read(Buffer, ReadSoFar, Max3 - ReadSoFar)
+        End While
 
         'Check the error correction code...
         For i As Integer = 0 To Max3 - 1
