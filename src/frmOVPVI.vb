@@ -196,7 +196,7 @@ Partial Public Class frmOVPVI
             ' BytesToRead throws when the port is closed, which the Try turns into COMErrorFlag.
             If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
             ' A backlog above 100000 bytes is dropped rather than parsed.
-            If frmMain.SerialPort1.BytesToRead > 100000 Then frmMain.SerialPort1.ReadExisting()
+            If frmMain.SerialPort1.BytesToRead > 100000 Then frmMain.SerialPort1.ReadExisting() : Exit Sub
         Catch ex As Exception ' If for some reason we can't read the port throw a flag
             COMErrorFlag = True
             Me.Close()
@@ -371,7 +371,10 @@ Partial Public Class frmOVPVI
         Label1.Text = Math.Floor(TestTime.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
 
 
-        frmMain.SerialPort1.Read(Data, 0, FrameSize)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < FrameSize
+            ReadSoFar += frmMain.SerialPort1.Read(Data, ReadSoFar, FrameSize - ReadSoFar)
+        End While
 
         If UsingErrorCheck = True Then
             Dim I As Integer = 0
@@ -434,6 +437,7 @@ Partial Public Class frmOVPVI
         End While
 
         Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
         ' FlipX turns the right-to-left rows written above into left-to-right order.
@@ -477,7 +481,10 @@ Partial Public Class frmOVPVI
                 End If
             End If
         End While
-        frmMain.SerialPort1.Read(Data, 0, FrameSize)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < FrameSize
+            ReadSoFar += frmMain.SerialPort1.Read(Data, ReadSoFar, FrameSize - ReadSoFar)
+        End While
 
         Dim I As Integer = 0
         For I = 0 To FrameSize - 1
