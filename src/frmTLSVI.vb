@@ -272,7 +272,10 @@ Public Class frmTLSVI
 
         'Read the frame
         Try
-            frmMain.SerialPort1.Read(frameBuffer, 0, frameLen)
+            Dim ReadSoFar As Integer = 0
+            While ReadSoFar < frameLen
+                ReadSoFar += frmMain.SerialPort1.Read(frameBuffer, ReadSoFar, frameLen - ReadSoFar)
+            End While
         Catch
             Exit Sub
         End Try
@@ -323,7 +326,7 @@ Public Class frmTLSVI
                     BitmapStream.Seek(frameByteCount - 2, IO.SeekOrigin.Begin)
                     BitmapStream.WriteByte(CType(((Palette(readByte).ToArgb) And &HFF), Byte))
                     frameByteCount -= 3
-                    If frameByteCount < 0 Then Exit For
+                    If frameByteCount < 54 Then Exit While
                 Catch
                     Exit Sub
                 End Try
