@@ -82,6 +82,26 @@ Public Class UploadTests
         End Using
     End Sub
 
+    ''' <summary>Method 1 (handshaked blocks) takes at least a 262144-byte image; nothing is sent otherwise.</summary>
+    <Fact>
+    Public Sub FirmwareByBlocksRefusesAShortImage()
+        Using Dir As New TestFolder, Answer As New Dialogs
+            Dim Bin As String = Dir.Write("short.bin", RandomBytes(1000))
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.Connection.InstrumentModel = "OTR-700 (OTDR)"
+                Dim Form As New _7000A_FirmwareUpgradeUI
+                Form.Show()
+                Answer.FileName = Bin
+                Form.Button1.PerformClick()
+                Assert.Contains("Invalid file selected: File size must be at least 262144 bytes.", Answer.Messages)
+                Form.Close()
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The OSR-80 is offered both in the OTDR tab's menu, drawn on connecting, and in the
     ''' Video Scope tab's (that tab is taken off at start).</summary>
     <Fact>

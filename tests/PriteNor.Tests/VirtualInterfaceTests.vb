@@ -126,7 +126,8 @@ Public Class VirtualInterfaceTests
     End Sub
 
     ''' <summary>A PAL 2 packet is loaded and acknowledged (20); an 'I' frame draws with it, its
-    ''' pixels row-major from the top left, and a frame of fewer pixels leaves the rest as it was.</summary>
+    ''' pixels row-major from the top left, and a frame of fewer pixels leaves the rest as it was,
+    ''' one of more stops at the screen's end.</summary>
     <Fact>
     Public Sub PaletteFrameDrawsItsPixelsFromTheTopLeft()
         Using Dir As New TestFolder
@@ -148,6 +149,10 @@ Public Class VirtualInterfaceTests
                     Assert.Equal(Color.FromArgb(250, 0, 0).ToArgb, Shown().GetPixel(319, 0).ToArgb)
                     Assert.True(Marked(VI.PictureBox1, 0))
                     Assert.False(Instrument.Said("<- C8"))
+                    ' 302 runs of 255 pixels of entry 1 (77010, more than 320 x 240) stop at the screen's end.
+                    Inject(Instrument, Bytes("46 00 00 02 5C").Concat(Enumerable.Repeat(Bytes("FF 01"), 302).SelectMany(Function(r) r)).ToArray)
+                    Assert.True(TestApp.WaitFor(Function() Shown().GetPixel(0, 239).ToArgb = Color.FromArgb(250, 0, 0).ToArgb, 5))
+                    Assert.Equal(Color.FromArgb(250, 0, 0).ToArgb, Shown().GetPixel(319, 239).ToArgb)
                     VI.Close()
                 End Using
             Finally
