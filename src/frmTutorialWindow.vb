@@ -132,17 +132,17 @@ Public Class frmTutorialWindow
             ' Checked before the graph, so a scroll bar lying inside the graph's client area shows
             ' its own text. w and h are reused from the toolbar test and now hold this control's
             ' outer size.
-            Dim xhptisp As Point = frmMain.VScrollBar1.PointToClient(cursorpos)
+            Dim vscrollpos As Point = frmMain.VScrollBar1.PointToClient(cursorpos)
             w = frmMain.VScrollBar1.Width
             h = frmMain.VScrollBar1.Height
-            If xhptisp.X > 0 And xhptisp.Y > 0 And xhptisp.X < w And xhptisp.Y < h Then
+            If vscrollpos.X > 0 And vscrollpos.Y > 0 And vscrollpos.X < w And vscrollpos.Y < h Then
                 Me.TutorialText.Text = "This is the zoom scroll bar. Use this scroll bar to zoom in and out of the primary trace displayed on the graph." & vbNewLine & vbNewLine & "Zoom levels from 1x to 100x are possible, at 1x the beginning of the trace is aligned with the left edge of the graph, otherwise the trace is centered on the active cursors position."
                 Exit Sub
             End If
-            Dim hbthend As Point = frmMain.HScrollBar1.PointToClient(cursorpos)
+            Dim hscrollpos As Point = frmMain.HScrollBar1.PointToClient(cursorpos)
             w = frmMain.HScrollBar1.Width
             h = frmMain.HScrollBar1.Height
-            If hbthend.X > 0 And hbthend.Y > 0 And hbthend.X < w And hbthend.Y < h Then
+            If hscrollpos.X > 0 And hscrollpos.Y > 0 And hscrollpos.X < w And hscrollpos.Y < h Then
                 Me.TutorialText.Text = "This is the cursor scroll bar. Use this scroll bar to move the active cursor left or right across the primary trace displayed on the graph." & vbNewLine & vbNewLine & "For different scroll speeds or degrees of control you can drag the position indicator, click the left or right arrows at the far ends of the bar, or click the bar area between the position indicator and the arrow buttons."
                 Exit Sub
             End If
