@@ -11,9 +11,9 @@ Partial Public Class frmMain
         Dim dsPoint As New ZedGraph.PointPairList
         Dim i As UInt16
         Dim j As UInt32
-        Dim kmdBkm As Single
+        Dim KmPerPoint As Single
         Dim dBOffset As Int16
-        Dim acan As Double
+        Dim PercentAveraged As Double
         Dim timestamp As Date
 
 
@@ -49,41 +49,41 @@ Partial Public Class frmMain
         'Load various settings into the objects
 
         Select Case Trace.PulseWidth
-            ' kmdBkm is the distance step per sample, set by pulse width and the range byte. Range
-            ' 0 always gives the smaller step. An unlisted pulse width leaves kmdBkm at 0, so
+            ' KmPerPoint is the distance step per sample, set by pulse width and the range byte. Range
+            ' 0 always gives the smaller step. An unlisted pulse width leaves KmPerPoint at 0, so
             ' every point plots at X 0.
             Case 0 'Short (3us)
                 LoadTrace.PulseWidth = "Short"
                 If Trace.Range = 0 Then
-                    kmdBkm = 0.00025
+                    KmPerPoint = 0.00025
                 Else
-                    kmdBkm = 0.001
+                    KmPerPoint = 0.001
                 End If
             Case 1 'Medium (10us)
                 LoadTrace.PulseWidth = "Medium"
                 If Trace.Range = 0 Then
-                    kmdBkm = 0.001
-                Else kmdBkm = 0.004
+                    KmPerPoint = 0.001
+                Else KmPerPoint = 0.004
                 End If
             Case 2 'Long (20us)
                 LoadTrace.PulseWidth = "Long"
                 If Trace.Range = 0 Then
-                    kmdBkm = 0.004
+                    KmPerPoint = 0.004
                 Else
-                    kmdBkm = 0.016
+                    KmPerPoint = 0.016
                 End If
             Case 3 'Extended (40us)
                 LoadTrace.PulseWidth = "Extended"
                 If Trace.Range = 0 Then
-                    kmdBkm = 0.016
+                    KmPerPoint = 0.016
                 Else
-                    kmdBkm = 0.064
+                    KmPerPoint = 0.064
                 End If
         End Select
         If My.Settings.Units = "Kf" Then
-            kmdBkm *= 3.28084 'convert from meters to feet
+            KmPerPoint *= 3.28084 'convert from meters to feet
         ElseIf My.Settings.Units = "Mi" Then
-            kmdBkm *= 0.6213712
+            KmPerPoint *= 0.6213712
         End If
         ' BackScatter is chosen by pulse width, then laser wavelength. A wavelength not listed
         ' leaves BackScatter at 0, while dBOffset is still set.
@@ -167,7 +167,7 @@ Partial Public Class frmMain
             Next
         End If
         ' This is the percentage of averaging completed; for example, 1024 of 2048 gives 50.
-        acan = (CType(Trace.CurrentAverage, Double) / CType(Trace.Averages, Double)) * 100
+        PercentAveraged = (CType(Trace.CurrentAverage, Double) / CType(Trace.Averages, Double)) * 100
         ' Averages 64 means real time and 2048 means a short scan. Any other Averages value counts
         ' as long, which is done only when CurrentAverage is 65280.
         If Trace.Averages = 64 Then
@@ -176,12 +176,12 @@ Partial Public Class frmMain
             If Trace.CurrentAverage = 2048 Then
                 LoadTrace.ScanMode = "Short (Done)"
             Else
-                LoadTrace.ScanMode = "Short (" & FormatNumber(acan.ToString, 0) & "%)"
+                LoadTrace.ScanMode = "Short (" & FormatNumber(PercentAveraged.ToString, 0) & "%)"
             End If
         ElseIf Trace.CurrentAverage = 65280 Then
             LoadTrace.ScanMode = "Long (Done)"
         Else
-            LoadTrace.ScanMode = "Long (" & FormatNumber(acan.ToString, 0) & "%)"
+            LoadTrace.ScanMode = "Long (" & FormatNumber(PercentAveraged.ToString, 0) & "%)"
         End If
         LoadTrace.dBPerKmSpace = dBOffset
         LoadTrace.Wavelength = Trace.Laser
@@ -200,10 +200,10 @@ Partial Public Class frmMain
         LoadTrace.DateTime = timestamp.ToString
 
         ' The sample at ZeroOffset plots at distance 0, and earlier samples are dropped. X = (j −
-        ' ZeroOffset) × kmdBkm × 1.499 / (IOR / 1000), and Y = raw word / 1000. For example, with
+        ' ZeroOffset) × KmPerPoint × 1.499 / (IOR / 1000), and Y = raw word / 1000. For example, with
         ' step 0.001, IOR 1500 and 100 samples past zero, X = 100 × 0.001 × 1.499 / 1.5 ≈ 0.0999.
         For j = Trace.ZeroOffset To UBound(Trace.Data)
-            dsPoint.Add((j - Trace.ZeroOffset) * kmdBkm * (1.499 / (Trace.IOR / 1000)), Trace.Data(j) / 1000)
+            dsPoint.Add((j - Trace.ZeroOffset) * KmPerPoint * (1.499 / (Trace.IOR / 1000)), Trace.Data(j) / 1000)
         Next
         ' Curves are named by FilePath. The handlers find the primary curve with
         ' CurveList(PrimaryTrace.FilePath), so the two must match.
