@@ -167,7 +167,7 @@ Partial Public Class frmMain
             Next
         End If
         ' This is the percentage of averaging completed; for example, 1024 of 2048 gives 50.
-        PercentAveraged = (CType(Trace.CurrentAverage, Double) / CType(Trace.Averages, Double)) * 100
+        PercentAveraged = (Trace.CurrentAverage / Trace.Averages) * 100
         ' Averages 64 means real time and 2048 means a short scan. Any other Averages value counts
         ' as long, which is done only when CurrentAverage is 65280.
         If Trace.Averages = 64 Then
