@@ -367,13 +367,13 @@ Partial Public Class frmMain
 
     ' The ".orig" copy is overwritten on every launch change, before the file is rewritten.
     System.IO.File.Copy(PrimaryTrace.Node.Name, PrimaryTrace.Node.Name & ".orig", True)
-    Dim trcf As New frmTelcordiaHeader.TelcordiaFile(PrimaryTrace.FilePath)
-    trcf.Load()
+    Dim telf As New frmTelcordiaHeader.TelcordiaFile(PrimaryTrace.FilePath)
+    telf.Load()
     ' The offset is stored as distance * 1000: 0.5 becomes 500.
-    trcf.GeneralParamsBlock.UserOffsetDistance = CInt(dblSelectedDistance * 1000)
-    Call SaveEventTable_Telcordia(trcf)
-    trcf.Save()
-    trcf = Nothing
+    telf.GeneralParamsBlock.UserOffsetDistance = CInt(dblSelectedDistance * 1000)
+    Call SaveEventTable_Telcordia(telf)
+    telf.Save()
+    telf = Nothing
     Call UpdateSchematicImage()
     Call DoZoom()
     OTDR_Graph.Refresh()
