@@ -423,19 +423,19 @@ Partial Public Class frmMain
 
         Dim oReader As System.IO.StreamReader
         Dim oWriter As System.IO.StreamWriter
-        Dim threadReader As System.IO.BinaryReader
-        Dim threadWriter As System.IO.BinaryWriter
+        Dim scopeReader As System.IO.BinaryReader
+        Dim scopeWriter As System.IO.BinaryWriter
         Dim mscommon As String
-        Dim threadExtension As String
+        Dim fileExtension As String
 
         Dim ex As Exception
 
         ReDim FileBytes(0 To 195414)
 
-        threadExtension = System.IO.Path.GetExtension(PrimaryTrace.Node.Name).ToUpper
+        fileExtension = System.IO.Path.GetExtension(PrimaryTrace.Node.Name).ToUpper
 
         ' .SOR files are left untouched by this text rewrite.
-        If threadExtension = ".SOR" Then
+        If fileExtension = ".SOR" Then
             Exit Sub
         End If
 
@@ -458,12 +458,12 @@ Partial Public Class frmMain
             ' reading starts on the line after the tag. The byte position of the tag is the UTF-8
             ' byte length of the text before it.
             ScopeIndex += 9
-            threadReader = New BinaryReader(File.Open(PrimaryTrace.Node.Name, FileMode.Open, FileAccess.Read))
-            threadReader.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileString.Substring(0, ScopeIndex - 9)) + 9
+            scopeReader = New BinaryReader(File.Open(PrimaryTrace.Node.Name, FileMode.Open, FileAccess.Read))
+            scopeReader.BaseStream.Position = System.Text.Encoding.UTF8.GetByteCount(FileString.Substring(0, ScopeIndex - 9)) + 9
             ' ReadBytes returns fewer than 195414 bytes when the file ends sooner, and only the
             ' bytes actually read are written back.
-            FileBytes = threadReader.ReadBytes(195414)
-            threadReader.Close()
+            FileBytes = scopeReader.ReadBytes(195414)
+            scopeReader.Close()
             ' Cut the text at the start of "[scope]" so the rewrite below keeps only the text
             ' part. The tag and its binary bytes are appended again after the text is saved.
             FileString = FileString.Substring(0, ScopeIndex - 9)
@@ -516,17 +516,17 @@ Partial Public Class frmMain
         If (ScopeString.Length > 0) Then ' THIS CODE WRITES THE THERMAL INFO to the end of the file if it existed
             ' Order matters: the text was just rewritten with overwrite, so the opening tag, the
             ' raw bytes, a line break and the closing tag must be appended in this order.
-            Dim thread As New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
-            thread.BaseStream.Position = thread.BaseStream.Length
-            thread.WriteLine("[scope]")
-            thread.Close()
-            threadWriter = New BinaryWriter(File.Open(PrimaryTrace.Node.Name, FileMode.Append))
-            threadWriter.Write(FileBytes)
-            threadWriter.Close()
-            thread = New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
-            thread.Write(vbCrLf)
-            thread.WriteLine("[/scope]")
-            thread.Close()
+            Dim tagWriter As New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
+            tagWriter.BaseStream.Position = tagWriter.BaseStream.Length
+            tagWriter.WriteLine("[scope]")
+            tagWriter.Close()
+            scopeWriter = New BinaryWriter(File.Open(PrimaryTrace.Node.Name, FileMode.Append))
+            scopeWriter.Write(FileBytes)
+            scopeWriter.Close()
+            tagWriter = New StreamWriter(PrimaryTrace.Node.Name, True) With {.NewLine = vbCrLf}
+            tagWriter.Write(vbCrLf)
+            tagWriter.WriteLine("[/scope]")
+            tagWriter.Close()
 
         End If
 
