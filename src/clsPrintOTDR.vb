@@ -480,11 +480,9 @@ Public Class clsPrintOTDR
                 Dim tempg As Graphics = Graphics.FromImage(srcImage)
                 tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
                 tempg.Dispose()
-                Dim MyImage2 As Image
-                MyImage2 = srcImage
 
-                e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 274, StartY)
-                MyImage2.Dispose()
+                e.Graphics.DrawImage(srcImage, e.MarginBounds.Right - 274, StartY)
+                srcImage.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
             Else
@@ -492,11 +490,9 @@ Public Class clsPrintOTDR
                 Dim tempg As Graphics = Graphics.FromImage(srcImage)
                 tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
                 tempg.Dispose()
-                Dim MyImage2 As Image
-                MyImage2 = srcImage
 
-                e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 300, StartY)
-                MyImage2.Dispose()
+                e.Graphics.DrawImage(srcImage, e.MarginBounds.Right - 300, StartY)
+                srcImage.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
             End If
@@ -612,11 +608,9 @@ Public Class clsPrintOTDR
                     Dim tempg As Graphics = Graphics.FromImage(srcImage)
                     tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
                     tempg.Dispose()
-                    Dim MyImage2 As Image
-                    MyImage2 = srcImage
 
-                    e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 274, StartY)
-                    MyImage2.Dispose()
+                    e.Graphics.DrawImage(srcImage, e.MarginBounds.Right - 274, StartY)
+                    srcImage.Dispose()
                     e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                     e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
                 Else
@@ -624,11 +618,9 @@ Public Class clsPrintOTDR
                     Dim tempg As Graphics = Graphics.FromImage(srcImage)
                     tempg.DrawImage(MyImage, 0, 0, srcImage.Width, srcImage.Height)
                     tempg.Dispose()
-                    Dim MyImage2 As Image
-                    MyImage2 = srcImage
 
-                    e.Graphics.DrawImage(MyImage2, e.MarginBounds.Right - 300, StartY)
-                    MyImage2.Dispose()
+                    e.Graphics.DrawImage(srcImage, e.MarginBounds.Right - 300, StartY)
+                    srcImage.Dispose()
                     e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, StartY, 10, 250))
                     e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, StartY, 300, 228))
                 End If

@@ -80,8 +80,6 @@ Public Class clsPrintOTDRBatch
         ''Reset the screen to the selected tree node
         My.Forms.frmMain.OTDR_TreeViewDoubleClick()
 
-        Dim TmpImage As Image = PrintImage
-
         ''Set these options for the best quality
         e.Graphics.InterpolationMode = _
             Drawing2D.InterpolationMode.HighQualityBicubic
@@ -90,7 +88,7 @@ Public Class clsPrintOTDRBatch
         e.Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
         ' The image starts 20 units above the top margin and is stretched to the margin width. For
         ' example, Top 100 and Bottom 1000 give y 80 and height 920.
-        e.Graphics.DrawImage(TmpImage, e.MarginBounds.Left, e.MarginBounds.Top - 20, _
+        e.Graphics.DrawImage(PrintImage, e.MarginBounds.Left, e.MarginBounds.Top - 20, _
             e.MarginBounds.Right - e.MarginBounds.Left, e.MarginBounds.Bottom - (e.MarginBounds.Top - 20))
 
         PrintImage.Dispose()

@@ -618,7 +618,6 @@ Public Class clsPrintOTDRNew
         ' fields. Without one, the fields use the full margin width.
         If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing AndAlso Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
             'Draw the trace lock
-            Dim imageVal As Image
             Dim tmpBit As Bitmap
             Dim tmpG As Graphics
             Dim tmpW, tmpH As Integer
@@ -641,9 +640,8 @@ Public Class clsPrintOTDRNew
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
                 tmpG.Dispose()
-                imageVal = tmpBit
-                e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 274, CurrentHeight)
-                imageVal.Dispose()
+                e.Graphics.DrawImage(tmpBit, e.MarginBounds.Right - 274, CurrentHeight)
+                tmpBit.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             Else
@@ -651,9 +649,8 @@ Public Class clsPrintOTDRNew
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
                 tmpG.Dispose()
-                imageVal = tmpBit
-                e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 300, CurrentHeight)
-                imageVal.Dispose()
+                e.Graphics.DrawImage(tmpBit, e.MarginBounds.Right - 300, CurrentHeight)
+                tmpBit.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             End If
@@ -771,7 +768,6 @@ Public Class clsPrintOTDRNew
 
         If Not frmMain.PrimaryTrace.ScopeImageStream Is Nothing AndAlso Not frmMain.PrimaryTrace.ScopeImageStream.Length = 0 Then
             'Draw the trace lock
-            Dim imageVal As Image
             Dim tmpBit As Bitmap
             Dim tmpG As Graphics
             Dim tmpW, tmpH As Integer
@@ -792,9 +788,8 @@ Public Class clsPrintOTDRNew
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
                 tmpG.Dispose()
-                imageVal = tmpBit
-                e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 274, CurrentHeight)
-                imageVal.Dispose()
+                e.Graphics.DrawImage(tmpBit, e.MarginBounds.Right - 274, CurrentHeight)
+                tmpBit.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             Else
@@ -802,9 +797,8 @@ Public Class clsPrintOTDRNew
                 tmpG = Graphics.FromImage(tmpBit)
                 tmpG.DrawImage(tmpImage, 0, 0, tmpBit.Width, tmpBit.Height)
                 tmpG.Dispose()
-                imageVal = tmpBit
-                e.Graphics.DrawImage(imageVal, e.MarginBounds.Right - 300, CurrentHeight)
-                imageVal.Dispose()
+                e.Graphics.DrawImage(tmpBit, e.MarginBounds.Right - 300, CurrentHeight)
+                tmpBit.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, CurrentHeight, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, CurrentHeight, 300, 228)) 'need extra height to fix sync issues
             End If

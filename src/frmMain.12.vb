@@ -33,7 +33,6 @@ Partial Public Class frmMain
         Dim ScopeHeight As Integer
         Dim ScopeImage2 As Bitmap
         Dim g2 As Graphics
-        Dim ScopeImageScaled As Image
         Dim ScopeImage3 As Bitmap
         Dim g3 As Graphics
         Dim ScopeImageScaled2 As Image
@@ -89,9 +88,8 @@ Partial Public Class frmMain
                 ScopeImage2 = New Bitmap(240, 220)
                 g2 = Graphics.FromImage(ScopeImage2)
                 g2.DrawImage(ScopeImage, 0, 0, ScopeImage2.Width, ScopeImage2.Height)
-                ScopeImageScaled = ScopeImage2
-                g.DrawImage(ScopeImageScaled, LeftMargin + 516, TopMargin)
-                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 516, TopMargin, CInt(300), CInt(228)))
+                g.DrawImage(ScopeImage2, LeftMargin + 516, TopMargin)
+                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 516, TopMargin, 300, 228))
                 g2.Dispose()
                 ScopeImage2.Dispose()
                 ScopeWidth = Width - 516
@@ -100,9 +98,8 @@ Partial Public Class frmMain
                 ScopeImage2 = New Bitmap(296, 220)
                 g2 = Graphics.FromImage(ScopeImage2)
                 g2.DrawImage(ScopeImage, 0, 0, ScopeImage2.Width, ScopeImage2.Height)
-                ScopeImageScaled = ScopeImage2
-                g.DrawImage(ScopeImageScaled, LeftMargin + 490, TopMargin)
-                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 490, TopMargin, CInt(296), CInt(220)))
+                g.DrawImage(ScopeImage2, LeftMargin + 490, TopMargin)
+                g.DrawRectangle(Pens.Black, New Rectangle(LeftMargin + 490, TopMargin, 296, 220))
                 g2.Dispose()
                 ScopeImage2.Dispose()
                 ScopeWidth = Width - 490
@@ -181,9 +178,7 @@ Partial Public Class frmMain
             Dim BitmapGraph As New Bitmap(OTDR_Graph.Width, OTDR_Graph.Height, Imaging.PixelFormat.Format24bppRgb)
             Dim GraphRectangle As Rectangle = New Rectangle(0, 0, BitmapGraph.Width, BitmapGraph.Height)
             OTDR_Graph.DrawToBitmap(BitmapGraph, GraphRectangle)
-            Dim RepaintedGraph As Image
-            RepaintedGraph = BitmapGraph
-            g.DrawImage(RepaintedGraph, LeftMargin, TopMargin, Width, Height)
+            g.DrawImage(BitmapGraph, LeftMargin, TopMargin, Width, Height)
             g.DrawRectangle(Pens.Black, LeftMargin, TopMargin, Width, Height)
             BitmapGraph.Dispose()
             OTDR_Graph.GraphPane.Legend.IsVisible = False
