@@ -294,8 +294,7 @@ Partial Public Class frmMain
         'add in the first set of values so that the KKey_Average matches DB-A
         For Kpt As Integer = ETDR_Curve.NPts - 1 - KKey_OffsetFiberStart To ETDR_Curve.NPts - 1
             Dim DP_A As ZedGraph.PointPair = ETDR_Curve.Points(Kpt)
-            Dim DP_A1 As ZedGraph.PointPair = New ZedGraph.PointPair(0, 0)
-            KKey_Average.Add(DP_A.X, DP_A1.Y)
+            KKey_Average.Add(DP_A.X, 0)
         Next
 
         'Convert the KKeys from Primary trace B file table into the bi-directional result file data
