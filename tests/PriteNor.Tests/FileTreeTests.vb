@@ -40,7 +40,7 @@ Public Class FileTreeTests
         Main.ContextMenu_Show(Main.FileListContextMenu, EventArgs.Empty)
     End Sub
 
-    ''' <summary>An OVXA raw dump (survey section 10): "SOF", 16 samples, then the 1056-byte header
+    ''' <summary>An OVXA raw dump: "SOF", 16 samples, then the 1056-byte header
     ''' (taken at 10:30 on 1 May 2020).</summary>
     Private Shared Function SofDump(ByVal Name As String) As Byte()
         Dim Data(1095) As Byte
