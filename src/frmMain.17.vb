@@ -8,7 +8,7 @@ Partial Public Class frmMain
 
     Public Sub GetTrace()
 
-        Dim Radc, PulseWidthValue As Single
+        Dim BackScatter, PulseWidthValue As Single
         Dim SamplePeriod As Short
         Dim First As Boolean = True
 
@@ -119,7 +119,7 @@ Partial Public Class frmMain
         End If
 
         ' Each long-range value is four times the short-range value. An index outside 0-3 leaves
-        ' PulseWidthValue, Radc and SamplePeriod at zero, so every point plots at x = 0.
+        ' PulseWidthValue, BackScatter and SamplePeriod at zero, so every point plots at x = 0.
         Select Case PulseWidthIndex
             Case 0
                 file.PulseWidth = "Short"
@@ -159,70 +159,70 @@ Partial Public Class frmMain
             PulseWidthValue *= 0.6213712
         End If
 
-        ' A wavelength not listed leaves Radc at zero.
+        ' A wavelength not listed leaves BackScatter at zero.
         Select Case PulseWidthIndex
             Case 0
                 Select Case WavelengthValue
                     Case 850
-                        Radc = 55
+                        BackScatter = 55
                     Case 1300
-                        Radc = 63
+                        BackScatter = 63
                     Case 1310
-                        Radc = 64
+                        BackScatter = 64
                     Case 1490
-                        Radc = 68
+                        BackScatter = 68
                     Case 1550
-                        Radc = 69
+                        BackScatter = 69
                     Case 1625
-                        Radc = 70
+                        BackScatter = 70
                 End Select
                 SamplePeriod = 126
             Case 1
                 Select Case WavelengthValue
                     Case 850
-                        Radc = 48
+                        BackScatter = 48
                     Case 1300
-                        Radc = 56
+                        BackScatter = 56
                     Case 1310
-                        Radc = 57
+                        BackScatter = 57
                     Case 1490
-                        Radc = 61
+                        BackScatter = 61
                     Case 1550
-                        Radc = 62
+                        BackScatter = 62
                     Case 1625
-                        Radc = 63
+                        BackScatter = 63
                 End Select
                 SamplePeriod = 32
             Case 2
                 Select Case WavelengthValue
                     Case 850
-                        Radc = 38
+                        BackScatter = 38
                     Case 1300
-                        Radc = 46
+                        BackScatter = 46
                     Case 1310
-                        Radc = 47
+                        BackScatter = 47
                     Case 1490
-                        Radc = 51
+                        BackScatter = 51
                     Case 1550
-                        Radc = 52
+                        BackScatter = 52
                     Case 1625
-                        Radc = 53
+                        BackScatter = 53
                 End Select
                 SamplePeriod = 6
             Case 3
                 Select Case WavelengthValue
                     Case 850
-                        Radc = 28
+                        BackScatter = 28
                     Case 1300
-                        Radc = 36
+                        BackScatter = 36
                     Case 1310
-                        Radc = 37
+                        BackScatter = 37
                     Case 1490
-                        Radc = 41
+                        BackScatter = 41
                     Case 1550
-                        Radc = 42
+                        BackScatter = 42
                     Case 1625
-                        Radc = 43
+                        BackScatter = 43
                 End Select
                 SamplePeriod = 6
         End Select
@@ -230,7 +230,7 @@ Partial Public Class frmMain
         file.dBPerKmSpace = SamplePeriod
         file.Wavelength = WavelengthValue
         file.dBOffset = 0
-        file.BackScatter = Radc
+        file.BackScatter = BackScatter
         file.CurrentAverage = CurrentAverage
         file.AverageMode = AveragingTimeValue
         file.FilePath = "Live"
