@@ -96,7 +96,7 @@ Partial Public Class frmOVPVI
             ' If not on our client area then this is where you check which part of the form was clicked
             ' Anywhere else on the client area is treated as the caption so the form can be dragged
 
-            If m.Result = CType(1, IntPtr) Then
+            If m.Result = CType(HTCLIENT, IntPtr) Then
                 ' Only a plain client-area hit becomes HTCAPTION. A press on a caption area never
                 ' raises the form's Click event, so any button rectangle missing above stops
                 ' working in FormClick.
