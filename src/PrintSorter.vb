@@ -1,5 +1,5 @@
 ''' <summary>
-''' Orders the batch print list (frmMain.7.vb), whose keys are file paths, by path, ignoring case.
+''' Orders the batch print list (frmMain.MenuActionsAndMacroBend.vb), whose keys are file paths, by path, ignoring case.
 ''' </summary>
 Public Class PrintSorter
     Implements IComparer

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Shows the scope image linked to a trace ([Scope Image] node, frmMain.5.vb and 23.vb).
+''' Shows the scope image linked to a trace ([Scope Image] node, frmMain.ContextMenuActionsAndOtdrToolBar.vb and frmMain.TraceLoadUnload.vb).
 ''' </summary>
 Public Class frmScopeView
     Inherits System.Windows.Forms.Form

@@ -65,7 +65,7 @@ Public Class HeldFiles
 
     ' ---------------------------------------------------------------- trace
     ''' <summary>An 8448-byte raw OVX record is held as it is; a TTI text trace (.TRC, the
-    ''' program's own format, SaveOTDRFileFromOVXInstrumentFile in frmMain.18.vb) is packed back into a record.</summary>
+    ''' program's own format, SaveOTDRFileFromOVXInstrumentFile in frmMain.OvxFileSaveAndNodes.vb) is packed back into a record.</summary>
     Public Sub AddTrace(path As String)
         Dim data = File.ReadAllBytes(path)
         AllRaw.Add(data)
@@ -136,7 +136,7 @@ Public Class HeldFiles
     ' ---------------------------------------------------------------- LTS
     ''' <summary>The .lts is held as raw bytes (7000A_LTS sends them as they are) and as readings
     ''' (the LTS and LTS-1500 downloads). Text files have &lt;Fpos.slot&gt; sections of wavelength,
-    ''' cal, output (LTS_Download, frmMain.44.vb); binary 7000A/5000A files (LTS_Load7000AFile) give one
+    ''' cal, output (LTS_Download, frmMain.LtsLoad7000AAndDownload.vb); binary 7000A/5000A files (LTS_Load7000AFile) give one
     ''' position of four slots.</summary>
     Public Sub SetLts(path As String)
         LtsBytes = File.ReadAllBytes(path)

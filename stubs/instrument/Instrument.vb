@@ -46,7 +46,7 @@ Public Class Instrument
     End Sub
 
     ' ------------------------------------------------------------------ announcing
-    ''' <summary>"TTI"+rate byte every 200 ms while idle (ConnectionManager, frmMain.14.vb,
+    ''' <summary>"TTI"+rate byte every 200 ms while idle (ConnectionManager, frmMain.ConnectionManager.vb,
     ''' only reads while it scans ports). Stops when the host asks for the model (0xCB).</summary>
     Private Sub HelloLoop()
         Dim wasIdle = False
@@ -72,7 +72,7 @@ Public Class Instrument
 
     Private Sub OnHostByte(b As Byte)
         If opt.IsLts1500 Then
-            ' The LTS-1500 only knows its dump command (DownloadLTS1500Files, frmMain.46.vb).
+            ' The LTS-1500 only knows its dump command (DownloadLTS1500Files, frmMain.ConnectionTestAndLts1500.vb).
             If b = &H12 Then jobs.Add("LTS1500")
             Return
         End If
@@ -98,7 +98,7 @@ Public Class Instrument
             Case &H3C
                 jobs.Add("DUMP")                       ' frmDebug.Button_DumpDataflash_Click
             Case &H10
-                If opt.Model = 4 Then jobs.Add("SCOPE") ' after the video scope prompt (frmMain.46.vb)
+                If opt.Model = 4 Then jobs.Add("SCOPE") ' after the video scope prompt (frmMain.ConnectionTestAndLts1500.vb)
             Case &H3
                 ' A VI window starts its session; the session's bytes (C8 frame request, F4-FE keys,
                 ' 12 touch, 3B speed ...) go to Screen.Takes, which answers with run-length frames.

@@ -1,6 +1,6 @@
 ' Stand-in for a fibre-optic test instrument (not the real device).
 ' Packets: builds the byte sequences the instrument sends, in the framing PriteNor's parsers read
-' (FindCommands in frmMain.14.vb, and the handlers named at each function). Integers are
+' (FindCommands in frmMain.ConnectionManager.vb, and the handlers named at each function). Integers are
 ' big-endian. Every payload comes from HeldFiles.
 
 Imports System.Text
@@ -27,9 +27,9 @@ Public Module Packets
         Return {CByte((v >> 24) And &HFF), CByte((v >> 16) And &HFF), CByte((v >> 8) And &HFF), CByte(v And &HFF)}
     End Function
 
-    ' ------------------------------------------------------------ discovery (ConnectionManager, frmMain.14.vb)
+    ' ------------------------------------------------------------ discovery (ConnectionManager, frmMain.ConnectionManager.vb)
     ''' <summary>"TTI" + b while idle; the host takes 1e8 / ((b + 1) * 8) baud
-    ''' (BRRToBaudRate, frmMain.18.vb).</summary>
+    ''' (BRRToBaudRate, frmMain.OvxFileSaveAndNodes.vb).</summary>
     Public Function Hello(rate As Byte) As Byte()
         Return Join("TTI", rate)
     End Function
@@ -41,13 +41,13 @@ Public Module Packets
 
     ' ------------------------------------------------------------ instrument-started downloads
     ''' <summary>START: "START", u16 record size, u16 count, count x 8448-byte OVX records
-    ''' (DownloadTraceFiles, frmMain.15.vb); each lands as &lt;name&gt;.TRC.</summary>
+    ''' (DownloadTraceFiles, frmMain.TraceScopeOsaDownloads.vb); each lands as &lt;name&gt;.TRC.</summary>
     Public Function StartTraces(traces As IList(Of Byte())) As Byte()
         Return Join("START", U16(HeldFiles.TraceRecordSize), U16(traces.Count), traces.SelectMany(Function(t) t).ToArray())
     End Function
 
     ''' <summary>LTS: "LTS", then 10000 positions x 24 bytes, four slots of {wavelength u16, cal
-    ''' i16, output i16} in hundredths (LTS_Download, frmMain.44.vb); lands as a dated .lts.</summary>
+    ''' i16, output i16} in hundredths (LTS_Download, frmMain.LtsLoad7000AAndDownload.vb); lands as a dated .lts.</summary>
     Public Function LtsTable(readings As IEnumerable(Of LtsReading)) As Byte()
         Dim table(10000 * 24 - 1) As Byte
         For Each r In readings
@@ -65,8 +65,8 @@ Public Module Packets
     End Function
 
     ''' <summary>The 7000-A (and 5000-A/5100-A) header: marker, u8 name length, name, u32 length,
-    ''' data (Download7000ALTSFile/7000ASCPFile in frmMain.4.vb, Download5000ALTSFile/5100SCPFile/
-    ''' 7000ASORFile in frmMain.3.vb).</summary>
+    ''' data (Download7000ALTSFile/7000ASCPFile in frmMain.ContextMenuAndDownloads.vb, Download5000ALTSFile/5100SCPFile/
+    ''' 7000ASORFile in frmMain.FileListAndDownloads.vb).</summary>
     Public Function Named(marker As String, name As String, data As Byte(), Optional lengthField As Integer = -1) As Byte()
         Dim n = Encoding.ASCII.GetBytes(If(name.Length > 0, name, "file"))
         If n.Length > 255 Then ReDim Preserve n(254)
@@ -92,7 +92,7 @@ Public Module Packets
     End Function
 
     ''' <summary>SCP: "SCP", u8 count, count x 65120 grey bytes (296x220); the program puts them
-    ''' after a bottom-up BMP header as SCOPEn.bmp (DownloadScopeFiles, frmMain.15.vb).</summary>
+    ''' after a bottom-up BMP header as SCOPEn.bmp (DownloadScopeFiles, frmMain.TraceScopeOsaDownloads.vb).</summary>
     Public Function Scp(images As IList(Of RgbImage)) As Byte()
         Dim ms As New IO.MemoryStream()
         For Each img In images
@@ -109,7 +109,7 @@ Public Module Packets
     ''' <summary>SCOPE (the video scope's answer to 0x10): "SCOPE", u8 count, then always 100
     ''' packets of 54912 bytes; a packet holding a file starts with 0xAA and a 12-byte name, and
     ''' has grey pixels from byte 23 (240 wide, bottom-up) in the code ScopeToRGBConvert undoes
-    ''' (DownloadScope2Files, frmMain.15.vb). Other packets are skipped by the program.</summary>
+    ''' (DownloadScope2Files, frmMain.TraceScopeOsaDownloads.vb). Other packets are skipped by the program.</summary>
     Public Function Scope(images As IList(Of RgbImage), names As IList(Of String)) As Byte()
         Const PacketSize = 54912
         Dim n = Math.Min(images.Count, 100)
@@ -141,12 +141,12 @@ Public Module Packets
 
     ' ------------------------------------------------------------ answers to host requests
     ''' <summary>Answer to '&lt;' (frmDebug): the marker, u32 length, data
-    ''' (Debug_ReceiveDataflashDump, frmMain.14.vb).</summary>
+    ''' (Debug_ReceiveDataflashDump, frmMain.ConnectionManager.vb).</summary>
     Public Function DataflashDump(data As Byte()) As Byte()
         Return Join(DumpMarker, U32(data.Length), data)
     End Function
 
-    ''' <summary>LTS-1500 answer line to 0x12: SendCommand (frmMain.46.vb) resends the command up
+    ''' <summary>LTS-1500 answer line to 0x12: SendCommand (frmMain.ConnectionTestAndLts1500.vb) resends the command up
     ''' to five times, discarding input, until the line it reads is "f".</summary>
     Public Function Lts1500Ack() As Byte()
         Return Encoding.ASCII.GetBytes("f" & vbLf)
@@ -154,7 +154,7 @@ Public Module Packets
 
     Private ReadOnly Lts1500Wavelengths As Integer() = {850, 1300, 1310, 1490, 1550, 1625}
 
-    ''' <summary>LTS-1500 readings, 2000 records x 3 (DownloadLTS1500Files, frmMain.46.vb; decoder
+    ''' <summary>LTS-1500 readings, 2000 records x 3 (DownloadLTS1500Files, frmMain.ConnectionTestAndLts1500.vb; decoder
     ''' DecodeStupidOldLTSFormatBytes, MainForm.vb):
     ''' flags char '@' + (AutoTest 4, not dBm 2, negative 1), wavelength char '@' + index (+8 over
     ''' range), four digits (tens, units, tenths, hundredths), CR. A missing reading is one

@@ -14,7 +14,7 @@ Public Class Options
     Public Mute As Boolean
     Public AfterConnect As String = ""
 
-    ''' <summary>Model bytes the program knows (ConnectionManager, frmMain.14.vb).</summary>
+    ''' <summary>Model bytes the program knows (ConnectionManager, frmMain.ConnectionManager.vb).</summary>
     Public Shared ReadOnly Models As New Dictionary(Of String, Byte)(StringComparer.OrdinalIgnoreCase) From {
         {"ovx", &H0}, {"ovp", &H1}, {"tls", &H2}, {"osx", &H3}, {"scope", &H4}, {"cwdm", &HA}, {"fis-ovp", &HB},
         {"bobcat", &HC}, {"osr80", &HD}, {"ovr", &HE}, {"fte5100", &H14}, {"ov4", &H19}}

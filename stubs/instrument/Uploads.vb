@@ -1,7 +1,7 @@
 ' Stand-in for a fibre-optic test instrument (not the real device).
 ' Uploads: what the instrument receives from the program: the firmware (0x05, _7000A_FirmwareUpgradeUI),
 ' the help file (0x06, _7000A_HelpUploadUi), the resource files (0x07, UploadResourcesUI) on the
-' models the Help menu offers them for, and the TLS script commands (TLS_ParseLine, frmMain.42.vb)
+' models the Help menu offers them for, and the TLS script commands (TLS_ParseLine, frmMain.TlsParseAndLtsToolBar.vb)
 ' on a TLS. Each upload is a session on its own thread that takes every host byte until it ends;
 ' what arrives is checked, reported and kept in --upload-dir.
 
@@ -20,8 +20,8 @@ Public Class Uploads
     Private active As Boolean
     Private count As Integer
 
-    ''' <summary>Models whose Help menu lists the firmware and resource uploads (frmMain.40.vb,
-    ''' 42.vb): OVR Bobcat II (OTDR), FIS OSR-80, OVR Bobcat II, FTE-5100-A, OV4.</summary>
+    ''' <summary>Models whose Help menu lists the firmware and resource uploads (frmMain.OsaPrintAndTlsCommands.vb,
+    ''' frmMain.TlsParseAndLtsToolBar.vb): OVR Bobcat II (OTDR), FIS OSR-80, OVR Bobcat II, FTE-5100-A, OV4.</summary>
     Private Shared ReadOnly UploadModels As Byte() = {&HC, &HD, &HE, &H14, &H19}
 
     ''' <summary>TLS opcodes (TLS_ParseLine) and the parameter bytes that follow each.</summary>
