@@ -51,65 +51,29 @@ Partial Public Class frmMain
 
         Dim LTS850ABS As String = DataGridView1.Rows(Row).Cells(0).Value
         Dim LTS850REL As String = DataGridView1.Rows(Row).Cells(0).Tag
-        If Not LTS850REL Is Nothing Then
-            ' A power-unit tag (dBm or watts) means the grid is in loss view with the power reading held in the tag.
-            ' The pair is swapped so ABS stays power and REL stays loss in either view.
-            If LTS_IsPowerText(LTS850REL) Then
-                Dim Temp As String = LTS850ABS
-                LTS850ABS = LTS850REL
-                LTS850REL = Temp
-            End If
-        End If
+        ' A power-unit tag (dBm or watts) means the grid is in loss view with the power reading held in the tag.
+        ' The pair is swapped so ABS stays power and REL stays loss in either view.
+        LTS_PowerFirst(LTS850ABS, LTS850REL)
 
         Dim LTS1300ABS As String = DataGridView1.Rows(Row).Cells(1).Value
         Dim LTS1300REL As String = DataGridView1.Rows(Row).Cells(1).Tag
-        If Not LTS1300REL Is Nothing Then
-            If LTS_IsPowerText(LTS1300REL) Then
-                Dim Temp As String = LTS1300ABS
-                LTS1300ABS = LTS1300REL
-                LTS1300REL = Temp
-            End If
-        End If
+        LTS_PowerFirst(LTS1300ABS, LTS1300REL)
 
         Dim LTS1310ABS As String = DataGridView1.Rows(Row).Cells(2).Value
         Dim LTS1310REL As String = DataGridView1.Rows(Row).Cells(2).Tag
-        If Not LTS1310REL Is Nothing Then
-            If LTS_IsPowerText(LTS1310REL) Then
-                Dim Temp As String = LTS1310ABS
-                LTS1310ABS = LTS1310REL
-                LTS1310REL = Temp
-            End If
-        End If
+        LTS_PowerFirst(LTS1310ABS, LTS1310REL)
 
         Dim LTS1490ABS As String = DataGridView1.Rows(Row).Cells(3).Value
         Dim LTS1490REL As String = DataGridView1.Rows(Row).Cells(3).Tag
-        If Not LTS1490REL Is Nothing Then
-            If LTS_IsPowerText(LTS1490REL) Then
-                Dim Temp As String = LTS1490ABS
-                LTS1490ABS = LTS1490REL
-                LTS1490REL = Temp
-            End If
-        End If
+        LTS_PowerFirst(LTS1490ABS, LTS1490REL)
 
         Dim LTS1550ABS As String = DataGridView1.Rows(Row).Cells(4).Value
         Dim LTS1550REL As String = DataGridView1.Rows(Row).Cells(4).Tag
-        If Not LTS1550REL Is Nothing Then
-            If LTS_IsPowerText(LTS1550REL) Then
-                Dim Temp As String = LTS1550ABS
-                LTS1550ABS = LTS1550REL
-                LTS1550REL = Temp
-            End If
-        End If
+        LTS_PowerFirst(LTS1550ABS, LTS1550REL)
 
         Dim LTS1625ABS As String = DataGridView1.Rows(Row).Cells(5).Value
         Dim LTS1625REL As String = DataGridView1.Rows(Row).Cells(5).Tag
-        If Not LTS1625REL Is Nothing Then
-            If LTS_IsPowerText(LTS1625REL) Then
-                Dim Temp As String = LTS1625ABS
-                LTS1625ABS = LTS1625REL
-                LTS1625REL = Temp
-            End If
-        End If
+        LTS_PowerFirst(LTS1625ABS, LTS1625REL)
         Dim s As String
 
         s = "[LTS:850:ABS]" & LTS850ABS & "[/LTS:850:ABS]" & vbCrLf
@@ -382,13 +346,9 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Function LTS_IsPowerText(ByVal s As String) As Boolean
-        Return s.Contains("dBm") Or s.Contains("nW") Or s.Contains("uW") Or s.Contains("mW")
-    End Function
-
     Private Sub LTS_PowerFirst(ByRef abs As String, ByRef rel As String)
         If rel Is Nothing Then Exit Sub
-        If LTS_IsPowerText(rel) Then
+        If rel.Contains("dBm") Or rel.Contains("nW") Or rel.Contains("uW") Or rel.Contains("mW") Then
             Dim Temp As String = abs
             abs = rel
             rel = Temp
