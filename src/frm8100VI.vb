@@ -367,10 +367,7 @@ Public Class frm8100VI
 
         Dim Code(Length) As Byte
 
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < Length
-            ReadSoFar += frmMain.SerialPort1.Read(Code, ReadSoFar, Length - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(Code, Length)
 
         If (UsingErrorCheck) Then
             For X = 0 To Length - 1

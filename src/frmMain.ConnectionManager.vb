@@ -341,6 +341,17 @@ SkipBaudRate:
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Reads Count bytes from SerialPort1 into Buffer. A Read may return fewer bytes than asked
+    ''' for, even when more are queued, so it is repeated until all have arrived.
+    ''' </summary>
+    Public Sub ReadSerialPortFully(ByVal Buffer As Byte(), ByVal Count As Integer)
+        Dim ReadSoFar As Integer = 0
+        While ReadSoFar < Count
+            ReadSoFar += SerialPort1.Read(Buffer, ReadSoFar, Count - ReadSoFar)
+        End While
+    End Sub
+
     Public Delegate Sub UpdateConnectionStatus_Delegate(ByVal Image As System.Drawing.Image, ByVal Text As String, ByVal ToolTipText As String)
     Public Delegate Sub UpdateConnectButton_Delegate(ByVal ToolTipText As String, ByVal Connected As Boolean)
 

@@ -268,10 +268,7 @@ Public Class frmOSAVI
 
 
         ReDim FrameBuffer(BytesToRead)
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < BytesToRead
-            ReadSoFar += frmMain.SerialPort1.Read(FrameBuffer, ReadSoFar, BytesToRead - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(FrameBuffer, BytesToRead)
         If UsingErrorCheck = True Then
             'Determine checksum of FrameBuffer
             For Z = 0 To BytesToRead - 1

@@ -271,10 +271,7 @@ Public Class frmOTDRVI
                 Exit Sub
             End If
         Loop
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < 8128
-            ReadSoFar += frmMain.SerialPort1.Read(BitmapData, ReadSoFar, 8128 - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(BitmapData, 8128)
         MessageBox.Show(BitmapData.ToString, "Test", MessageBoxButtons.OK, MessageBoxIcon.None)
 
 
@@ -386,10 +383,7 @@ Public Class frmOTDRVI
         ' current baud rate.
         TotalTime = Now.Subtract(MasterTimer)
         Label1.Text = (Math.Floor(TotalTime.TotalMilliseconds)).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < BytesForData
-            ReadSoFar += frmMain.SerialPort1.Read(BitmapData, ReadSoFar, BytesForData - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(BitmapData, BytesForData)
 
         If UsingErrorCheck Then
             ' The checksum is the plain sum of all data bytes, modulo 65536. For example, bytes

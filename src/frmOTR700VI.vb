@@ -265,9 +265,7 @@ Public Class frmOTR700VI
 
         ReDim Buffer(Max3)
         Label1.Text = Math.Floor(Now.Subtract(MasterTimer).TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
-        While Max3SoFar < Max3
-            Max3SoFar += frmMain.SerialPort1.Read(Buffer, Max3SoFar, Max3 - Max3SoFar)
-        End While
+        frmMain.ReadSerialPortFully(Buffer, Max3)
 
         'Scan down the frame
         If UsingErrorCheck = True Then
@@ -376,10 +374,7 @@ Public Class frmOTR700VI
         End While
 
         'Read in the entire Byte Buffer
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < Max3
-            ReadSoFar += frmMain.SerialPort1.Read(Buffer, ReadSoFar, Max3 - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(Buffer, Max3)
 
         'Check the error correction code...
         For i As Integer = 0 To Max3 - 1

@@ -371,10 +371,7 @@ Partial Public Class frmOVPVI
         Label1.Text = Math.Floor(TestTime.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
 
 
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < FrameSize
-            ReadSoFar += frmMain.SerialPort1.Read(Data, ReadSoFar, FrameSize - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(Data, FrameSize)
 
         If UsingErrorCheck = True Then
             Dim I As Integer = 0
@@ -481,10 +478,7 @@ Partial Public Class frmOVPVI
                 End If
             End If
         End While
-        Dim ReadSoFar As Integer = 0
-        While ReadSoFar < FrameSize
-            ReadSoFar += frmMain.SerialPort1.Read(Data, ReadSoFar, FrameSize - ReadSoFar)
-        End While
+        frmMain.ReadSerialPortFully(Data, FrameSize)
 
         Dim I As Integer = 0
         For I = 0 To FrameSize - 1

@@ -272,10 +272,7 @@ Public Class frmTLSVI
 
         'Read the frame
         Try
-            Dim ReadSoFar As Integer = 0
-            While ReadSoFar < frameLen
-                ReadSoFar += frmMain.SerialPort1.Read(frameBuffer, ReadSoFar, frameLen - ReadSoFar)
-            End While
+            frmMain.ReadSerialPortFully(frameBuffer, frameLen)
         Catch
             Exit Sub
         End Try
