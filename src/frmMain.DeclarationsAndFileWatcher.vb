@@ -430,11 +430,11 @@ Partial Public Class frmMain
          Dim fd As StreamReader = Nothing
          Dim fullFile As String = ""
 
-         ' The writer may still hold the file when Created fires, so opening is retried at once
-         ' until a reader is created, with no delay and no limit. Mono, unlike Windows, lets the
-         ' reader in while the writer holds the file, so an empty read is retried for up to a
-         ' second. If ReadToEnd fails after the reader exists, the loop ends with fullFile empty.
-         ' No marker then matches and the node is not inserted.
+         ' The writer may still hold the file when Created fires, so a failed open is retried every
+         ' 10 ms while the file exists. Mono, unlike Windows, lets the reader in while the writer
+         ' holds the file, so an empty read is retried too; both share the one-second limit. If the
+         ' file is gone or still held after it, or ReadToEnd fails after the reader exists, the loop
+         ' ends with fullFile empty. No marker then matches and the node is not inserted.
          Dim EmptyReads As Integer = 0
          While fd Is Nothing
             Try
@@ -447,7 +447,9 @@ Partial Public Class frmMain
                   Thread.Sleep(10)
                End If
             Catch ex As Exception
-
+               If EmptyReads >= 100 Or Not File.Exists(e.FullPath) Then Exit While
+               EmptyReads += 1
+               Thread.Sleep(10)
             End Try
          End While
 

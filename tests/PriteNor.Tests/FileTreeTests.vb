@@ -104,6 +104,19 @@ Public Class FileTreeTests
     End Sub
 
     <Fact>
+    Public Sub WatcherLetsGoOfATraceGoneBeforeItIsRead()
+        Using Dir As New TestFolder
+            Dim Main As New frmMain
+            Dim Run As New Threading.Thread(Sub() Main.FileSystemWatcherEvent(Main, New FileSystemEventArgs(WatcherChangeTypes.Created, Dir.Path, "gone.TRC")))
+            Run.Start()
+            Dim Ended As Boolean = Run.Join(5000)
+            If Not Ended Then Run.Abort()
+            Assert.True(Ended)
+            Main.Dispose()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ContextMenuManagesFilesAndFolders()
         Using Dir As New TestFolder, Box As New Dialogs
             Directory.CreateDirectory(Dir.Path & "/Sub")
