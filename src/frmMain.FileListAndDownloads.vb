@@ -20,8 +20,8 @@ Partial Public Class frmMain
 
         Try
 
-            'remove folders that no longer exist
-            For Each n As TreeNode In ParentNode.Nodes
+            'remove folders that no longer exist (over a copy, as removing a node shifts the live collection)
+            For Each n As TreeNode In ParentNode.Nodes.Cast(Of TreeNode).ToArray
                 If Directory.Exists(n.Name) Then
                     'This folder still exists.  Does it have a valid directory to be a member of the OTDR tree?  If not, remove it
                     If ProbeForValidFiles(n.Name, TypeExt) Then

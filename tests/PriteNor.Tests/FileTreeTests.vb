@@ -104,6 +104,29 @@ Public Class FileTreeTests
     End Sub
 
     <Fact>
+    Public Sub RefreshDropsAdjacentEntriesGoneFromDisk()
+        Using Dir As New TestFolder
+            Directory.CreateDirectory(Dir.Path & "/Sub")
+            Dir.Write("Sub/c.TRC", Trace)
+            Dir.Write("a.TRC", Trace)
+            Dir.Write("b.TRC", Trace)
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                TestApp.WaitFor(Function() Listing(Main).Length = 4)
+                ' Gone while the watcher was off (as between runs): the folder's file, then the next file.
+                Main.FileSystemWatcher.EnableRaisingEvents = False
+                File.Delete(Dir.Path & "/Sub/c.TRC")
+                File.Delete(Dir.Path & "/a.TRC")
+                Main.Menu_File_Refresh.PerformClick()
+                TestApp.WaitFor(Function() Listing(Main).Length = 1 AndAlso Not Main.HDDMonitor.IsAlive, 5)
+                Assert.Equal({"OTDR/b.TRC"}, Listing(Main))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WatcherLetsGoOfATraceGoneBeforeItIsRead()
         Using Dir As New TestFolder
             Dim Main As New frmMain
