@@ -358,6 +358,7 @@ Partial Public Class frmMain
             ' at least three characters for this check.
             If NewTrace.FileString.Chars(0) = "S" And NewTrace.FileString.Chars(1) = "O" And NewTrace.FileString.Chars(2) = "F" Then
                 ConvertOVXARawToXML(NewTrace.Node.Name)
+                ErrorValue = True
                 ToolTip_Connection.Show("File converted from OTDR format to PC format successfully.", Me, New Point(0, 0), 5000)
             ElseIf NewTrace.FileString.Contains("OVXA") Then
                 LoadOVXATraceFile(NewTrace)

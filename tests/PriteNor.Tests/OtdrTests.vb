@@ -89,7 +89,8 @@ Public Class OtdrTests
             Dim NoTable As String = Dir.Write("b.TRC", Trc(1550))
             Dir.Write("c.trc", Trc(1550, Nothing, True))
             Dir.Write("e.001", Raw())
-            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.trc")
+            Dir.Write("raw.TRC", CType(GetType(FileTreeTests).GetMethod("SofDump", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {"T1"}), Byte()))
+            Dim Main As frmMain = StartOn(Dir, "a.TRC", "b.TRC", "c.trc", "raw.TRC")
             Try
                 ' The scan converts e.001 to e.001.TRC; the watcher may read that file while it is
                 ' still being written and skip it, and File > Refresh lists it then.
@@ -104,6 +105,10 @@ Public Class OtdrTests
                 Assert.Equal({"Splice", "End"}, Main.EventList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(5).Text).ToArray)
                 Assert.Equal(1310.0, CDbl(Main.LoadedTraces(4).Wavelength))
                 Assert.Equal(0.304, Main.OTDR_Graph.GraphPane.CurveList(Main.LoadedTraces(4).FilePath).Points(298).X, 2)
+                ' A raw OVXA dump is converted to a .trc beside it, and nothing is plotted for it.
+                Open(Main, "raw.TRC")
+                Assert.Equal(4, Main.LoadedTraces.Count)
+                Assert.True(IO.File.Exists(IO.Path.Combine(Dir.Path, "T1.trc")))
                 ' A click on a loaded trace makes it primary; one with no [EventTable] is analysed and saved.
                 Main.TreeView1.SelectedNodes.Clear()
                 Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "b.TRC"))
