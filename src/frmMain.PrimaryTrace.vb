@@ -271,7 +271,7 @@ Partial Public Class frmMain
     curve = OTDR_Graph.GraphPane.CurveList(PrimaryTrace.Node.Name)
     If curve Is Nothing Then Exit Sub
 
-    For indextemp = 0 To curve.NPts
+    For indextemp = 0 To curve.NPts - 1
       If curve.Points(indextemp).X > distance Then
         dif1 = Abs(curve.Points(indextemp).X - distance)
         dif2 = Abs(curve.Points(indextemp - 1).X - distance)

@@ -213,6 +213,10 @@ Public Class OtdrTests
                 Assert.Equal("E", Main.EventList.Items(0).Text)
                 Main.RefreshAnalysisToolStripMenuItem.PerformClick()
                 Assert.Equal({"0,Link", "298,Splice", "699,End"}, Rows())
+                ' A distance takes the nearest point's index; one past the trace's end adds none.
+                Main.AddEventIndexFromDistance(0.304)
+                Main.AddEventIndexFromDistance(100.0)
+                Assert.Equal(298, CInt(Main.EventIndex(Main.EventIndex.Count - 1)))
             Finally
                 Finish(Main)
             End Try
