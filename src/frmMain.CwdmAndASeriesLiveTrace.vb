@@ -325,7 +325,7 @@ Partial Public Class frmMain
 
         End Select
 
-        Select Case PrimaryTrace.Range
+        Select Case tempfile.Range
             Case "1km"
                 ZoomFactor = 2
             Case "4km"

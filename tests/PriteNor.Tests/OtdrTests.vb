@@ -223,6 +223,30 @@ Public Class OtdrTests
         End Using
     End Sub
 
+    ''' <summary>An OVX-E live frame with nothing loaded: Raw's first 4000 samples, 1310 nm, 30 ns, range 1 km,
+    ''' IOR 1.468, 2048 of 2048 averages, high resolution.</summary>
+    <Fact>
+    Public Sub ALiveASeriesTraceBecomesThePrimary()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = StartOn(Dir)
+            Try
+                Dim Frame(8136) As Byte
+                Array.Copy(Raw(), 0, Frame, 23, 8000)
+                Frame(7) = &HF : Frame(8) = &HA0 : Frame(9) = 5 : Frame(10) = &H1E : Frame(12) = 2
+                Frame(14) = 5 : Frame(15) = &HBC : Frame(18) = 8 : Frame(20) = 8 : Frame(22) = 1
+                Main.SerialPortData.Add(Frame)
+                Main.Connection.Connected = True
+                Main.TSB_LiveScan.Checked = True
+                Main.GetASeriesTrace()
+                Assert.Equal("Live", Main.PrimaryTrace.FilePath)
+            Finally
+                Main.Connection.Connected = False
+                Main.TSB_LiveScan.Checked = False
+                Finish(Main)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub HeaderSaveAndApplyToDirectoryKeepTheScopeBlock()
         Using Dir As New TestFolder
