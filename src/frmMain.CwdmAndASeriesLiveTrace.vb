@@ -253,7 +253,7 @@ Partial Public Class frmMain
         KmPerPoint = MyGetKmPerPointOVXA(tempfile.Range, tempfile.Resolution)
         If My.Settings.Units = "Kf" Then
             KmPerPoint = KmPerPoint * 3.28084
-        ElseIf My.Settings.Units = "Km" Then
+        ElseIf My.Settings.Units = "Mi" Then
             KmPerPoint = KmPerPoint * 0.6213712
         End If
 
@@ -340,7 +340,7 @@ Partial Public Class frmMain
 
         If My.Settings.Units = "Kf" Then
             ZoomFactor = ZoomFactor * 3.28084
-        ElseIf My.Settings.Units = "Km" Then
+        ElseIf My.Settings.Units = "Mi" Then
             ZoomFactor = ZoomFactor * 0.6213712
         End If
 

@@ -155,7 +155,7 @@ Partial Public Class frmMain
         ' Any other units setting leaves the value unscaled.
         If My.Settings.Units = "Kf" Then
             PulseWidthValue *= 3.28084
-        ElseIf My.Settings.Units = "Km" Then
+        ElseIf My.Settings.Units = "Mi" Then
             PulseWidthValue *= 0.6213712
         End If
 
@@ -300,7 +300,7 @@ Partial Public Class frmMain
 
         If My.Settings.Units = "Kf" Then
             ZoomFactor *= 3.28084
-        ElseIf My.Settings.Units = "Km" Then
+        ElseIf My.Settings.Units = "Mi" Then
             ZoomFactor *= 0.6213712
         End If
 

@@ -223,22 +223,33 @@ Public Class OtdrTests
         End Using
     End Sub
 
-    ''' <summary>An OVX-E live frame with nothing loaded: Raw's first 4000 samples, 1310 nm, 30 ns, range 1 km,
-    ''' IOR 1.468, 2048 of 2048 averages, high resolution.</summary>
-    <Fact>
-    Public Sub ALiveASeriesTraceBecomesThePrimary()
+    ''' <summary>A live frame with nothing loaded, Raw's samples at 1310 nm, IOR 1.468, 2048 of 2048 averages: from
+    ''' an OVX-E (30 ns, range 1 km, high resolution) or from an older OTDR (Short pulse, short range).</summary>
+    <Theory>
+    <InlineData(True, 0.000125)>
+    <InlineData(False, 0.00025)>
+    Public Sub ALiveTraceBecomesThePrimaryInTheChosenUnits(ByVal ASeries As Boolean, ByVal KmPerPoint As Double)
         Using Dir As New TestFolder
             Dim Main As frmMain = StartOn(Dir)
             Try
-                Dim Frame(8136) As Byte
-                Array.Copy(Raw(), 0, Frame, 23, 8000)
-                Frame(7) = &HF : Frame(8) = &HA0 : Frame(9) = 5 : Frame(10) = &H1E : Frame(12) = 2
-                Frame(14) = 5 : Frame(15) = &HBC : Frame(18) = 8 : Frame(20) = 8 : Frame(22) = 1
+                Dim Frame(8145) As Byte
+                If ASeries Then
+                    Array.Copy(Raw(), 0, Frame, 23, 8000)
+                    Frame(7) = &HF : Frame(8) = &HA0 : Frame(9) = 5 : Frame(10) = &H1E : Frame(12) = 2
+                    Frame(14) = 5 : Frame(15) = &HBC : Frame(18) = 8 : Frame(20) = 8 : Frame(22) = 1
+                Else
+                    Array.Copy(Raw(), 0, Frame, 18, 8128)
+                    Frame(5) = 5 : Frame(6) = &H1E : Frame(10) = 5 : Frame(11) = &HBC : Frame(14) = 8 : Frame(16) = 8
+                End If
                 Main.SerialPortData.Add(Frame)
                 Main.Connection.Connected = True
                 Main.TSB_LiveScan.Checked = True
-                Main.GetASeriesTrace()
-                Assert.Equal("Live", Main.PrimaryTrace.FilePath)
+                For Each Unit As String In {"Km", "Mi"}
+                    PriteNor.My.MySettings.Default.Units = Unit
+                    If ASeries Then Main.GetASeriesTrace() Else Main.GetTrace()
+                    Assert.Equal("Live", Main.PrimaryTrace.FilePath)
+                    Assert.Equal(100 * KmPerPoint * 1.499 / 1.468 * If(Unit = "Mi", 0.6213712, 1), Main.OTDR_Graph.GraphPane.CurveList("Live").Points(100).X, 6)
+                Next
             Finally
                 Main.Connection.Connected = False
                 Main.TSB_LiveScan.Checked = False
