@@ -212,6 +212,9 @@ Public Class frmTelcordiaHeader
         Public DataPointsBlock As New TelcordiaDataPointsBlock
         Public CustomBlock As New TelcordiaCustomBlock
         Public Custom2Block As New TelcordiaCustom2Block
+        ' Blocks that MapBlock.Parse names no field for (another maker's, Cksum), in file order:
+        ' name, revision and bytes. Save writes them back after the others.
+        Public OtherBlocks As New List(Of Tuple(Of String, UInt16, Byte()))
 
         Public Sub New(ByVal Path As String)
             FilePath = Path
@@ -299,6 +302,9 @@ Public Class frmTelcordiaHeader
             If Not DataPointsBlock.Data Is Nothing Then NewTotalLength += DataPointsBlock.Data.Length
             If Not CustomBlock.Data Is Nothing Then NewTotalLength += CustomBlock.Data.Length
             If Not Custom2Block.Data Is Nothing Then NewTotalLength += Custom2Block.Data.Length
+            For Each b In OtherBlocks
+                NewTotalLength += b.Item3.Length
+            Next
 
             ' Data is rebuilt from the packed blocks only. Its old contents are not reused.
             Array.Clear(Data, 0, Data.Length)
@@ -338,6 +344,23 @@ Public Class frmTelcordiaHeader
                 Array.Copy(Custom2Block.Data, 0, Data, i, Custom2Block.Data.Length)
                 i += Custom2Block.Data.Length
             End If
+            For Each b In OtherBlocks
+                Array.Copy(b.Item3, 0, Data, i, b.Item3.Length)
+                i += b.Item3.Length
+                ' The Cksum block ends in the CRC-16 (CCITT, start FFFF) of every byte before it,
+                ' which the blocks rewritten above change.
+                If b.Item1 = "Cksum" AndAlso b.Item3.Length >= 2 Then
+                    Dim Crc As Integer = &HFFFF
+                    For k As Integer = 0 To i - 3
+                        Crc = Crc Xor (CInt(Data(k)) << 8)
+                        For Bit As Integer = 1 To 8
+                            Crc = If((Crc And &H8000) <> 0, (Crc << 1) Xor &H1021, Crc << 1) And &HFFFF
+                        Next
+                    Next
+                    Data(i - 2) = Crc And 255
+                    Data(i - 1) = Crc >> 8
+                End If
+            Next
 
             ' FileMode.Create truncates the existing file, so a shorter result leaves no old bytes
             ' behind.
@@ -520,6 +543,7 @@ Public Class frmTelcordiaHeader
                 Dim RevisionNumber As UInt16
                 Dim l As Integer
 
+                Parent.OtherBlocks.Clear()
                 'Read number of blocks (bytes 10-11)
                 NumberOfBlocks = Parse_ReadInt16(Data, 10)
 
@@ -577,12 +601,16 @@ Public Class frmTelcordiaHeader
                         Parent.Custom2Block.RevisionNumber = RevisionNumber
                         ReDim Preserve Parent.Custom2Block.Data(l - 1)
                         Array.Copy(Parent.Data, TotalBlockLength, Parent.Custom2Block.Data, 0, l)
+                    Else
+                        Dim Other(l - 1) As Byte
+                        Array.Copy(Parent.Data, TotalBlockLength, Other, 0, l)
+                        Parent.OtherBlocks.Add(Tuple.Create(s, RevisionNumber, Other))
                     End If
 
                     ' Blocks lie back to back in the same order as their map entries, so each
                     ' block starts where the previous one ends. The first entry is the map itself,
-                    ' so GenParams begins at MapLength. A name matching none of the branches still
-                    ' moves the offset, but its bytes are kept nowhere and are dropped on Save.
+                    ' so GenParams begins at MapLength. A name matching none of the branches keeps
+                    ' its bytes in OtherBlocks.
                     TotalBlockLength += l
                 Next
 
@@ -635,6 +663,10 @@ Public Class frmTelcordiaHeader
                     NewFileLength += "TT2".Length + 1
                     NumberOfBlocks += 1
                 End If
+                For Each b In Parent.OtherBlocks
+                    NewFileLength += b.Item1.Length + 1
+                    NumberOfBlocks += 1
+                Next
 
                 ' Each entry adds 2 revision bytes and 4 length bytes. With only Map and
                 ' GenParams: 2 (count) + 4 ("Map\0") + 10 ("GenParams\0") + 6 * 2 = 28 bytes.
@@ -690,6 +722,11 @@ Public Class frmTelcordiaHeader
                     Pack_WriteUInt16(Parent.Custom2Block.RevisionNumber, Data, i)
                     Pack_WriteInt32(Parent.Custom2Block.Data.Length, Data, i)
                 End If
+                For Each b In Parent.OtherBlocks
+                    Pack_WriteString(b.Item1, Data, i)
+                    Pack_WriteUInt16(b.Item2, Data, i)
+                    Pack_WriteInt32(b.Item3.Length, Data, i)
+                Next
 
             End Sub
 

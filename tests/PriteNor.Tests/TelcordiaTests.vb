@@ -34,9 +34,9 @@ Public Class TelcordiaTests
     ''' A .sor of 1000 points 1 m apart (1550 nm, 30 ns, IOR 1.468): 1 dB/km of fibre, a 0.5 dB
     ''' splice at point 300, the end reflection at 700, and the link event. Standard leaves out
     ''' the link event, as SR-4731 has none (its End event at 699, a 1.2 dB end-to-end loss), and
-    ''' spaces the points a hair under 1 m.
+    ''' spaces the points a hair under 1 m. Extra adds a block of another maker and the Cksum block.
     ''' </summary>
-    Public Shared Function Sor(Optional ByVal Wavelength As Integer = 1550, Optional ByVal Standard As Boolean = False) As Byte()
+    Public Shared Function Sor(Optional ByVal Wavelength As Integer = 1550, Optional ByVal Standard As Boolean = False, Optional ByVal Extra As Boolean = False) As Byte()
         Dim Data(999) As UShort
         For i As Integer = 0 To 999
             Data(i) = CUShort(If(i < 700, 10000 + i + If(i >= 300, 500, 0), If(i < 706, 5000, 38000)))
@@ -51,13 +51,29 @@ Public Class TelcordiaTests
             Blocks.Add(Tuple.Create("KeyEvents", Bytes("KeyEvents", CShort(3), Ev("0F9999", 500, 0, 300), Ev("1E9999", 0, -14000, 700), Ev("1L9999", 1200, 0, 700), 0, 0, 0, CUShort(0), 0, 0)))
         End If
         Blocks.Add(Tuple.Create("DataPts", Bytes("DataPts", CUInt(1000), CShort(1), CUInt(1000), CShort(1000), Data)))
+        If Extra Then Blocks.Add(Tuple.Create("MakerBlk", Bytes("MakerBlk", 12345, "kept")))
+        If Extra Then Blocks.Add(Tuple.Create("Cksum", Bytes("Cksum", CUShort(0))))
         Dim Entries As New List(Of Object)
         For Each b In Blocks
             Entries.AddRange({b.Item1, CUShort(200), b.Item2.Length})
         Next
         Dim MapLength As Integer = Bytes(Entries.ToArray).Length + 12
         Dim Map As Byte() = Bytes("Map", CUShort(200), MapLength, CShort(Blocks.Count + 1), Bytes(Entries.ToArray))
-        Return Map.Concat(Blocks.SelectMany(Function(b) b.Item2)).ToArray
+        Dim File As Byte() = Map.Concat(Blocks.SelectMany(Function(b) b.Item2)).ToArray
+        If Extra Then BitConverter.GetBytes(Crc(File.Take(File.Length - 2))).CopyTo(File, File.Length - 2)
+        Return File
+    End Function
+
+    ''' <summary>CRC-16/CCITT-FALSE, the checksum of the Cksum block over the bytes before it.</summary>
+    Private Shared Function Crc(ByVal Data As IEnumerable(Of Byte)) As UShort
+        Dim c As Integer = &HFFFF
+        For Each b As Byte In Data
+            c = c Xor (CInt(b) << 8)
+            For k As Integer = 1 To 8
+                c = If((c And &H8000) <> 0, (c << 1) Xor &H1021, c << 1) And &HFFFF
+            Next
+        Next
+        Return CUShort(c)
     End Function
 
     Private Shared Function Trc() As String
@@ -213,6 +229,25 @@ Public Class TelcordiaTests
             Finally
                 TestApp.Close(Main)
             End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveKeepsBlocksOfOtherMakersAndRenewsTheChecksum()
+        Using Dir As New TestFolder
+            Dim Original As Byte() = Sor(Standard:=True, Extra:=True)
+            Dim File As String = Dir.Write("a.sor", Original)
+            Dim F As New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            F.Save()
+            Assert.Equal(Original, IO.File.ReadAllBytes(File))
+            F = New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            F.GeneralParamsBlock.CableID = "NEW"
+            F.Save()
+            Dim Saved As Byte() = IO.File.ReadAllBytes(File)
+            Assert.Equal(Original.Length + 1, Saved.Length)
+            Assert.Equal(Crc(Saved.Take(Saved.Length - 2)), BitConverter.ToUInt16(Saved, Saved.Length - 2))
         End Using
     End Sub
 
