@@ -82,9 +82,15 @@ Public Class frmTelcordiaHeader
    
     Private Sub btnSaveChanges_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveChanges.Click
 
-        ' The path is not checked for existence here. Load already confirmed it when the form
-        ' opened.
-        SaveHeader(frmMain.PrimaryTrace.Node.Name)
+        ' The trace may be unloaded, or its file gone, since the form opened (Load then leaves
+        ' the form empty), so both are checked here as in frmOTDRHeader.
+        If frmMain.PrimaryTrace IsNot Nothing AndAlso frmMain.PrimaryTrace.Node IsNot Nothing Then
+            If File.Exists(frmMain.PrimaryTrace.Node.Name) Then
+                SaveHeader(frmMain.PrimaryTrace.Node.Name)
+            Else
+                MessageBox.Show("Could not read header data, the file could not be found: " & frmMain.PrimaryTrace.Node.Name, "Error", MessageBoxButtons.OK)
+            End If
+        End If
         Me.Close()
 
     End Sub

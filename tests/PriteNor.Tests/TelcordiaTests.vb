@@ -233,6 +233,33 @@ Public Class TelcordiaTests
     End Sub
 
     <Fact>
+    Public Sub HeaderSaveOnAGoneFileOrTraceWritesNothing()
+        Using Dir As New TestFolder
+            Dim File As String = Dir.Write("a.sor", Sor())
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "a.sor")
+                ' Save on a trace whose file is gone says so; after the trace is unloaded it only closes.
+                IO.File.Delete(File)
+                Main.OTDR_Header()
+                Dim Header As frmTelcordiaHeader = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Using Answer As New Dialogs
+                    Header.btnSaveChanges.PerformClick()
+                    Assert.Equal({"Error"}, Answer.Shown.ToArray)
+                End Using
+                Assert.False(IO.File.Exists(File))
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Main.UnloadAllTraces()
+                Header.btnSaveChanges.PerformClick()
+                Assert.False(Header.Visible)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SaveKeepsBlocksOfOtherMakersAndRenewsTheChecksum()
         Using Dir As New TestFolder
             Dim Original As Byte() = Sor(Standard:=True, Extra:=True)
