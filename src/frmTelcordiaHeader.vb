@@ -130,7 +130,7 @@ Public Class frmTelcordiaHeader
             Next
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK)
         End Try
 
         Me.Close()
@@ -148,7 +148,7 @@ Public Class frmTelcordiaHeader
             For Each checkedNode As TreeNode In frmMain.TreeView1.SelectedNodes
 
                 ' The node name is the collection key. A name that is already present makes Add
-                ' throw, the Catch below takes it, and then no file is saved.
+                ' throw, the Catch below shows its message, and then no file is saved.
                 xxx.Add(checkedNode, checkedNode.Name)
                 frmMain.FindMarkedNodes(checkedNode, xxx)
             Next
@@ -161,7 +161,7 @@ Public Class frmTelcordiaHeader
                 End If
             Next
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK)
         End Try
 
         Me.Close()

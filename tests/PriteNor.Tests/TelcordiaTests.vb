@@ -233,6 +233,36 @@ Public Class TelcordiaTests
     End Sub
 
     <Fact>
+    Public Sub HeaderApplyToManySaysWhenAFileFails()
+        Using Dir As New TestFolder
+            Dir.Write("a.sor", Sor())
+            Dir.Write("b.sor", New Byte() {})
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Open(Main, "a.sor")
+                ' Apply to Directory stops at the empty b.sor, and says so.
+                Main.OTDR_Header()
+                Dim Header As frmTelcordiaHeader = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Using Answer As New Dialogs
+                    Header.btnApplyToDirectory.PerformClick()
+                    Assert.Equal({"Confirm Mass Header Change", "Error"}, Answer.Shown.ToArray)
+                End Using
+                ' So does Apply to Selected.
+                Main.OTDR_Header()
+                Header = PriteNor.My.MyProject.Forms.frmTelcordiaHeader
+                Main.TreeView1.SelectedNodes.Clear()
+                Main.TreeView1.SelectedNodes.Add(NodeOf(Main, "b.sor"))
+                Using Answer As New Dialogs
+                    Header.btnApplyToChecked.PerformClick()
+                    Assert.Equal({"Confirm Mass Header Change", "Error"}, Answer.Shown.ToArray)
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HeaderSaveOnAGoneFileOrTraceWritesNothing()
         Using Dir As New TestFolder
             Dim File As String = Dir.Write("a.sor", Sor())
