@@ -926,15 +926,17 @@ Public Class frmTelcordiaHeader
             ''' <summary>
             ''' Returns a new array with a copy of e placed before index Position, and deep copies
             ''' of every existing event. Each step keeps one spare empty slot at the end, and the
-            ''' ReDim after the loop trims it off.
+            ''' ReDim after the loop trims it off. The loop runs one step past the last event, so
+            ''' that a Position equal to the count appends e.
             ''' </summary>
             Public Sub Insert(ByVal Position As Integer, ByVal e As TelcordiaKeyEvent)
                 Dim NewEvents(0) As TelcordiaKeyEvent
-                For i As Integer = 0 To Events.Length - 1
+                For i As Integer = 0 To Events.Length
                     If i = Position Then
                         NewEvents(NewEvents.Length - 1) = New TelcordiaKeyEvent(e)
                         ReDim Preserve NewEvents(NewEvents.Length)
                     End If
+                    If i = Events.Length Then Exit For
                     NewEvents(NewEvents.Length - 1) = New TelcordiaKeyEvent(Events(i))
                     ReDim Preserve NewEvents(NewEvents.Length)
                 Next

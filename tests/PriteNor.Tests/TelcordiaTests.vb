@@ -308,6 +308,20 @@ Public Class TelcordiaTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub InsertAtTheEndAddsTheEvent()
+        Using Dir As New TestFolder
+            Dim File As String = Dir.Write("a.sor", Sor(Standard:=True))
+            Dim F As New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            F.KeyEventsBlock.Insert(2, F.KeyEventsBlock.Events(0))
+            F.Save()
+            F = New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            Assert.Equal({"0F9999", "1E9999", "0F9999"}, F.KeyEventsBlock.Events.Select(Function(e) New String(e.EventCode)).ToArray)
+        End Using
+    End Sub
+
     ''' <summary>Bi-directional analysis takes two loaded .sor traces; else it says so and stops.</summary>
     <Fact>
     Public Sub BidirectionalWithoutTwoLoadedSorTracesShowsAnError()
