@@ -471,14 +471,14 @@ Public Class frmTelcordiaHeader
         End Function
 
         ''' <summary>
-        ''' Writes one byte per character plus a terminating 0. Convert.ToByte throws
-        ''' OverflowException for any character above 255, so header text must stay single-byte.
+        ''' Writes one byte per character plus a terminating 0. A character above 255, which
+        ''' one byte cannot hold (U+0141 of a Polish name, say), is written as "?".
         ''' Buffer sizes elsewhere count Length + 1 per string on the same basis.
         ''' </summary>
         Private Shared Sub Pack_WriteString(ByVal s As String, ByRef Data As Byte(), ByRef Index As Integer)
             Dim i As Integer
             For i = 0 To s.Length - 1
-                Data(Index) = Convert.ToByte(s(i))
+                Data(Index) = Convert.ToByte(If(AscW(s(i)) > 255, "?"c, s(i)))
                 Index += 1
             Next
             Data(Index) = 0

@@ -309,6 +309,20 @@ Public Class TelcordiaTests
     End Sub
 
     <Fact>
+    Public Sub HeaderTextBeyondOneByteIsSavedAsQuestionMarks()
+        Using Dir As New TestFolder
+            Dim File As String = Dir.Write("a.sor", Sor())
+            Dim F As New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            F.GeneralParamsBlock.Operator_ = ChrW(&H141) & "ukasz"
+            F.Save()
+            F = New frmTelcordiaHeader.TelcordiaFile(File)
+            F.Load()
+            Assert.Equal("?ukasz", F.GeneralParamsBlock.Operator_)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub InsertAtTheEndAddsTheEvent()
         Using Dir As New TestFolder
             Dim File As String = Dir.Write("a.sor", Sor(Standard:=True))
