@@ -351,7 +351,7 @@ ConnectionEstablished:
 
     ''' <summary>
     ''' The port must exactly match a name SerialPort currently reports. The rate must parse as an
-    ''' Integer no greater than 921600, and only this upper bound is checked.
+    ''' Integer from 1 to 921600.
     ''' </summary>
     Private Function ValidateSettings() As Boolean
         Dim portName As String
@@ -369,7 +369,7 @@ ConnectionEstablished:
 
         Try
             baudRate = Integer.Parse(BaudSelectBox.Text)
-            If baudRate <= 921600 Then
+            If baudRate > 0 And baudRate <= 921600 Then
                 baudValid = True
             End If
 
@@ -387,9 +387,9 @@ ConnectionEstablished:
             bSuccess = False
             ' A line break is added only when the port message is already above this one.
             If Not portValid Then
-                StatusBox.Text = StatusBox.Text.Insert(StatusBox.Text.Length, vbCrLf + "Baud rate must be no greater than 921600")
+                StatusBox.Text = StatusBox.Text.Insert(StatusBox.Text.Length, vbCrLf + "Baud rate must be from 1 to 921600")
             Else
-                StatusBox.Text = StatusBox.Text.Insert(StatusBox.Text.Length, "Baud rate must be no greater than 921600")
+                StatusBox.Text = StatusBox.Text.Insert(StatusBox.Text.Length, "Baud rate must be from 1 to 921600")
             End If
         End If
 

@@ -151,6 +151,10 @@ Public Class InstrumentTests
                 Assert.Equal("The COM port selected is not valid", Manual.StatusBox.Text)
                 Using Instrument As New StandIn("--model ovx --version 1500")
                     Manual.PortSelectBox.Text = Instrument.Port
+                    ' A rate the port cannot take is refused before the attempt starts.
+                    Manual.BaudSelectBox.Text = "0"
+                    Manual.ConnectButton.PerformClick()
+                    Assert.Equal("Baud rate must be from 1 to 921600", Manual.StatusBox.Text)
                     Manual.BaudSelectBox.Text = "115200"
                     Manual.ConnectButton.PerformClick()
                     Assert.StartsWith("Connection Established!", Manual.StatusBox.Text)
