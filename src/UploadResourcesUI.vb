@@ -75,15 +75,16 @@ Public Class UploadResourcesUI
 
 
             x = frmMain.SerialPort1.BytesToRead
-            ' Blocks until at least one reply byte arrives; DoEvents keeps the form repainting
-            ' meanwhile.
-            While (x = 0)
+            ' Waits up to 10 seconds for a reply byte; DoEvents keeps the form repainting
+            ' meanwhile. No reply ends the upload as a wrong one does.
+            Dim endTime As Date = Now.AddSeconds(10)
+            While (x = 0) And Now < endTime
                 System.Windows.Forms.Application.DoEvents()
 
                 x = frmMain.SerialPort1.BytesToRead
             End While
 
-            designatorByte = CType(frmMain.SerialPort1.ReadByte, Byte)
+            If x = 0 Then designatorByte = 0 Else designatorByte = CType(frmMain.SerialPort1.ReadByte, Byte)
 
             ' 75 is the only reply accepted after a file.
             If designatorByte <> 75 Then

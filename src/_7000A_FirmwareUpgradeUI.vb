@@ -222,9 +222,11 @@ Public Class _7000A_FirmwareUpgradeUI
             System.Threading.Thread.Sleep(100)
             frmMain.SerialPort1.Write(New Byte() {&H5}, 0, 1)
 
-            ' Waits on the UI thread with no timeout until the unit answers.
+            ' Waits on the UI thread up to 10 seconds for each answer of the unit; with none the
+            ' upgrade stops, as it does on a wrong answer.
+            Dim endTime As Date = Now.AddSeconds(10)
             While frmMain.SerialPort1.BytesToRead = 0
-
+                If Now > endTime Then Exit Sub
             End While
             response = frmMain.SerialPort1.ReadByte
 
@@ -247,7 +249,9 @@ Public Class _7000A_FirmwareUpgradeUI
                 ' High byte first, matching how the reply is reassembled below.
                 frmMain.SerialPort1.Write(New Byte() {(checksumCalculated >> 8) And (&HFF&), checksumCalculated And (&HFF&)}, 0, 2)
 
+                endTime = Now.AddSeconds(10)
                 While frmMain.SerialPort1.BytesToRead < 2 'Waiting for answer from unit
+                    If Now > endTime Then Exit Sub
                 End While
 
                 checkSum = frmMain.SerialPort1.ReadByte
@@ -274,8 +278,9 @@ Public Class _7000A_FirmwareUpgradeUI
                     frmMain.SerialPort1.Write(data, index, bufferSize)
 
                     'Wait until we get anything from the unit
+                    endTime = Now.AddSeconds(10)
                     While frmMain.SerialPort1.BytesToRead = 0
-
+                        If Now > endTime Then Exit Sub
                     End While
 
                     response = frmMain.SerialPort1.ReadByte

@@ -102,6 +102,33 @@ Public Class UploadTests
         End Using
     End Sub
 
+    ''' <summary>Method 1 stops when the unit never answers (an OVX ignores the firmware command).
+    ''' Should it wait for good, the stand-in announcing itself again at 40 s answers it late.</summary>
+    <Fact>
+    Public Sub FirmwareByBlocksStopsWhenTheUnitNeverAnswers()
+        Using Dir As New TestFolder, Answer As New Dialogs
+            Dim Bin As String = Dir.Write("fw.bin", RandomBytes(262144))
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model ovx", Instrument)
+            Dim Late As New Threading.Timer(Sub(s) Instrument.Send("IDLE"), Nothing, 40000, Threading.Timeout.Infinite)
+            Try
+                Main.Connection.InstrumentModel = "OTR-700 (OTDR)"
+                Dim Form As New _7000A_FirmwareUpgradeUI
+                Form.Show()
+                Answer.FileName = Bin
+                Dim Began As Date = Now
+                Form.Button1.PerformClick()
+                Assert.True(Now < Began.AddSeconds(30))
+                Assert.Empty(Answer.Messages)
+                Form.Close()
+            Finally
+                Late.Dispose()
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The OSR-80 is offered both in the OTDR tab's menu, drawn on connecting, and in the
     ''' Video Scope tab's (that tab is taken off at start).</summary>
     <Fact>
@@ -182,6 +209,29 @@ Public Class UploadTests
                 Assert.Equal(Two, Kept(Dir, "resource_command5.bin"))
                 Assert.Contains("Transfer Complete." & vbCrLf & "Please manually restart the instrument.", Answer.Messages)
             Finally
+                Instrument.Dispose()
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>An OVX takes no resource files and never answers one: the upload ends without the
+    ''' closing sequence. Should it wait for good, the stand-in announcing itself again at 40 s
+    ''' answers it late.</summary>
+    <Fact>
+    Public Sub ResourceFilesUploadEndsWhenTheInstrumentNeverAnswers()
+        Using Dir As New TestFolder, Answer As New Dialogs
+            Dim ZipPath As String = Zip(Dir, "9|one.bin|First", New Dictionary(Of String, Byte()) From {{"one.bin", New Byte(599) {}}})
+            Dim Instrument As StandIn = Nothing
+            Dim Main As frmMain = Connect(Dir, "--model ovx", Instrument)
+            Dim Late As New Threading.Timer(Sub(s) Instrument.Send("IDLE"), Nothing, 40000, Threading.Timeout.Infinite)
+            Try
+                Dim Began As Date = Now
+                UploadResources(Main, Answer, ZipPath)
+                Assert.True(Now < Began.AddSeconds(30))
+                Assert.Empty(Answer.Messages)
+            Finally
+                Late.Dispose()
                 Instrument.Dispose()
                 TestApp.Close(Main)
             End Try
