@@ -166,7 +166,7 @@ Partial Public Class frmMain
     Public NewPage As Boolean
     Public nPageNo As Int16
 
-    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As IntPtr)
     ''' <summary>
     ''' 44 is 0x2C, the Windows virtual-key code for Print Screen. Sending it through keybd_event
     ''' makes Windows place a screen capture on the clipboard.
