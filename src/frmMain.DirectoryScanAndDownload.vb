@@ -186,6 +186,7 @@ Partial Public Class frmMain
 
         Dim BytesReCeived As Integer
         Dim BytesToRead As Integer
+        Dim RelockTimeOut As Date
         Dim i As Integer
 
         Dim DataTemp(8447) As Byte
@@ -214,13 +215,18 @@ Partial Public Class frmMain
 
         If (Connection.InstrumentModel = "OVX (OTDR)") Or (Connection.InstrumentModel = "OVP (OTDR)") Then
 
-            ' If 1000 bytes came with the request, 7448 more are read here. The wait has no time
-            ' limit.
+            ' If 1000 bytes came with the request, 7448 more are read here. Each record is waited
+            ' for up to 3 seconds; on timeout the port is drained and the download ends there.
             If BytesReCeived < 8448 Then
                 BytesToRead = 8448 - (BytesReCeived)
 
                 'Capture rest of data
+                RelockTimeOut = Now.AddSeconds(3)
                 Do Until ((SerialPort1.BytesToRead >= BytesToRead))
+                    If RelockTimeOut < Now Then
+                        SerialPort1.DiscardInBuffer()
+                        Exit Sub
+                    End If
                 Loop
 
                 SerialPort1.Read(DataTemp, 0, BytesToRead)
@@ -299,7 +305,12 @@ Partial Public Class frmMain
 
             For FileIndex As Integer = 1 To NumFiles - 1
                 Array.Resize(Data2, 8448)
+                RelockTimeOut = Now.AddSeconds(3)
                 Do Until ((SerialPort1.BytesToRead >= 8448))
+                    If RelockTimeOut < Now Then
+                        SerialPort1.DiscardInBuffer()
+                        Exit Sub
+                    End If
                 Loop
 
                 SerialPort1.Read(Data2, 0, 8448)
@@ -539,7 +550,8 @@ Partial Public Class frmMain
         If RelockByteCount > 0 Then
             Do Until ((SerialPort1.BytesToRead >= RelockByteCount))
                 If RelockTimeOut < Now Then
-                    SerialPort1.ReadExisting()
+                    ' (DiscardInBuffer: Mono's ReadExisting waits for a byte when none is buffered.)
+                    SerialPort1.DiscardInBuffer()
                     Exit Sub
                 End If
             Loop

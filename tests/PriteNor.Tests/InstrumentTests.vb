@@ -354,6 +354,36 @@ Public Class InstrumentTests
         End Using
     End Sub
 
+    ''' <summary>The old trace downloads wait for the rest of a record for 3 seconds, not for good.</summary>
+    <Fact>
+    Public Sub OldTraceDownloadsEndWhenARecordStaysShort()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Using Instrument As New StandIn("--model ovx --version 1500")
+                    Assert.True(Instrument.Connected(Main))
+                    Main.TreeView1.SelectedNode = Main.TreeView1.Nodes.Add(Dir.Path, "Dir")
+                    Main.DataReceived = Text.Encoding.ASCII.GetBytes("START" & New String("x"c, 1000))
+                    Dim Ended As Integer = 0
+                    For Each Download As Action In {Sub() Main.DownloadFiles_OLD(New Byte(999) {}, 0, 1), AddressOf Main.DownloadFiles2}
+                        ' One still waiting when the port goes at the end throws there, not in the runner.
+                        Dim Waiting As New Threading.Thread(Sub()
+                                                                Try
+                                                                    Download()
+                                                                    Threading.Interlocked.Increment(Ended)
+                                                                Catch
+                                                                End Try
+                                                            End Sub) With {.IsBackground = True}
+                        Waiting.Start()
+                    Next
+                    Assert.True(TestApp.WaitFor(Function() Ended = 2, 15))
+                End Using
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The dump is its marker, a 32-bit length and the data; a negative length writes nothing.</summary>
     <Theory>
     <InlineData(300, True)>
