@@ -451,7 +451,7 @@ Partial Public Class frmMain
                 Index = Index + 1
                 buffer(Index) = CByte(intTemp)
             Next
-            SerialPortData.Remove(0, 65120)
+            SerialPortData.Remove(0, 65119)
             Dim binwriter As System.IO.BinaryWriter
             Try
                 binwriter = New System.IO.BinaryWriter(New System.IO.FileStream(FileDirectory & "\" & intFileName, System.IO.FileMode.Create))

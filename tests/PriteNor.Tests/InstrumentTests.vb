@@ -253,6 +253,29 @@ Public Class InstrumentTests
         End Using
     End Sub
 
+    ''' <summary>A 7800 scope packet (marker, a byte, the count, then 65120 grey bytes per image) is
+    ''' taken image by image, and the bytes after it are left for the next packet.</summary>
+    <Fact>
+    Public Sub Scope7800ImagesAreTakenWholeAndTheNextPacketFollows()
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.SerialPortData.Clear()
+                Main.SerialPortData.Add(Text.Encoding.ASCII.GetBytes("7800_SCP"))
+                Main.SerialPortData.Add({0, 2})
+                Main.SerialPortData.Add(Enumerable.Repeat(CByte(180), 65120).ToArray)
+                Main.SerialPortData.Add(Enumerable.Repeat(CByte(200), 65120).ToArray)
+                Main.SerialPortData.Add(Text.Encoding.ASCII.GetBytes("NEXT"))
+                Main.FindCommands()
+                Dim Second As Byte() = File.ReadAllBytes(Path.Combine(Dir.Path, "SCOPE2.bmp"))
+                Assert.Equal({CByte(200)}, Second.Skip(54).Distinct)
+                Assert.Equal("NEXT", Text.Encoding.ASCII.GetString(Main.SerialPortData.Read(0, CUInt(Main.SerialPortData.GetWriteIndex))))
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub VideoScopePromptsAndItsImagesLandInTheChosenFolder()
         Using Dir As New TestFolder, Files As New TestFolder, Box As New Dialogs
