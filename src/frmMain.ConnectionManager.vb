@@ -482,20 +482,21 @@ SkipBaudRate:
             SerialPortData.Clear()
         End If
         '##################################  OVX/OVP/8150-A TRACE FILE   #########################################################
+        ' A find at 0 or 1 has no room for the two size bytes before it, so it is passed over.
         Tindex = SerialPortData.IndexOf(New Byte() {&H0, &H0, &H31, &H80}) 'OVX Trace file
-        If Tindex <= 0 Then
+        If Tindex <= 1 Then
             Tindex = SerialPortData.IndexOf(New Byte() {&H0, &H0, &H46, &H20}) 'OVP Trace file
         End If
-        If Tindex <= 0 Then
+        If Tindex <= 1 Then
             Tindex = SerialPortData.IndexOf(New Byte() {&H0, &H0, &H84, &H0})
         End If
-        If Tindex <= 0 Then
+        If Tindex <= 1 Then
             Tindex = SerialPortData.IndexOf(New Byte() {&H0, &H0, &HFF, &HC0}) '8150-A Trace file
         End If
-        If Tindex <= 0 Then
+        If Tindex <= 1 Then
             Tindex = SerialPortData.IndexOf(New Byte() {&H0, &H3, &HB0, &HA0})
         End If
-        If Tindex > -1 Then
+        If Tindex > 1 Then
             Dim RecordsSize As Integer        '(Rx_Size)
             RecordsSize = SerialPortData.Buffer(Tindex - 2)    'size of data field in bytes
             RecordsSize = RecordsSize << 8

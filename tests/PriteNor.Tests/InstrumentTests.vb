@@ -377,6 +377,26 @@ Public Class InstrumentTests
         End Using
     End Sub
 
+    ''' <summary>A trace length at the front of the buffer has no file count before it: it is passed
+    ''' over and kept, and FindCommands does not throw (GetNewBytes would drop the connection).</summary>
+    <Theory>
+    <InlineData(0)>
+    <InlineData(1)>
+    Public Sub TraceLengthWithNoCountBeforeItIsPassedOver(ByVal Before As Integer)
+        Using Dir As New TestFolder
+            Dim Main As frmMain = TestApp.Start(Dir.Path)
+            Try
+                Main.SerialPortData.Clear()
+                Main.SerialPortData.Add(New Byte(Before - 1) {})
+                Main.SerialPortData.Add({0, 3, &HB0, &HA0})
+                Main.FindCommands()
+                Assert.Equal(Before + 4, Main.SerialPortData.GetWriteIndex)
+            Finally
+                TestApp.Close(Main)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The old trace downloads wait for the rest of a record for 3 seconds, not for good.</summary>
     <Fact>
     Public Sub OldTraceDownloadsEndWhenARecordStaysShort()
