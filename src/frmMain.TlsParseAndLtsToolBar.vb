@@ -106,7 +106,15 @@ Partial Public Class frmMain
                         End If
                     Loop
 
-                    b(0) = wlbe
+                    ' The wavelength goes out as the four bytes of wlbe, high byte first: 155012 is
+                    ' sent as &H00, &H02, &H5D then &H84.
+                    b(0) = wlbe >> 24
+                    SerialPort1.Write(b, 0, 1)
+                    b(0) = (wlbe >> 16) And &HFF
+                    SerialPort1.Write(b, 0, 1)
+                    b(0) = (wlbe >> 8) And &HFF
+                    SerialPort1.Write(b, 0, 1)
+                    b(0) = wlbe And &HFF
                     SerialPort1.Write(b, 0, 1)
 
                     Do While True

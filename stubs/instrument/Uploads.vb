@@ -26,7 +26,7 @@ Public Class Uploads
 
     ''' <summary>TLS opcodes (TLS_ParseLine) and the parameter bytes that follow each.</summary>
     Private Shared ReadOnly TlsCommands As New Dictionary(Of Byte, KeyValuePair(Of String, Integer)) From {
-        {&H64, New KeyValuePair(Of String, Integer)("SetBeginning channel", 1)}, {&H65, New KeyValuePair(Of String, Integer)("SetBeginning wavelength", 1)},
+        {&H64, New KeyValuePair(Of String, Integer)("SetBeginning channel", 1)}, {&H65, New KeyValuePair(Of String, Integer)("SetBeginning wavelength", 4)},
         {&H67, New KeyValuePair(Of String, Integer)("SetEnding channel", 1)}, {&H6A, New KeyValuePair(Of String, Integer)("SetCurrent channel", 1)},
         {&H6D, New KeyValuePair(Of String, Integer)("SetPower", 2)}, {&H6E, New KeyValuePair(Of String, Integer)("SetDwell", 2)},
         {&H6F, New KeyValuePair(Of String, Integer)("NextChannel", 0)}, {&H70, New KeyValuePair(Of String, Integer)("PreviousChannel", 0)},

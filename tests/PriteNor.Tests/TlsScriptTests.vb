@@ -128,6 +128,12 @@ Public Class TlsScriptTests
                 Dim Expected As String() = {"SetPower 1000", "SetBeginning channel 2", "SetEnding channel 40", "SetDwell 500", "NextChannel",
                     "PreviousChannel", "StartAutoScan", "SetCurrent channel 3", "SetPower 900", "EnableLaser", "DisableLaser"}
                 Assert.All(Expected, Sub(Command) Assert.True(Instrument.Said("TLS command " & Command), Command))
+                ' A wavelength goes out whole, as the script thread sends it (the connection thread
+                ' is held as Run holds it).
+                Main.ConnectionManagerThread.Suspend()
+                Main.TLS_ParseLine("SetBeginning(wl_1550.12)", 1)
+                Main.ConnectionManagerThread.Resume()
+                Assert.True(UploadTests.WaitFor(Instrument, "TLS command SetBeginning wavelength 155012"))
                 Main.TLS_Script_TextBox.Text = "Wait(3000)"
                 Main.TLS_RunScript_Button.PerformClick()
                 Assert.True(TestApp.WaitFor(Function() Main.TLS_Script_TextBox.SelectionLength = 10, 5), "not running")
