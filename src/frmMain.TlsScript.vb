@@ -417,7 +417,8 @@ Partial Public Class frmMain
 
     Sub LoadScripts(ByVal filepath As String)
         ' The headers must appear in the order [script], [sub1], [sub2], [sub3]. Anything before
-        ' [script] is skipped.
+        ' [script] is skipped. The end of the file also ends each loop, so the part before a
+        ' missing header runs to the end of the file and the sections after it stay empty.
         Dim SR As New IO.StreamReader(filepath)
 
         Dim ReadLine As String = ""
@@ -427,14 +428,14 @@ Partial Public Class frmMain
         Dim Subb3 As String = ""
 
         'Get To [script]
-        While ReadLine <> "[script]"
+        While ReadLine IsNot Nothing AndAlso ReadLine <> "[script]"
             ReadLine = SR.ReadLine
         End While
 
         'Get Script Text
         ReadLine = ""
 
-        While ReadLine <> "[sub1]"
+        While ReadLine IsNot Nothing AndAlso ReadLine <> "[sub1]"
             ' Blank lines are dropped from the script and from Sub1 and Sub2, and each kept line
             ' is given a vbCrLf ending.
             If ReadLine <> "" Then
@@ -447,7 +448,7 @@ Partial Public Class frmMain
 
         'Get Sub1 Text
         ReadLine = ""
-        While ReadLine <> "[sub2]"
+        While ReadLine IsNot Nothing AndAlso ReadLine <> "[sub2]"
             If ReadLine <> "" Then
                 Subb1 = Subb1 & ReadLine
                 Subb1 = Subb1 & vbCrLf
@@ -459,7 +460,7 @@ Partial Public Class frmMain
 
         'Get Sub2 Text
         ReadLine = ""
-        While ReadLine <> "[sub3]"
+        While ReadLine IsNot Nothing AndAlso ReadLine <> "[sub3]"
             If ReadLine <> "" Then
                 Subb2 = Subb2 & ReadLine
                 Subb2 = Subb2 & vbCrLf

@@ -147,6 +147,24 @@ Public Class TlsScriptTests
         End Using
     End Sub
 
+    ''' <summary>LoadScripts: a file that lacks the section headers ends at its end.</summary>
+    <Theory>
+    <InlineData("", "")>
+    <InlineData("SetPower(1000)" & vbCrLf, "")>
+    <InlineData("[script]" & vbCrLf & "SetPower(1000)" & vbCrLf, "SetPower(1000)" & vbCrLf)>
+    Public Sub FileWithoutHeadersLoads(ByVal Text As String, ByVal Script As String)
+        Using Dir As New TestFolder, Main As New frmMain
+            Dim FilePath As String = Dir.Write("a.tls", Text)
+            Dim Load As New Threading.Thread(Sub() Main.LoadScripts(FilePath)) With {.IsBackground = True}
+            Load.Start()
+            Dim Ended As Boolean = Load.Join(5000)
+            If Not Ended Then Load.Abort()
+            Assert.True(Ended, "load did not end")
+            Assert.Equal(Script, Main.TLS_Script_TextBox.Text)
+            Assert.Equal("", Main.TLS_Sub3_TextBox.Text)
+        End Using
+    End Sub
+
     ''' <summary>TLS_ParseLine: lines it does not know send nothing (the port is closed here, so
     ''' any send would throw); RunSub1 inside the sub it calls restarts it (True).</summary>
     <Theory>
