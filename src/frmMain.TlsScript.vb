@@ -312,12 +312,15 @@ Partial Public Class frmMain
 
         If TextBoxToRun.Equals(TLS_Script_TextBox) Then
             'Reset for next script
-            TLS_Script_TextBox.ReadOnly = False
-            TLS_Sub1_TextBox.ReadOnly = False
-            TLS_Sub2_TextBox.ReadOnly = False
-            TLS_Sub3_TextBox.ReadOnly = False
-            If (ConnectionManagerThread.ThreadState And Threading.ThreadState.Suspended) <> 0 Then ConnectionManagerThread.Resume()
-            TLS_RunScript_Button.Text = "Run Script"
+            ' On the window's thread: Mono's controls changed from the script thread corrupt its painting.
+            Me.Invoke(New MethodInvoker(Sub()
+                                            TLS_Script_TextBox.ReadOnly = False
+                                            TLS_Sub1_TextBox.ReadOnly = False
+                                            TLS_Sub2_TextBox.ReadOnly = False
+                                            TLS_Sub3_TextBox.ReadOnly = False
+                                            If (ConnectionManagerThread.ThreadState And Threading.ThreadState.Suspended) <> 0 Then ConnectionManagerThread.Resume()
+                                            TLS_RunScript_Button.Text = "Run Script"
+                                        End Sub))
         End If
     End Sub
 

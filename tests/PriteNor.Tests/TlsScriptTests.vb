@@ -123,8 +123,13 @@ Public Class TlsScriptTests
                 Main.TLS_Script_TextBox.Text = String.Join(vbCrLf, "SetPower(1000)", "SetBeginning(ch_2)", "SetEnding(ch_40)", "SetDwell(500)",
                                                            "NextChannel()", "RunSub1()", "SetupAndFire(ch_3, 900, 1)", "DisableLaser()")
                 Main.TLS_Sub1_TextBox.Text = "PreviousChannel()" & vbCrLf & "StartAutoScan()"
+                ' The end of the run resets the controls on the window's thread.
+                Dim Threads As New List(Of Integer)
+                AddHandler Main.TLS_RunScript_Button.TextChanged, Sub() Threads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
+                AddHandler Main.TLS_Sub3_TextBox.ReadOnlyChanged, Sub() Threads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
                 Main.TLS_RunScript_Button.PerformClick()
                 Assert.True(TestApp.WaitFor(Function() Main.TLS_RunScript_Button.Text = "Run Script", 60), "script did not end")
+                Assert.Equal(Enumerable.Repeat(Threading.Thread.CurrentThread.ManagedThreadId, 4), Threads)
                 Dim Expected As String() = {"SetPower 1000", "SetBeginning channel 2", "SetEnding channel 40", "SetDwell 500", "NextChannel",
                     "PreviousChannel", "StartAutoScan", "SetCurrent channel 3", "SetPower 900", "EnableLaser", "DisableLaser"}
                 Assert.All(Expected, Sub(Command) Assert.True(Instrument.Said("TLS command " & Command), Command))
