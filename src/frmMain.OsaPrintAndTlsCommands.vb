@@ -158,9 +158,12 @@ Partial Public Class frmMain
             ofCoord_Y_Default += ofColHeaderHeight
             ofCoord_Column = 0
             For Each DataCell As DataGridViewCell In StatsExpanded.Rows(aa).Cells
-                ' A skipped empty cell does not advance ofCoord_Column, so later cells in that row
-                ' shift left into the earlier column slot.
-                If DataCell.Value Is Nothing Then Continue For
+                ' An empty cell is skipped but still takes its column slot, so later cells in that
+                ' row stay under their own headers.
+                If DataCell.Value Is Nothing Then
+                    ofCoord_Column += 1
+                    Continue For
+                End If
 
                 If DataCell.ColumnIndex = 0 Then
                     e.Graphics.DrawRectangle(Pens.Black, New Rectangle(ofCoord_X(ofCoord_Column), ofCoord_Y_Default, ofColWidth(ofCoord_Column), ofColHeaderHeight))
