@@ -45,8 +45,8 @@ Partial Public Class frmMain
                     Exit Sub
                 End Try
 
-                ' The accepted range is 800 to 1399.
-                If Temp >= 800 And Temp < 1400 Then
+                ' The accepted range is 800 to 1400, both inclusive, as for SetupAndFire's power.
+                If Temp >= 800 And Temp <= 1400 Then
                     'input OK
                     EnableAddButtons()
                 End If

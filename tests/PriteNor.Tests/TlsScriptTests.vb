@@ -45,7 +45,8 @@ Public Class TlsScriptTests
     <InlineData(0, "89", "", "", False)>
     <InlineData(2, "abc", "", "", False)>
     <InlineData(3, "800", "", "", True)>
-    <InlineData(3, "1400", "", "", False)>
+    <InlineData(3, "1400", "", "", True)>
+    <InlineData(3, "1401", "", "", False)>
     <InlineData(4, "0", "", "", False)>
     <InlineData(4, "9999", "", "", True)>
     <InlineData(10, "5", "1400", "1", True)>
