@@ -224,10 +224,7 @@ Public Class _7000A_FirmwareUpgradeUI
 
             ' Waits on the UI thread up to 10 seconds for each answer of the unit; with none the
             ' upgrade stops, as it does on a wrong answer.
-            Dim endTime As Date = Now.AddSeconds(10)
-            While frmMain.SerialPort1.BytesToRead = 0
-                If Now > endTime Then Exit Sub
-            End While
+            If Not frmMain.WaitForBytesWithTimeout(1, 10000) Then Exit Sub
             response = frmMain.SerialPort1.ReadByte
 
             'If we dont get 75 then stop the upgrade
@@ -249,10 +246,7 @@ Public Class _7000A_FirmwareUpgradeUI
                 ' High byte first, matching how the reply is reassembled below.
                 frmMain.SerialPort1.Write(New Byte() {(checksumCalculated >> 8) And (&HFF&), checksumCalculated And (&HFF&)}, 0, 2)
 
-                endTime = Now.AddSeconds(10)
-                While frmMain.SerialPort1.BytesToRead < 2 'Waiting for answer from unit
-                    If Now > endTime Then Exit Sub
-                End While
+                If Not frmMain.WaitForBytesWithTimeout(2, 10000) Then Exit Sub 'Waiting for answer from unit
 
                 checkSum = frmMain.SerialPort1.ReadByte
                 checkSum = checkSum << 8
@@ -278,10 +272,7 @@ Public Class _7000A_FirmwareUpgradeUI
                     frmMain.SerialPort1.Write(data, index, bufferSize)
 
                     'Wait until we get anything from the unit
-                    endTime = Now.AddSeconds(10)
-                    While frmMain.SerialPort1.BytesToRead = 0
-                        If Now > endTime Then Exit Sub
-                    End While
+                    If Not frmMain.WaitForBytesWithTimeout(1, 10000) Then Exit Sub
 
                     response = frmMain.SerialPort1.ReadByte
                 Loop While response <> &H4B

@@ -352,6 +352,15 @@ SkipBaudRate:
         End While
     End Sub
 
+    ''' <summary>Waits until SerialPort1 holds at least Bytes bytes; False after msTimeout milliseconds.</summary>
+    Public Function WaitForBytesWithTimeout(ByVal Bytes As Integer, ByVal msTimeout As Integer) As Boolean
+        Dim Timeout As Date = Now.AddMilliseconds(msTimeout)
+        While SerialPort1.BytesToRead < Bytes
+            If Now > Timeout Then Return False
+        End While
+        Return True
+    End Function
+
     Public Delegate Sub UpdateConnectionStatus_Delegate(ByVal Image As System.Drawing.Image, ByVal Text As String, ByVal ToolTipText As String)
     Public Delegate Sub UpdateConnectButton_Delegate(ByVal ToolTipText As String, ByVal Connected As Boolean)
 

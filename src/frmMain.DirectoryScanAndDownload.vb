@@ -186,7 +186,6 @@ Partial Public Class frmMain
 
         Dim BytesReCeived As Integer
         Dim BytesToRead As Integer
-        Dim RelockTimeOut As Date
         Dim i As Integer
 
         Dim DataTemp(8447) As Byte
@@ -221,13 +220,10 @@ Partial Public Class frmMain
                 BytesToRead = 8448 - (BytesReCeived)
 
                 'Capture rest of data
-                RelockTimeOut = Now.AddSeconds(3)
-                Do Until ((SerialPort1.BytesToRead >= BytesToRead))
-                    If RelockTimeOut < Now Then
-                        SerialPort1.DiscardInBuffer()
-                        Exit Sub
-                    End If
-                Loop
+                If Not WaitForBytesWithTimeout(BytesToRead, 3000) Then
+                    SerialPort1.DiscardInBuffer()
+                    Exit Sub
+                End If
 
                 SerialPort1.Read(DataTemp, 0, BytesToRead)
 
@@ -305,13 +301,10 @@ Partial Public Class frmMain
 
             For FileIndex As Integer = 1 To NumFiles - 1
                 Array.Resize(Data2, 8448)
-                RelockTimeOut = Now.AddSeconds(3)
-                Do Until ((SerialPort1.BytesToRead >= 8448))
-                    If RelockTimeOut < Now Then
-                        SerialPort1.DiscardInBuffer()
-                        Exit Sub
-                    End If
-                Loop
+                If Not WaitForBytesWithTimeout(8448, 3000) Then
+                    SerialPort1.DiscardInBuffer()
+                    Exit Sub
+                End If
 
                 SerialPort1.Read(Data2, 0, 8448)
                 ' The previous record may have shortened this array, so it is set back to 15
